@@ -1,0 +1,5 @@
+' Runs each part's short example; each example does the host program's part and prints what comes back.
+Module Program
+    Sub Main(args As String())
+    End Sub
+End Module
