@@ -8,6 +8,7 @@ Public Interface INumOpBasic(Of NumericType)
     Function Subtract(ByRef A As NumericType, ByRef B As NumericType) As NumericType
     Function Negate(ByRef Value As NumericType) As NumericType
     Function Sqr(ByRef Value As NumericType) As NumericType
+    ReadOnly Property Zero As NumericType
 
 End Interface
 ''' <summary>

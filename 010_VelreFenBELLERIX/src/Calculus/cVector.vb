@@ -103,7 +103,7 @@ Namespace Calculus
       For m = 0 To Vector.GetUpperBound(0) Step 1
         Tmp = MyCalc.Add(Tmp, MyCalc.Sqr(MyCalc.Subtract(Vector(m), MyCalc.ConvertFrom(Mean))))
       Next
-      Return Math.Sqrt(MyCalc.Divide(Tmp, IsOuT))
+      Return System.Math.Sqrt(MyCalc.Divide(Tmp, IsOuT))
     End Function
 
   End Class

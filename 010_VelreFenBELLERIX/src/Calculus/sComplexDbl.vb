@@ -1,5 +1,5 @@
 Namespace Calculus
-Public Structure sComplexDbl
+<Serializable()> Public Structure sComplexDbl
     Public Re As Double
     Public Im As Double
 
@@ -31,7 +31,24 @@ Public Structure sComplexDbl
         Return New sComplexDbl(Re)
     End Operator
     Public Shared Widening Operator CType(ByVal Re As Double) As sComplexDbl
-        Return New sComplexDbl(CSng(Re))
+        Return New sComplexDbl(Re)
+    End Operator
+
+    Public Shared Operator +(ByVal A As sComplexDbl, ByVal B As sComplexDbl) As sComplexDbl
+        Return New sComplexDbl(A.Re + B.Re, A.Im + B.Im)
+    End Operator
+    Public Shared Operator -(ByVal A As sComplexDbl, ByVal B As sComplexDbl) As sComplexDbl
+        Return New sComplexDbl(A.Re - B.Re, A.Im - B.Im)
+    End Operator
+    Public Shared Operator -(ByVal A As sComplexDbl) As sComplexDbl
+        Return New sComplexDbl(-A.Re, -A.Im)
+    End Operator
+    Public Shared Operator *(ByVal A As sComplexDbl, ByVal B As sComplexDbl) As sComplexDbl
+        Return New sComplexDbl(A.Re * B.Re - A.Im * B.Im, A.Re * B.Im + A.Im * B.Re)
+    End Operator
+    Public Shared Operator /(ByVal A As sComplexDbl, ByVal B As sComplexDbl) As sComplexDbl
+        Dim Den As Double = B.Re * B.Re + B.Im * B.Im
+        Return New sComplexDbl((A.Re * B.Re + A.Im * B.Im) / Den, (A.Im * B.Re - A.Re * B.Im) / Den)
     End Operator
 End Structure
 End Namespace

@@ -23,8 +23,8 @@ Public Structure sComplexSng
     Public Sub Rotate(ByVal Angle As Double)
         Dim TempX As Double
         Dim TempY As Double
-        Dim CA As Double = Math.Cos(Angle)
-        Dim SA As Double = Math.Sin(Angle)
+        Dim CA As Double = System.Math.Cos(Angle)
+        Dim SA As Double = System.Math.Sin(Angle)
         TempX = Re * CA - Im * SA
         TempY = Im * CA + Re * SA
         Re = TempX

@@ -30,7 +30,7 @@ Public Structure sDblCalculus
             MaxValue = Single.MaxValue
         End Get
     End Property
-    Public ReadOnly Property Zero() As Double
+    Public ReadOnly Property Zero() As Double Implements INumOpBasic(Of Double).Zero
         Get
             Zero = 0.0F
         End Get
@@ -59,7 +59,7 @@ Public Structure sDblCalculus
     End Function
 
     Public Function ConvertFrom(ByRef Value As Integer) As Double Implements INumOpFromNumeric(Of Double).ConvertFrom
-        ConvertFrom = CSng(Value)
+        ConvertFrom = Value
     End Function
 
     Public Function ConvertFrom(ByRef Value As Long) As Double Implements INumOpFromNumeric(Of Double).ConvertFrom
@@ -71,7 +71,7 @@ Public Structure sDblCalculus
     End Function
 
     Public Function ConvertFrom(ByRef Value As Double) As Double Implements INumOpFromNumeric(Of Double).ConvertFrom
-        ConvertFrom = CSng(Value)
+        ConvertFrom = Value
     End Function
 #End Region
 

@@ -55,7 +55,7 @@ Public Structure sDblComplexCalculus
             Return VA
         End Get
     End Property
-    Public ReadOnly Property Zero() As sComplexDbl
+    Public ReadOnly Property Zero() As sComplexDbl Implements INumOpBasic(Of sComplexDbl).Zero
         Get
             Dim VA As sComplexDbl
             VA.Re = 0.0
@@ -80,7 +80,7 @@ Public Structure sDblComplexCalculus
     End Function
     Public Function ConvertFrom(ByRef Value As Integer) As sComplexDbl Implements INumOpFromNumeric(Of sComplexDbl).ConvertFrom
         Dim VA As sComplexDbl
-        VA.Re = CSng(Value)
+        VA.Re = Value
         Return VA
     End Function
     Public Function ConvertFrom(ByRef Value As Long) As sComplexDbl Implements INumOpFromNumeric(Of sComplexDbl).ConvertFrom
@@ -95,7 +95,7 @@ Public Structure sDblComplexCalculus
     End Function
     Public Function ConvertFrom(ByRef Value As Double) As sComplexDbl Implements INumOpFromNumeric(Of sComplexDbl).ConvertFrom
         Dim VA As sComplexDbl
-        VA.Re = CSng(Value)
+        VA.Re = Value
         Return VA
     End Function
 #End Region

@@ -28,7 +28,7 @@ Public Structure sInt32Calculus : Implements INumOpBasic(Of Integer), INumOpFloa
             MaxValue = Integer.MaxValue
         End Get
     End Property
-    Public ReadOnly Property Zero() As Integer
+    Public ReadOnly Property Zero() As Integer Implements INumOpBasic(Of Integer).Zero
         Get
             Zero = 0
         End Get

@@ -4,7 +4,7 @@ Namespace Calculus
     ''' <summary>
     ''' Entries are indexed (row, column); T reads the forward transmission from (1, 0).
     ''' </summary>
-    Private SM(,) As sReIm64
+    Private SM(,) As sComplexDbl
 
     Private MyPortCount As Integer
 #End Region
@@ -18,41 +18,52 @@ Namespace Calculus
         Reset()
     End Sub
 
+    ''' <summary>
+    ''' Sets every entry to zero.
+    ''' </summary>
+    Public Sub Reset()
+        For i As Integer = 0 To SM.GetUpperBound(0)
+            For j As Integer = 0 To SM.GetUpperBound(1)
+                SM(i, j) = 0
+            Next
+        Next
+    End Sub
 
-    Public Sub New(ByVal SMatrix(,) As sReIm64)
+
+    Public Sub New(ByVal SMatrix(,) As sComplexDbl)
         ' The port count comes from the first dimension only. The caller's array is kept by
         ' reference, so later changes to it show through here.
         MyPortCount = SMatrix.GetUpperBound(0) + 1
         SM = SMatrix
     End Sub
-    Public Shared Widening Operator CType(ByVal Value(,) As sReIm64) As sNetMatrix
+    Public Shared Widening Operator CType(ByVal Value(,) As sComplexDbl) As sNetMatrix
         Return New sNetMatrix(Value)
     End Operator
-    Public Shared Function Through() As sReIm64(,)
-        Dim Value(1, 1) As sReIm64
+    Public Shared Function Through() As sComplexDbl(,)
+        Dim Value(1, 1) As sComplexDbl
         Value(0, 0) = 0 : Value(0, 1) = 1
         Value(1, 0) = 1 : Value(1, 1) = 0
         Return Value
     End Function
 
-    Public Shared Function Open() As sReIm64(,)
-        Dim Value(1, 1) As sReIm64
+    Public Shared Function Open() As sComplexDbl(,)
+        Dim Value(1, 1) As sComplexDbl
 
         Value(0, 0) = 1 : Value(0, 1) = 0
         Value(1, 0) = 0 : Value(1, 1) = 1
         Return Value
     End Function
 
-    Public Shared Function [Short]() As sReIm64(,)
-        Dim Value(1, 1) As sReIm64
+    Public Shared Function [Short]() As sComplexDbl(,)
+        Dim Value(1, 1) As sComplexDbl
 
         Value(0, 0) = -1 : Value(0, 1) = 0
         Value(1, 0) = 0 : Value(1, 1) = -1
         Return Value
     End Function
 
-    Public Shared Function Resistor_Series(ByVal Z_norm As sReIm64) As sReIm64(,)
-        Dim Value(1, 1) As sReIm64
+    Public Shared Function Resistor_Series(ByVal Z_norm As sComplexDbl) As sComplexDbl(,)
+        Dim Value(1, 1) As sComplexDbl
 
         ' Z_norm is the series impedance divided by the reference impedance. For example, Z_norm =
         ' 2 gives S11 = S22 = 0.5 and S12 = S21 = 0.5.
@@ -71,7 +82,7 @@ Namespace Calculus
 #End Region
 
 #Region "Network Matrix Coversions"
-    Public Function S() As sReIm64(,)
+    Public Function S() As sComplexDbl(,)
         Return SM
     End Function
 
@@ -79,9 +90,9 @@ Namespace Calculus
     ''' Only the 2 by 2 corner is read, and SM(1,0) must be nonzero. Through gives the identity
     ''' matrix.
     ''' </summary>
-    Public Function T() As sReIm64(,)
-        Dim Det As sReIm64
-        Dim Value(PortCount - 1, PortCount - 1) As sReIm64
+    Public Function T() As sComplexDbl(,)
+        Dim Det As sComplexDbl
+        Dim Value(PortCount - 1, PortCount - 1) As sComplexDbl
 
         Det = SM(0, 0) * SM(1, 1) - SM(0, 1) * SM(1, 0)
         Value(0, 0) = -Det / SM(1, 0)

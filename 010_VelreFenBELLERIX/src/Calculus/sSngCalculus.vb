@@ -27,7 +27,7 @@ Public Structure sSngCalculus
             MaxValue = Int32.MaxValue
         End Get
     End Property
-    Public ReadOnly Property Zero() As Single
+    Public ReadOnly Property Zero() As Single Implements INumOpBasic(Of Single).Zero
         Get
             Zero = 0.0F
         End Get

@@ -50,7 +50,7 @@ Public Structure sSngComplexCalculus
             Return VA
         End Get
     End Property
-    Public ReadOnly Property Zero() As sComplexSng
+    Public ReadOnly Property Zero() As sComplexSng Implements INumOpBasic(Of sComplexSng).Zero
         Get
             Dim VA As sComplexSng
             VA.Re = 0.0

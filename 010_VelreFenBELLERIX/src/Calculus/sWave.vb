@@ -18,20 +18,29 @@ Namespace Calculus
             Reset()
         End Sub
 
-        Sub New(ByVal SWave As sReIm64())
+        ''' <summary>
+        ''' Sets every port of the wave to zero.
+        ''' </summary>
+        Sub Reset()
+            For i As Integer = 0 To Wave.GetUpperBound(0)
+                Wave(i) = 0
+            Next
+        End Sub
+
+        Sub New(ByVal SWave As sComplexDbl())
             MyPortCount = SWave.GetUpperBound(0) + 1
             ' The array is kept, not copied, so later writes by the caller change this wave.
             Wave = SWave
         End Sub
 
-        Public Shared Widening Operator CType(ByVal Value As sReIm64()) As sWave
+        Public Shared Widening Operator CType(ByVal Value As sComplexDbl()) As sWave
             Return New sWave(Value)
         End Operator
 
 #End Region
 
         Public Shared Operator *(ByVal InWave As sWave, ByVal SMatrix As sNetMatrix) As sWave
-            Dim NewWave(0 To InWave.PortCount - 1) As sReIm64
+            Dim NewWave(0 To InWave.PortCount - 1) As sComplexDbl
             ' Row vector times matrix: output port j sums S(i)*T(i,j) over the first two ports
             ' only, so the wave needs at least two ports.
             NewWave(0) = (InWave.S(0) * SMatrix.T(0, 0) + InWave.S(1) * SMatrix.T(1, 0))
@@ -42,15 +51,15 @@ Namespace Calculus
         ''' <summary>
         ''' Creates a wave with value one
         ''' </summary>
-        Public Shared Function NormForward() As sReIm64()
-            NormForward = Forward(New sReIm64(1, 0))
+        Public Shared Function NormForward() As sComplexDbl()
+            NormForward = Forward(New sComplexDbl(1, 0))
         End Function
 
         ''' <summary>
         ''' Creates a forward wave 
         ''' </summary>
-        Public Shared Function Forward(ByVal Value As sReIm64) As sReIm64()
-            Dim Result(1) As sReIm64
+        Public Shared Function Forward(ByVal Value As sComplexDbl) As sComplexDbl()
+            Dim Result(1) As sComplexDbl
             Result(0) = Value
             Result(1) = 0
             Forward = Result
@@ -58,7 +67,7 @@ Namespace Calculus
 
 #Region "Container"
 
-        Private Wave() As sReIm64
+        Private Wave() As sComplexDbl
         Private MyPortCount As Integer
 
         Public ReadOnly Property PortCount As Integer
@@ -70,7 +79,7 @@ Namespace Calculus
         ''' <summary>
         ''' Returns the Scatter Parameters of all Ports
         ''' </summary>
-        Public Function S() As sReIm64()
+        Public Function S() As sComplexDbl()
             ' Returns the stored array itself; copies of this structure share it, and writes
             ' through it alter all of them.
             S = Wave
@@ -82,7 +91,7 @@ Namespace Calculus
             Dim Parts As New List(Of String)
             For i As Integer = 0 To Wave.GetUpperBound(0)
                 ' Sign comes from Im and its magnitude is printed, e.g. 1 and -2 give "1 - 2 i".
-                Parts.Add(Wave(i).Re.ToString.Trim & CStr(IIf(Wave(i).Im < 0, " - ", " + ")) & Math.Abs(Wave(i).Im).ToString.Trim & " i")
+                Parts.Add(Wave(i).Re.ToString.Trim & CStr(IIf(Wave(i).Im < 0, " - ", " + ")) & System.Math.Abs(Wave(i).Im).ToString.Trim & " i")
             Next
             Return Join(Parts.ToArray, "|")
         End Function

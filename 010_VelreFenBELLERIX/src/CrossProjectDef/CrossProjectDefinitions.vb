@@ -24,6 +24,21 @@ Public Enum eFilterType
     <EnumSCPI("RC"), Description("Root Cosine")> RC = 1
 End Enum
 ''' <summary>
+''' Signal windows (DSP.cWindow). The numeric values are explicit, as in eDetector, and the first member is zero.
+''' </summary>
+Public Enum eWindowType
+    Rectangle = 0
+    Triangular = 1
+    Bartlett = 2
+    Hanning = 3
+    Hamming = 4
+    Blackman = 5
+    BlackmanExact = 6
+    BlackmanVariable = 7
+    FlatTop = 8
+    FlatTopImproved = 9
+End Enum
+''' <summary>
 ''' Enumerates the possible Matlab file version
 ''' </summary>
 Public Enum eMatlabFileVersion

@@ -531,8 +531,8 @@ Public Module ArrayMath
 
         ReDim Result(Vector.Length)
         Result(0) = 0
-        For i As Integer = 1 To Vector.GetUpperBound(0)
-            Result(i) = Result(i - 1) - Vector(i)
+        For i As Integer = 1 To Vector.Length
+            Result(i) = Result(i - 1) + Vector(i - 1)
         Next
         Return Result
     End Function

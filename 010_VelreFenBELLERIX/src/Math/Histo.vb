@@ -67,7 +67,7 @@ Public Module Histo
   ''' </summary>
   ''' <param name="Field">source data</param>
   ''' <param name="HistoData">calculated occurrence count</param>
-  ''' <param name="HistoBase">bin base value from 0 to 511</param>
+  ''' <param name="HistoBase">bin base value from -255 to 256</param>
   ''' <param name="RemoveEmptyBins">Flag to remove empty bins</param>
   Public Sub Histogram(ByRef Field() As Short, ByRef HistoData() As Integer, ByRef HistoBase() As Short _
   , ByRef RemoveEmptyBins As Boolean)
@@ -80,7 +80,7 @@ Public Module Histo
     Dim value As Byte = 1
     Dim i As Short = 0
     HistoData(0) = 0
-    HistoBase(0) = 0
+    HistoBase(0) = -255
 
     Do
       i += value
@@ -141,8 +141,8 @@ Public Module Histo
     ReDim Tmp(-1)
     ' Literals passed ByRef get temporary copies, so the underload and overload counts are
     ' discarded.
-    Histogram(ToSingle(Field), Min, Max, Intervals, HistoData, Tmp, 0, 0, RemoveEmptyBins)
-    HistoBase = ToDouble(Tmp)
+    Histogram(DataTypeConversion.ToSingle(Field), Min, Max, Intervals, HistoData, Tmp, 0, 0, RemoveEmptyBins)
+    HistoBase = DataTypeConversion.ToDouble(Tmp)
   End Sub
 
 

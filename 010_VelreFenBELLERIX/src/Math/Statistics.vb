@@ -187,12 +187,12 @@ Public Class Statistics
         Dim MaxIndex, Index As Integer
         Dim ScaledValue As Single
         Dim BinWidth As Double = Range / Intervals
-        ' Equal bounds would make Scale a division by zero. The early return fills only bin 0,
-        ' reads Data(0), so Data must not be empty, and leaves UnderloadCount and OverloadCount
-        ' untouched.
+        ' Equal bounds would make Scale a division by zero. The early return puts every value in
+        ' bin 0, reads Data(0), so Data must not be empty, and leaves UnderloadCount and
+        ' OverloadCount untouched.
         If Range = 0 Then
             ReDim HistoData(Intervals - 1)
-            HistoData(0) = 1
+            HistoData(0) = Data.Length
             ReDim HistoBase(Intervals - 1)
             HistoBase(0) = Data(0)
             Return
@@ -444,7 +444,7 @@ Public Class Statistics
                 If IntProps.ValueCount > 0 Then
                     ' Returns the signed extreme with the larger magnitude, so Minimum -7 and
                     ' Maximum 5 give -7. Equal magnitudes give Maximum.
-                    If Abs(IntProps.Minimum) > Abs(IntProps.Maximum) Then
+                    If System.Math.Abs(IntProps.Minimum) > System.Math.Abs(IntProps.Maximum) Then
                         Return IntProps.Minimum
                     Else
                         Return IntProps.Maximum

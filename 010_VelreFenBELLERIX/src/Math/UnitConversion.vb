@@ -13,10 +13,14 @@ Namespace Math
             <Description("dBm")> dBm = 0
             <Description("dBW")> dBW = 1
             <Description("Watt")> Watt = 2
+            <Description("mW")> mW = 3
             <Description("dBVolt")> dBV = 4
             <Description("dBµV")> dBuV = 5
             <Description("Volt")> Volt = 6
             <Description("Volt²")> VoltSquare = 7
+            ' Other names for dBm, as the GSM list parts write it.
+            <Description("dBm")> UnitdBm = dBm
+            <Description("dBm")> UnitDbm_Watt = dBm
         End Enum
         Public Enum eLinear
             <Description("Linear")> Linear = 0
@@ -68,6 +72,7 @@ Namespace Math
                     Case ePower.dBm : WorkSpace = (System.Math.Pow(10, (Value - 30) / 10))
                     Case ePower.dBW : WorkSpace = (System.Math.Pow(10, (Value / 10)))
                     Case ePower.Watt : WorkSpace = System.Math.Abs(Value) : SignIsNegative = True
+                    Case ePower.mW : WorkSpace = System.Math.Abs(Value) / 1000 : SignIsNegative = True
                     Case ePower.dBV : WorkSpace = ((1 / Imped * System.Math.Pow(10, (Value / 10))))
                     ' 1 µV is 10^-6 V, which is -120 dB relative to 1 V, hence the 120 offset.
                     Case ePower.dBuV : WorkSpace = ((1 / Imped * System.Math.Pow(10, ((Value - 120) / 10))))
@@ -76,8 +81,8 @@ Namespace Math
                 End Select
                 ' Ermittlung des Vorzeichens
                 If WorkSpace = 0 Then WorkSpace = System.Double.Epsilon
-                ' WorkSpace holds only a magnitude. The sign of a Watt or Volt input is reapplied
-                ' only to Watt and Volt outputs. For example, -2 W gives 33.01 dBm but stays -2 W
+                ' WorkSpace holds only a magnitude. The sign of a Watt, mW or Volt input is reapplied
+                ' only to Watt, mW and Volt outputs. For example, -2 W gives 33.01 dBm but stays -2 W
                 ' as Watt. VoltSquare and the log units carry no sign.
                 If SignIsNegative And System.Math.Sign(Value) <> 0 Then SignValue = System.Math.Sign(Value)
 
@@ -85,6 +90,7 @@ Namespace Math
                     Case ePower.dBm : Return (10 * System.Math.Log(WorkSpace, 10) + 30)
                     Case ePower.dBW : Return (10 * System.Math.Log(WorkSpace, 10))
                     Case ePower.Watt : Return (WorkSpace * SignValue)
+                    Case ePower.mW : Return (WorkSpace * 1000 * SignValue)
                     Case ePower.dBV : Return ((10 * System.Math.Log(Imped * WorkSpace, 10)))
                     Case ePower.dBuV : Return ((10 * System.Math.Log(Imped * WorkSpace, 10)) + 120)
                     Case ePower.Volt : Return ((System.Math.Sqrt(WorkSpace * Imped)) * SignValue)
@@ -150,7 +156,7 @@ Namespace Math
         Public Function ConvertFromPowerRatio(ByRef Value As Double, ByVal Unit As eLinear) As Double
             Select Case Unit
                 Case eLinear.Linear : Return Value
-                Case eLinear.dB : Return CSng(10 * System.Math.Log10(Value))
+                Case eLinear.dB : Return 10 * System.Math.Log10(Value)
                 Case eLinear.Percent : Return 100 * System.Math.Sqrt(Value)
             End Select
         End Function

@@ -30,11 +30,11 @@ Public Class SymbolsToString
             ' Adds the MSB part at first
             Dim TmpVal As New List(Of Boolean)
             ' On a little-endian machine index 1 is the high byte, so adding it first puts the
-            ' most significant bits first.
-            TmpVal.AddRange(BitLevelConverter.GetBits(BitValues(1)))
-            TmpVal.AddRange(BitLevelConverter.GetBits(BitValues(0)))
+            ' most significant bits first. GetBits gives LSB first, so each byte is reversed.
+            TmpVal.AddRange(BitLevelConverter.GetBits(BitValues(1)).Reverse())
+            TmpVal.AddRange(BitLevelConverter.GetBits(BitValues(0)).Reverse())
             ' Check first the required bits.
-            Cnt1 = TmpVal.Count - Order - 1
+            Cnt1 = TmpVal.Count - Order
             Bits.AddRange(Generics.GetArrayPart(Of Boolean)(TmpVal.ToArray(), Cnt1, Order))
         Next
         Return Bits.ToArray()
