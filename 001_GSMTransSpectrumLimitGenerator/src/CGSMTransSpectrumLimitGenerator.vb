@@ -61,7 +61,7 @@ Public Class CGSMTransSpectrumLimitGenerator
                 ' 20, not the one starting there. The bands run without gaps from Double.MinValue
                 ' to Double.MaxValue. Any finite power therefore matches exactly one band, and the
                 ' order of the blocks does not matter.
-                If FrequencyBand = EFrequencyBand.DCS_PCS1900 Then
+                If FrequencyBand = EFrequencyBand.PCS1900 Then
                     ' line with PCS1900 according to GSM05.05 - Table 6 col 6-7
                     LwrEndPSL_dbm = Double.MinValue : UprEndPSL_dbm = 20
                     If (SlotPower > LwrEndPSL_dbm And SlotPower <= UprEndPSL_dbm) Then
@@ -134,7 +134,7 @@ Public Class CGSMTransSpectrumLimitGenerator
                     If (SlotPower > LwrEndPSL_dbm And SlotPower <= UprEndPSL_dbm) Then
                         Lmt400kHz = -16 : Lmt600kHz = -21 : Lmt1200kHz = -21 : Lmt1800kHz = -24
                     End If
-                ElseIf FrequencyBand = EFrequencyBand.E_GSM_DCS1800 Then
+                ElseIf FrequencyBand = EFrequencyBand.DCS1800 Then
                     ' line with GSM/DCS1800 according to GSM05.05 - Table 6 col 2-3
                     LwrEndPSL_dbm = Double.MinValue : UprEndPSL_dbm = 20
                     ' Up to 32 dBm this table matches the DCS_PCS1900 one value for value. They
@@ -274,7 +274,7 @@ Public Class CGSMTransSpectrumLimitGenerator
             ' every offset. Only the second value changes with band group, modulation and offset.
             Case ELinkDirection.REVERSE_LINK 'MS
                 Select Case FrequencyBand
-                    Case EFrequencyBand.E_GSM_DCS1800, EFrequencyBand.DCS_PCS1900 'Get DCS1800 and DCS with PCS1900
+                    Case EFrequencyBand.DCS1800, EFrequencyBand.PCS1900 'Get DCS1800 and DCS with PCS1900
                         Lmt400kHz = SpecUtil.GetGreatestIndBc(SlotPower, -36, -50)
                         Lmt600kHz = SpecUtil.GetGreatestIndBc(SlotPower, -36, -58)
                         Lmt1200kHz = SpecUtil.GetGreatestIndBc(SlotPower, -36, -66)

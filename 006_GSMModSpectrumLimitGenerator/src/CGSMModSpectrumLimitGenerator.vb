@@ -1122,26 +1122,26 @@ Public Class CGSMModSpectrumLimitGenerator
         Is_GSM850 = GSMService.IsGSM850(FrequencyBand)
         ' DCS and PCS are matched only on the exact enum values DCS_3 and PCS_4, not through
         ' GSMService helpers as the other bands are.
-        Is_DCS = IIf(FrequencyBand = EFrequencyBand.DCS_3, True, False)
-        Is_PCS = IIf(FrequencyBand = EFrequencyBand.PCS_4, True, False)
+        Is_DCS = IIf(FrequencyBand = EFrequencyBand.DCS1800, True, False)
+        Is_PCS = IIf(FrequencyBand = EFrequencyBand.PCS1900, True, False)
 
         'Rule case...
-        If FrequencyBand = EFrequencyBand.GSM700 And IsRxMode Then
+        If FrequencyBand = EFrequencyBand.GSM710 And IsRxMode Then
             ' A band equal to GSM700 is settled by these first four checks. The Is_GSM700
             ' checks further down only matter for other bands that GSMService reports as
             ' GSM700.
             Return eModMeasListRuleType.Rule_A1
         End If
 
-        If FrequencyBand = EFrequencyBand.GSM700 And IsTxMode And IsNormal Then
+        If FrequencyBand = EFrequencyBand.GSM710 And IsTxMode And IsNormal Then
             Return eModMeasListRuleType.Rule_A2
         End If
 
-        If FrequencyBand = EFrequencyBand.GSM700 And IsTxMode And IsMicro Then
+        If FrequencyBand = EFrequencyBand.GSM710 And IsTxMode And IsMicro Then
             Return eModMeasListRuleType.Rule_A3
         End If
 
-        If FrequencyBand = EFrequencyBand.GSM700 And IsTxMode And IsPico Then
+        If FrequencyBand = EFrequencyBand.GSM710 And IsTxMode And IsPico Then
             Return eModMeasListRuleType.Rule_A4
         End If
 

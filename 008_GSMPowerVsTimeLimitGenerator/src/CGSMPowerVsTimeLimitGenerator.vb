@@ -826,7 +826,7 @@ Partial Public Class CGSMPowerVsTimeLimitGenerator
 
         ElseIf SlotDef.Modulation = GSMEnum.EModulation.GMSK Then                                                           ' any Non-High Multi-Slot with GMSK
             ' LinkDirection reads Config.DeviceType, which must be set before Calculate.
-            If (LinkDirection = GSMEnum.ELinkDirection.Downlink And Config.FrequencyBand = GSMEnum.EFrequencyBand.F1800) Then
+            If (LinkDirection = GSMEnum.ELinkDirection.Downlink And Config.FrequencyBand = GSMEnum.EFrequencyBand.DCS1800) Then
                 Return eTemplateType.B_4
             ElseIf (SlotDef.BurstType = GSMEnum.EBurstType.Normal _
                     Or SlotDef.BurstType = GSMEnum.EBurstType.SCHextended _
@@ -895,7 +895,7 @@ Partial Public Class CGSMPowerVsTimeLimitGenerator
             OffMask = -30 ' TS 05.05, rev. 8.9.0, Ch. 4.5
         Else
             Select Case Config.FrequencyBand
-                Case GSMEnum.EFrequencyBand.F1800, GSMEnum.EFrequencyBand.F1900
+                Case GSMEnum.EFrequencyBand.DCS1800, GSMEnum.EFrequencyBand.PCS1900
                     OffMask = GetGreatestIndBc(RefPower, -48, -48)
 
                 Case Else
@@ -1589,7 +1589,7 @@ Partial Public Class CGSMPowerVsTimeLimitGenerator
         End Select
 
         Select Case Config.FrequencyBand
-            Case GSMEnum.EFrequencyBand.F1900
+            Case GSMEnum.EFrequencyBand.PCS1900
                 Select Case PCL
                     Case 11 'D 1,0 ...
                         Return -4
@@ -1600,7 +1600,7 @@ Partial Public Class CGSMPowerVsTimeLimitGenerator
                     Case Else
                         Return -6
                 End Select
-            Case GSMEnum.EFrequencyBand.F1800
+            Case GSMEnum.EFrequencyBand.DCS1800
                 Select Case PCL
                     Case 11 'D 1,0 ...
                         Return -4
@@ -1635,7 +1635,7 @@ Partial Public Class CGSMPowerVsTimeLimitGenerator
                 Return -30
             Case Else
                 Select Case Config.FrequencyBand
-                    Case GSMEnum.EFrequencyBand.F1900, GSMEnum.EFrequencyBand.F1800 ' 3GPP TS 05.05, rev. 8.4.1
+                    Case GSMEnum.EFrequencyBand.PCS1900, GSMEnum.EFrequencyBand.DCS1800 ' 3GPP TS 05.05, rev. 8.4.1
                         Return GetGreatestIndBc(CarrierPower, -20, -30)
                     Case Else                         ' 3GPP TS 05.05, ... 8.15.0
 
