@@ -1,5 +1,6 @@
 ' Runs each part's short example; each example does the host program's part and prints what comes back.
 Module Program
     Sub Main(args As String())
+        Example007.Run()
     End Sub
 End Module
