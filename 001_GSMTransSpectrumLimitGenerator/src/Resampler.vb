@@ -11,6 +11,8 @@ Public Class Resampler
         Sample
         [Max]
         Mean
+        Rms
+        MaximumFrequencyOffset = [Max]
     End Enum
 
 #End Region
@@ -140,8 +142,7 @@ Public Class Resampler
     Private Shared Function Detect(ByRef DetectorCollection As List(Of Single), _
                                    ByVal Detector As eDetector) As Single
 
-        ' An empty bucket returns -200. A Detector outside the three cases falls through and
-        ' returns 0.
+        ' An empty bucket returns -200.
         If DetectorCollection.Count = 0 Then Return -200
 
         Select Case Detector
@@ -151,6 +152,8 @@ Public Class Resampler
                 Return Max(DetectorCollection)
             Case eDetector.Mean
                 Return Mean(DetectorCollection)
+            Case eDetector.Rms
+                Return Rms(DetectorCollection)
         End Select
 
     End Function
@@ -193,6 +196,21 @@ Public Class Resampler
 
         ' Arithmetic mean of the values as given, summed in Single; Detect prevents a zero count.
         Return Sum / Vector.Count
+    End Function
+
+    ''' <summary>
+    ''' "Rms" Detector: the power mean of dB values, 10*log10(mean(10^(x/10)))
+    ''' </summary>
+    ''' <param name="Vector"></param>
+    Private Shared Function Rms(ByRef Vector As List(Of Single)) As Single
+        Dim Temp As Single
+        Dim Sum As Double
+
+        For Each Temp In Vector
+            Sum += 10 ^ (Temp / 10)
+        Next Temp
+
+        Return CSng(10 * System.Math.Log10(Sum / Vector.Count))
     End Function
 
 #End Region

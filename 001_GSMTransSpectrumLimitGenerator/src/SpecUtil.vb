@@ -108,6 +108,28 @@ Public Class SpecUtil
     End Sub
 
     ''' <summary>
+    ''' Passed flags set, as the screens only ever clear them; empty traces and lines, zero x axis.
+    ''' </summary>
+    Public Shared Sub InitReturnValueScrnModSpectrumFreqDom(ByRef X As GSMStructure.SScrnModAndTransSpectrumFreqDom)
+
+        X.LimitCheckPassed = True
+
+        X.LimitCheckedAllTraces.Current.LimitCheckPassed = True
+        X.LimitCheckedAllTraces.Current.Trace = New Single() {}
+        X.LimitCheckedAllTraces.Average.LimitCheckPassed = True
+        X.LimitCheckedAllTraces.Average.Trace = New Single() {}
+        X.LimitCheckedAllTraces.MaxHold.LimitCheckPassed = True
+        X.LimitCheckedAllTraces.MaxHold.Trace = New Single() {}
+        X.LimitCheckedAllTraces.xValues = New Single() {}
+        X.LimitCheckedAllTraces.xStart = 0
+        X.LimitCheckedAllTraces.xStep = 0
+
+        X.UpperLimitLine.xValues = New Single() {}
+        X.UpperLimitLine.yValues = New Single() {}
+
+    End Sub
+
+    ''' <summary>
     ''' The index range comes from OffsetFrequencies, so every pass array must be at least that
     ''' long, as ReDimScrnModSpectrumList makes them. The loop stops at the first failed flag on
     ''' either side; an empty list stays passed.
