@@ -43,7 +43,7 @@ Public Class RotatedLabel
         ' Get the string rotation angle normalized to -360 to 360.
         Dim string_angle As Double = _rotationAngle Mod 360
         ' Convert to radians.
-        string_angle = string_angle / 180.0 * Math.PI
+        string_angle = string_angle / 180.0 * System.Math.PI
         Dim string_brush As New SolidBrush(Me.ForeColor)
 
         If _quadrantMode Then
@@ -52,20 +52,20 @@ Public Class RotatedLabel
                 Case 0 To 89, -360 To -271
                     ' Shifts right by the amount the rotated text swings left of the origin,
                     ' keeping it inside the client area.
-                    e.Graphics.TranslateTransform(CInt(Math.Sin(string_angle) * H), 0)
+                    e.Graphics.TranslateTransform(CInt(System.Math.Sin(string_angle) * H), 0)
                 Case 90 To 179, -270 To -181
-                    e.Graphics.TranslateTransform(Me.ClientRectangle.Width, CInt(H - Math.Sin(string_angle) * H))
+                    e.Graphics.TranslateTransform(Me.ClientRectangle.Width, CInt(H - System.Math.Sin(string_angle) * H))
                 Case 180 To 269, -180 To -91
-                    e.Graphics.TranslateTransform(Me.ClientRectangle.Width + CInt(Math.Sin(string_angle) * H), Me.ClientRectangle.Height)
+                    e.Graphics.TranslateTransform(Me.ClientRectangle.Width + CInt(System.Math.Sin(string_angle) * H), Me.ClientRectangle.Height)
                 Case Else
-                    e.Graphics.TranslateTransform(0, Me.ClientRectangle.Height - CInt(Math.Cos(string_angle) * H))
+                    e.Graphics.TranslateTransform(0, Me.ClientRectangle.Height - CInt(System.Math.Cos(string_angle) * H))
             End Select
         Else
             ' Puts the centre of the rotated W x H box at the client centre. At angle 0 the
             ' offset is ((Width - W) / 2, (Height - H) / 2).
             e.Graphics.TranslateTransform( _
-                CInt((Me.ClientRectangle.Width + (H * Math.Sin(string_angle)) - W * Math.Cos(string_angle)) / 2), _
-                CInt((Me.ClientRectangle.Height - (H * Math.Cos(string_angle)) - W * Math.Sin(string_angle)) / 2) _
+                CInt((Me.ClientRectangle.Width + (H * System.Math.Sin(string_angle)) - W * System.Math.Cos(string_angle)) / 2), _
+                CInt((Me.ClientRectangle.Height - (H * System.Math.Cos(string_angle)) - W * System.Math.Sin(string_angle)) / 2) _
             )
         End If
 

@@ -6,6 +6,7 @@ Imports System.Management
 Imports System.IO
 Imports System.DirectoryServices
 
+Namespace Utility
 ''' <summary>
 ''' This class holds core system information.
 ''' </summary>
@@ -463,3 +464,4 @@ Public Class cCoreInformation
   End Function
 
 End Class
+End Namespace

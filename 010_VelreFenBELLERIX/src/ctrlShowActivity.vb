@@ -134,7 +134,7 @@ Public Class ctrlShowActivity
             ' outer radius R = Radius / 2 when r = R * s / (1 + s), and CircleDistance is then
             ' subtracted as a gap. Example: 100 px and 8 segments give s = 0.383 and r = 50 *
             ' 0.383 / 1.383 - 5 = 8.8.
-            StartAngle = Math.Sin(2 * Math.PI / (2 * ColorPalette.Length))
+            StartAngle = System.Math.Sin(2 * System.Math.PI / (2 * ColorPalette.Length))
             NewRadius = StartAngle * (Radius / 2) / (1 + StartAngle) - CircleDistance
 
             Dim DerLinePen As New Pen(LineColor, CircleDistance)
@@ -145,11 +145,11 @@ Public Class ctrlShowActivity
             For nCtr As Integer = 0 To ColorPalette.GetUpperBound(0)
                 ' Adding Rotation shifts every dot by one position per tick, so the shading
                 ' appears to travel around the ring.
-                Phi = 2 * Math.PI * ((nCtr + Rotation) / ColorPalette.Length)
-                X = Radius / 2 + (Radius / 2 - NewRadius) * Math.Sin(Phi)
+                Phi = 2 * System.Math.PI * ((nCtr + Rotation) / ColorPalette.Length)
+                X = Radius / 2 + (Radius / 2 - NewRadius) * System.Math.Sin(Phi)
                 ' Phi = 0 is bottom centre, because Cos drives Y and screen Y grows downward.
                 ' Increasing Phi moves the dot counter-clockwise on screen.
-                Y = Radius / 2 + (Radius / 2 - NewRadius) * Math.Cos(Phi)
+                Y = Radius / 2 + (Radius / 2 - NewRadius) * System.Math.Cos(Phi)
                 If DrawLine Then
                     Graphics.DrawEllipse(DerLinePen, CSng(X - NewRadius), CSng(Y - NewRadius), CSng(2 * NewRadius), CSng(2 * NewRadius))
                 End If

@@ -157,5 +157,28 @@ Public Partial Class ColorSchema
 		Return System.Drawing.Color.FromArgb(R, G, B)
 	End Function
 
+	''' <summary>
+	''' Pixel forms of the palette functions: P gets the colour of the same-named function.
+	''' </summary>
+	Public Shared Sub Gray(ByVal X As Double, ByRef P As NativePixel)
+		P = New NativePixel(Gray(X))
+	End Sub
+
+	Public Shared Sub Bone(ByVal X As Double, ByRef P As NativePixel)
+		P = New NativePixel(Bone(X))
+	End Sub
+
+	Public Shared Sub Copper(ByVal X As Double, ByRef P As NativePixel)
+		P = New NativePixel(Copper(X))
+	End Sub
+
+	Public Shared Sub Hot(ByVal X As Double, ByRef P As NativePixel)
+		P = New NativePixel(Hot(X))
+	End Sub
+
+	Public Shared Sub Jet(ByVal X As Double, ByRef P As NativePixel)
+		P = New NativePixel(Jet(X))
+	End Sub
+
 End Class
 End Namespace

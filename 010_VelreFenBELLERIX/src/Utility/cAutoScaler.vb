@@ -194,11 +194,11 @@ Public Class cAutoScaler
     Result = Max - Min
 
     'The interval and the exponent of the interval size will be determined
-    log10PW = Math.Log10(Result) - c_MinimumAbsAccuracy
+    log10PW = System.Math.Log10(Result) - c_MinimumAbsAccuracy
     ' Subtracting c_MinimumAbsAccuracy keeps exact powers of ten in the lower decade: a range of
     ' 10 gives a log of 0.9999, exponent 0 and core about 9.998, so the interval is 1 (11 ticks)
     ' instead of 2.
-    Exponent = Math.Floor(log10PW)
+    Exponent = System.Math.Floor(log10PW)
     Faktor = 10 ^ Exponent
     core = 10 ^ (log10PW - Exponent)
     ' Core always lies in [1, 10). A range of 7 gives exponent 0, core about 7.0 and interval 1; a
@@ -212,10 +212,10 @@ Public Class cAutoScaler
     End If
 
     'Now the smallest MinimumNEW, that comes 100% under minimum
-    CalculatedMin = Math.Floor(Min / MyCalculatedScaling.Intervall) * MyCalculatedScaling.Intervall
+    CalculatedMin = System.Math.Floor(Min / MyCalculatedScaling.Intervall) * MyCalculatedScaling.Intervall
     ' The floored value is never above Min. When it matches Min within 1e-9, Min itself is kept,
     ' so the first tick carries no rounding residue.
-    If Math.Abs(CalculatedMin - Min) < 0.000000001 Then
+    If System.Math.Abs(CalculatedMin - Min) < 0.000000001 Then
       MyCalculatedScaling.Min = Min
     Else
       MyCalculatedScaling.Min = CalculatedMin
@@ -244,7 +244,7 @@ Public Class cAutoScaler
     Dim ilauf As Integer
     CalculatedMin = MyCalculatedScaling.Min
     'Calculate number of ScaleTicks
-    baseinteger = Math.Ceiling((Max - MyCalculatedScaling.Min) / MyCalculatedScaling.Intervall) + 1
+    baseinteger = System.Math.Ceiling((Max - MyCalculatedScaling.Min) / MyCalculatedScaling.Intervall) + 1
     ReDim MyCalculatedScaling.IntScales(baseinteger - 1)
     For ilauf = 0 To baseinteger - 1
       MyCalculatedScaling.IntScales(ilauf) = CalculatedMin
