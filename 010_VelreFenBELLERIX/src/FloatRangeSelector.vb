@@ -10,6 +10,8 @@ Public Class FloatRangeSelector
   ''' </summary>
   Public Property Vector() As Double()
     Get
+      ' A step leading away from stop (negative with start < stop) gives start only, as a zero step does.
+      If ValStep < 0 AndAlso ValStart < ValStop Then Return New Double() {ValStart}
       Return SignalGen.SimpleSignal.Linear_StartSteppingStop(ValStart, ValStep, ValStop)
     End Get
     Set(ByVal value As Double())

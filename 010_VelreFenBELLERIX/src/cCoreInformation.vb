@@ -328,7 +328,7 @@ Public Class cCoreInformation
     Dim Paths() As String
 
     ' Entries stay in PATH order, which decides which copy of a DLL the constructor finds first.
-    Paths = CType(Environment.GetEnvironmentVariable("PATH"), String).Split(";"c)
+    Paths = CType(Environment.GetEnvironmentVariable("PATH"), String).Split(IO.Path.PathSeparator)
     For ilauf As Integer = LBound(Paths) To UBound(Paths)
       'Trim whitespace at the end and start
       Paths(ilauf) = Trim(Paths(ilauf))
@@ -388,8 +388,8 @@ Public Class cCoreInformation
     Me.Runtime.CppV2005SP1 = NotInstalled
     RegSecs = System.Environment.GetFolderPath(Environment.SpecialFolder.System)
     ' Drops the last folder of the system directory to reach its parent, where WinSxS is looked
-    ' for.
-    RegSecs = RegSecs.Substring(0, RegSecs.LastIndexOf("\"))
+    ' for. An empty system folder (Mono/Linux) is left as it is.
+    If RegSecs.LastIndexOf("\") >= 0 Then RegSecs = RegSecs.Substring(0, RegSecs.LastIndexOf("\"))
     RegSecs &= "\WinSxS\Manifests\"
     ' Only this one exact manifest name counts; any other build leaves NotInstalled.
     If File.Exists(RegSecs & "x86_Microsoft.VC80.CRT_1fc8b3b9a1e18e3b_8.0.50727.762_x-ww_6b128700.manifest") Then

@@ -153,7 +153,7 @@ Public Class ctrlShowActivity
                 If DrawLine Then
                     Graphics.DrawEllipse(DerLinePen, CSng(X - NewRadius), CSng(Y - NewRadius), CSng(2 * NewRadius), CSng(2 * NewRadius))
                 End If
-                Graphics.FillEllipse(ColorPalette(nCtr Mod ColorPalette.GetUpperBound(0)), CSng(X - NewRadius), CSng(Y - NewRadius), CSng(2 * NewRadius), CSng(2 * NewRadius))
+                Graphics.FillEllipse(ColorPalette(nCtr), CSng(X - NewRadius), CSng(Y - NewRadius), CSng(2 * NewRadius), CSng(2 * NewRadius))
             Next
             If Active Then
                 Rotation += 1

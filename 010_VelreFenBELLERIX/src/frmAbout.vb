@@ -11,7 +11,7 @@ Public Class frmAbout
     ''' A temporary filename where the report is hold back and being displayed
     ''' </summary>
     ''' <remarks></remarks>
-    Private TempPath As String = IO.Path.GetTempFileName & ".html"
+    Private TempPath As String = IO.Path.Combine(IO.Path.GetTempPath, IO.Path.GetRandomFileName & ".html")
     ''' <summary>
     ''' This dictionary holds custom properties to be displayed
     ''' It maps a category name (first level) to a collection of items (2nd level).

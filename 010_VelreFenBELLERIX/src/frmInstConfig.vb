@@ -208,11 +208,12 @@ Public Class frmInstConfig
         Dim InterpretationDone As Boolean = True
         Dim StringArr As String()
 
-        ' An empty string leaves all fields as they were.
-        If StringToAnalyze.Length = 0 Then Exit Sub
+        ' An empty string (or an empty grid cell, Nothing) leaves all fields as they were.
+        If String.IsNullOrEmpty(StringToAnalyze) Then Exit Sub
 
         tbSubSystem.Text = String.Empty
         tbRSCParameter.Text = String.Empty
+        cbInterfaceNumber.SelectedIndex = 0
         StringArr = Split(StringToAnalyze, "::")
 
         'Check I/F

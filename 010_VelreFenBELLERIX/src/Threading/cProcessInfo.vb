@@ -31,6 +31,8 @@ Public Class cProcessInfo
         ' Read once here, so later affinity changes do not change the processor count used for
         ' clamping.
         MaxProcessors = GetMaxprocessorCount(ProcessToMonitor.ProcessorAffinity.ToInt64)
+        ' An affinity mask of 0 (as Mono reports) counts all processors of the machine.
+        If MaxProcessors = 0 Then MaxProcessors = Environment.ProcessorCount
     End Sub
 
     ''' <summary>
@@ -66,7 +68,7 @@ Public Class cProcessInfo
             ElseIf UsageSinceCall <= 0 Then
                 Return 0 'Avoid negative usage values which can occur due to inaccuracies
             Else
-                CPUUsages.Enqueue(MaxProcessors * (UsageSinceCall))
+                CPUUsages.Enqueue(100 * (UsageSinceCall))
                 ' After this line the queue holds at most AveragingCount samples. With the default
                 ' of 10, the result is the mean of the last ten queued samples.
                 If CPUUsages.Count > AveragingCount Then CPUUsages.Dequeue()

@@ -177,11 +177,11 @@ Public Class cAutoScaler
     Dim Exponent As Integer, Faktor As Double, Result As Double, CalculatedMin As Double
     Dim log10PW As Double, core As Double, baseinteger As Integer, LogScalingFix As Double
 
-    ' With either bound NaN the previous result is kept unchanged.
+    ' With either bound NaN, or both equal (no range to divide), the previous result is kept unchanged.
     If Double.IsNaN(Min) = True Then
       Exit Sub
     End If
-    If Double.IsNaN(Max) = True Then
+    If Double.IsNaN(Max) = True Or Max = Min Then
       Exit Sub
     End If
 

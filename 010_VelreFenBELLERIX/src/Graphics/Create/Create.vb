@@ -19,11 +19,12 @@ Public Module Create
 		Dim RGBPtr As Integer = 0
 		For Y As Integer = 0 To Image.Height - 1 - 0
 			For X As Integer = 0 To Image.Width - 1
-				' Bytes are written B, G, R per pixel. The fourth byte stays 0 and is ignored by
-				' Format32bppRgb.
+				' Bytes are written B, G, R per pixel. The fourth byte is set to 255 (opaque), as
+				' libgdiplus keeps it as alpha of the Format32bppArgb bitmap.
 				RGBValues(RGBPtr) = NativArray(X, Y).B
 				RGBValues(RGBPtr + 1) = NativArray(X, Y).G
 				RGBValues(RGBPtr + 2) = NativArray(X, Y).R
+				RGBValues(RGBPtr + 3) = 255
 				RGBPtr += 4
 			Next
 		Next
