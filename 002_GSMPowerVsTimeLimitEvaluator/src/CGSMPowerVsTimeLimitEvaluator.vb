@@ -290,6 +290,7 @@ Public Class CGSMPowerVsTimeLimitEvaluator
             'XStart and XStop are time values referring to this trace
             'Each of the limit segments will be filled with the exceeding values of this trace with respect to the current limit line
             LimitSegments(Idx).MinDelta = BELLERIX.Math.LimitChecking.DistanceToLimit(Trace, xStart, xStep, tmpLimitDelta, CheckUpperLimit, DeltaPos)
+            LimitSegments(Idx).MinDeltaPos = DeltaPos
         Next Idx
 
     End Sub

@@ -546,9 +546,11 @@ Partial Public Class CGSMPowerVsTimeLimitGenerator
         End Select
 
         ' Each segment is tagged with its slot before GetAllLimits merges all slots into one
-        ' array.
+        ' array. The local holds the same array as the return value, since GetLimits(iIDX)
+        ' would be read as a call of this function.
+        Dim Tagged() As GSMStructure.SLimitSegment = GetLimits
         For iIDX As Integer = 0 To GetLimits.GetUpperBound(0)
-            GetLimits(iIDX).SlotIndex = SlotIdx
+            Tagged(iIDX).SlotIndex = SlotIdx
         Next
 
         AdjustMaskXDirection(GetLimits)
