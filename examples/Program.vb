@@ -2,5 +2,7 @@
 Module Program
     Sub Main(args As String())
         Example007.Run()
+        Example008.Run()
+        Example002.Run()
     End Sub
 End Module
