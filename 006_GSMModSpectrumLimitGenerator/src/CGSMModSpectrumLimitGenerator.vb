@@ -41,7 +41,7 @@ Public Class CGSMModSpectrumLimitGenerator
 
     ''' <summary>
     ''' The letter is the band group chosen in GetModMeasListRuleType: A for GSM400, GSM700,
-    ''' GSM850 and GSM900, B for DCS_3, C for PCS_4. The digit is 1 for a non-TX direction, and
+    ''' GSM850 and GSM900, B for DCS1800, C for PCS1900. The digit is 1 for a non-TX direction, and
     ''' 2, 3 and 4 for a normal, micro or pico power class in TX.
     ''' </summary>
     Private Enum eModMeasListRuleType
@@ -358,9 +358,9 @@ Public Class CGSMModSpectrumLimitGenerator
                 Call SpecUtil.AddSymLimit(MeasList, F_250kHz, RBW_30kHz, AVG_200, -33)
 
                 If BurstParameters.Modulation = EModulation.M_GMSK Then
-                    Call SpecUtil.AddSymLimit(MeasList, F_400kHz, RBW_30kHz, AVG_200, -56)
-                Else
                     Call SpecUtil.AddSymLimit(MeasList, F_400kHz, RBW_30kHz, AVG_200, -60)
+                Else
+                    Call SpecUtil.AddSymLimit(MeasList, F_400kHz, RBW_30kHz, AVG_200, -56)
                 End If
 
                 Dim ABSLimit600kHzTo1000kHz As Double = -60
@@ -1120,14 +1120,14 @@ Public Class CGSMModSpectrumLimitGenerator
         Is_GSM700 = GSMService.IsGSM700(FrequencyBand)
         Is_GSM900 = GSMService.IsGSM900(FrequencyBand)
         Is_GSM850 = GSMService.IsGSM850(FrequencyBand)
-        ' DCS and PCS are matched only on the exact enum values DCS_3 and PCS_4, not through
+        ' DCS and PCS are matched only on the exact enum values DCS1800 and PCS1900, not through
         ' GSMService helpers as the other bands are.
         Is_DCS = IIf(FrequencyBand = EFrequencyBand.DCS1800, True, False)
         Is_PCS = IIf(FrequencyBand = EFrequencyBand.PCS1900, True, False)
 
         'Rule case...
         If FrequencyBand = EFrequencyBand.GSM710 And IsRxMode Then
-            ' A band equal to GSM700 is settled by these first four checks. The Is_GSM700
+            ' A band equal to GSM710 is settled by these first four checks. The Is_GSM700
             ' checks further down only matter for other bands that GSMService reports as
             ' GSM700.
             Return eModMeasListRuleType.Rule_A1
