@@ -2,5 +2,6 @@
 Module Program
     Sub Main(args As String())
         Example007.Run()
+        Example006.Run()
     End Sub
 End Module
