@@ -1,5 +1,6 @@
 Imports File = System.IO.File
 
+Namespace Utility
 ''' <summary>
 ''' Implements file functions not made available by Microsoft .NET Framework 3.5
 ''' </summary>
@@ -136,3 +137,4 @@ Public Class FileFunctions
     Return FileHash(FileContent).Replace("-", String.Empty).ToLower
   End Function
 End Class
+End Namespace

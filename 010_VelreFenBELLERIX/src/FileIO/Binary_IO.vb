@@ -44,7 +44,7 @@ Public Class Binary_IO
         Dim DoubleValue As Double
 
         Dim BinReader As BinaryReader
-        Dim CF_Converter As New VelreFen.BELLERIX.Converter.ConvertFormat
+        Dim CF_Converter As New ConvertFormat
 
         ' The converter gets the description before the loops, so every ToSingle call below sees
         ' these format settings.
@@ -495,7 +495,7 @@ Public Class Binary_IO
         Dim DoubleValue As Double
 
         Dim BinReader As BinaryReader
-        Dim CF_Converter As New VelreFen.BELLERIX.Converter.ConvertFormat
+        Dim CF_Converter As New ConvertFormat
 
         CF_Converter.FormatDescription = FormatDescription
 
@@ -1090,7 +1090,7 @@ Public Class Binary_IO
     Public Overloads Shared Function SaveBinaryData(ByVal FormatDescription As cFormatDescription, ByRef I() As Double, ByRef Q() As Double) As Boolean
 
         Dim BinWriter As BinaryWriter
-        Dim CF_Converter As New VelreFen.BELLERIX.Converter.ConvertFormat
+        Dim CF_Converter As New ConvertFormat
 
         Dim FStream As FileStream
 
@@ -1722,7 +1722,7 @@ Public Class Binary_IO
         ' completes. An existing file is replaced, and a Values array that is Nothing throws at
         ' GetUpperBound.
         Dim BinWriter As BinaryWriter
-        Dim CF_Converter As New VelreFen.BELLERIX.Converter.ConvertFormat
+        Dim CF_Converter As New ConvertFormat
 
         Dim FStream As FileStream = File.Open(FormatDescription.FileName, FileMode.Create)
         BinWriter = New BinaryWriter(FStream)

@@ -126,7 +126,7 @@ Partial Public Class cIQTAR
     ' Above 256 samples the trace is reduced to buckets of ceil(n/256) samples, each keeping its
     ' min and max power. For n = 1000 the step is 4 and there are 250 buckets.
     If i1 > 256 Then
-      MinMax_timestep = CType(Math.Ceiling(i1 / 256.0), Integer)
+      MinMax_timestep = CType(System.Math.Ceiling(i1 / 256.0), Integer)
       If MinMax_timestep < 1 Then MinMax_timestep = 1
       tempMax = New List(Of Single) : tempMin = New List(Of Single)
 
@@ -313,10 +313,10 @@ Partial Public Class cIQTAR
 
       Max_IQ = 0.0!
       For i1 = 0 To I_size
-        Max_IQ_Temp = Math.Abs(I(i1))
+        Max_IQ_Temp = System.Math.Abs(I(i1))
         If Max_IQ_Temp > Max_IQ Then Max_IQ = Max_IQ_Temp
         If IQDataAvailable Then
-          Max_IQ_Temp = Math.Abs(Q(i1))
+          Max_IQ_Temp = System.Math.Abs(Q(i1))
           If Max_IQ_Temp > Max_IQ Then Max_IQ = Max_IQ_Temp
         End If
       Next
@@ -338,9 +338,9 @@ Partial Public Class cIQTAR
           Histo(histo_index) = 0
         Next
         For i1 = 0 To I.GetUpperBound(0)
-          hx = CType(Math.Round(factor_I_Q * I(i1)), Integer) + (width \ 2)
+          hx = CType(System.Math.Round(factor_I_Q * I(i1)), Integer) + (width \ 2)
           If IQDataAvailable Then
-            hy = CType(Math.Round(factor_I_Q * Q(i1)), Integer) + (height \ 2)
+            hy = CType(System.Math.Round(factor_I_Q * Q(i1)), Integer) + (height \ 2)
           Else 'I-only
             hy = (height \ 2)
           End If
@@ -367,7 +367,7 @@ Partial Public Class cIQTAR
           ' Maps a hit count h to 0..9 as floor(9*(h-1)/max_val + 1). Empty cells give 0, one hit
           ' gives 1 and the fullest cell gives 9. With max_val = 100, h = 50 gives floor(5.41) =
           ' 5.
-          temp = Math.Floor(CType((size_color_scale - 1) * (Histo(histo_index) - 1), Double) / CType(max_val, Double) + 1.0)
+          temp = System.Math.Floor(CType((size_color_scale - 1) * (Histo(histo_index) - 1), Double) / CType(max_val, Double) + 1.0)
           index_color_scale = CType(temp, Integer)
           If index_color_scale >= 0 And index_color_scale <= size_color_scale - 1 Then
             IQ_histo = IQ_histo & CType(index_color_scale, String)
@@ -393,8 +393,8 @@ Partial Public Class cIQTAR
   Private Shared Sub AmpPhase_to_IQ(ByRef Amp As Single, ByRef Phase As Single)
     Dim a1, a2 As Single
     a1 = Amp : a2 = Phase
-    Amp = CType(a1 * Math.Cos(a2), Single)
-    Phase = CType(a1 * Math.Sin(a2), Single)
+    Amp = CType(a1 * System.Math.Cos(a2), Single)
+    Phase = CType(a1 * System.Math.Sin(a2), Single)
   End Sub
 
   ''' <summary>
@@ -441,8 +441,8 @@ Partial Public Class cIQTAR
       Next
 
       For mi = 0 To min_trace.GetUpperBound(0)
-        min_trace(mi) = CType(CType(Math.Round(10.0 * Math.Log10(CType(min_trace(mi), Double))), Single) - 1, Single)
-        max_trace(mi) = CType(Math.Round(10.0 * Math.Log10(CType(max_trace(mi), Double))), Single)
+        min_trace(mi) = CType(CType(System.Math.Round(10.0 * System.Math.Log10(CType(min_trace(mi), Double))), Single) - 1, Single)
+        max_trace(mi) = CType(System.Math.Round(10.0 * System.Math.Log10(CType(max_trace(mi), Double))), Single)
       Next
     Else
       Throw New Exception("CalcPreview_helper_my_traces_to_dB(): min_trace() and min_trace() have different lengths.") 'Prj 20030055

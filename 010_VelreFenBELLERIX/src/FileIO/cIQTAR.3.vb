@@ -99,7 +99,7 @@ Partial Public Class cIQTAR
         Public ReadOnly Property BlocksOf512Byte As Long
             Get
                 ' This rounds up: Size 1000 gives 2 blocks, Size 512 gives 1, Size 0 gives 0.
-                Return Convert.ToInt64(Decimal.Ceiling(CDec(Size / IQTARConstants.BlockSize)))
+                Return System.Convert.ToInt64(Decimal.Ceiling(CDec(Size / IQTARConstants.BlockSize)))
             End Get
         End Property
 
@@ -308,7 +308,7 @@ Partial Public Class cIQTAR
         End Function
 
         Private Function FromOct(ByVal Text As String) As Long
-            Return Convert.ToInt64(Text, 8)
+            Return System.Convert.ToInt64(Text, 8)
         End Function
 
         ''' <summary>

@@ -274,7 +274,7 @@ Namespace FileIO
             Me.MyInputStream.Seek(0, SeekOrigin.Begin)
             Me.MyInputStream.Seek(ElementDescription.DataStartPos, SeekOrigin.Begin)
             ' MyBinaryReader.ReadString does not work here because unicode chars might have NULLs too
-            Dim CharsToRead As Integer = CInt(Math.Min(AvailableElementSize(ElementDescription), CLng(Integer.MaxValue)))
+            Dim CharsToRead As Integer = CInt(System.Math.Min(AvailableElementSize(ElementDescription), CLng(Integer.MaxValue)))
             Dim strResult As String = New String(MyBinaryReader.ReadChars(CharsToRead))
             Return strResult
         End Function
@@ -293,7 +293,7 @@ Namespace FileIO
             If DeclaredSize < 0 Then
                 DeclaredSize = 0
             End If
-            Return Math.Min(DeclaredSize, Remaining)
+            Return System.Math.Min(DeclaredSize, Remaining)
         End Function
 
 

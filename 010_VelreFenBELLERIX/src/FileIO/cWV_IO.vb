@@ -404,7 +404,7 @@ Namespace FileIO
         Private Sub WriteValue_SMIQFormat(ByRef WVStream As IO.BinaryWriter, Value As Double)
             'we have a double value with a dyn range of +/- 1
             'first we change the number to +/- 32000 around 32768, round it up and calc the normalization
-            Dim ByteDat() As Byte = BitConverter.GetBytes(CType(Math.Floor(32768 + (Value * 32000) + 0.5), UInt16))
+            Dim ByteDat() As Byte = BitConverter.GetBytes(CType(System.Math.Floor(32768 + (Value * 32000) + 0.5), UInt16))
             ' Byte 0 is the low byte on little-endian Windows; 207 clears its bits 4 and 5.
             ByteDat(0) = ByteDat(0) And 207
             WVStream.Write(ByteDat)
@@ -415,7 +415,7 @@ Namespace FileIO
         ''' 1.00002 or below about -1.00002 overflow Int16.
         ''' </summary>
         Private Sub WriteValue_SMUFormat(ByRef WVStream As IO.BinaryWriter, Value As Double)
-            Value = Math.Floor((Value * 32767) + 0.5)        'Math.Floor adjusts the value to away from zero for negativ numbers !
+            Value = System.Math.Floor((Value * 32767) + 0.5)        'Math.Floor adjusts the value to away from zero for negativ numbers !
             WVStream.Write(CType(Value, Int16))
         End Sub
 
@@ -591,8 +591,8 @@ Namespace FileIO
                 RMS += TempVal
                 If TempVal > Peak Then Peak = TempVal
             Next
-            RMS = (-20) * Math.Log(Math.Sqrt(RMS / I.Length), 10)
-            Peak = (-20) * Math.Log(Math.Sqrt(Peak), 10)
+            RMS = (-20) * System.Math.Log(Math.Sqrt(RMS / I.Length), 10)
+            Peak = (-20) * System.Math.Log(Math.Sqrt(Peak), 10)
         End Sub
 
         ''' <summary>
@@ -607,8 +607,8 @@ Namespace FileIO
                 RMS += TempVal
                 If TempVal > Peak Then Peak = TempVal
             Next
-            RMS = (-20) * Math.Log(Math.Sqrt(RMS / I.Length), 10)
-            Peak = (-20) * Math.Log(Math.Sqrt(Peak), 10)
+            RMS = (-20) * System.Math.Log(Math.Sqrt(RMS / I.Length), 10)
+            Peak = (-20) * System.Math.Log(Math.Sqrt(Peak), 10)
         End Sub
 
 
