@@ -42,7 +42,7 @@ Namespace FileIO
 				FD_Q = FormatDescription.CreateCopy() 'no encapsulated 2 file magic
 				FD_I.IQFileType = eIQFileTypes.ASCII_1File
 				FD_Q.IQFileType = eIQFileTypes.ASCII_1File
-				FD_Q.FileName = FD_I.FileNameSecondary
+				FD_Q.FileName = FormatDescription.FileNameSecondary
 				If SaveASCII(FD_I, I) = True AndAlso SaveASCII(FD_Q, Q) = True Then
 					Return True
 				Else
@@ -397,7 +397,7 @@ Namespace FileIO
 		''' 26.01.2008
 		''' </history>
 		Public Overloads Shared Function LoadASCII(ByVal FileName As String, ByRef Vector() As Double, ByVal ValueSeparator As eASCIISeparator) As Boolean
-			LoadASCII(FileName, Vector, 0, -1, GetASCIISeparator(ValueSeparator))
+			Return LoadASCII(FileName, Vector, 0, -1, GetASCIISeparator(ValueSeparator))
 		End Function 'LoadASCII
 
 		''' <summary>
@@ -411,7 +411,7 @@ Namespace FileIO
 		''' 26.01.2008
 		''' </history>
 		Public Overloads Shared Function LoadASCII(ByVal FileName As String, ByRef Vector() As Double, ByVal ValueSeparator As String) As Boolean
-			LoadASCII(FileName, Vector, 0, -1, ValueSeparator)
+			Return LoadASCII(FileName, Vector, 0, -1, ValueSeparator)
 		End Function 'LoadASCII
 
 		''' <summary>
@@ -499,18 +499,23 @@ Namespace FileIO
 						Case eASCIIIQDataOrder.Interleaved
 							Select Case FormatDescription.ASCIIIQ1stValue
 								Case eASCIIIQ1stValue.I
+									iRecordLen = LoadASCII_L2R(FormatDescription.FileName, ColumnSepT2D, LineEnd, True, False, I, Q)
 								Case eASCIIIQ1stValue.Q
+									iRecordLen = LoadASCII_L2R(FormatDescription.FileName, ColumnSepT2D, LineEnd, True, True, I, Q)
 							End Select
 						Case eASCIIIQDataOrder.Block_Q_after_I
 							Select Case FormatDescription.ASCIIIQ1stValue
 								Case eASCIIIQ1stValue.I
+									iRecordLen = LoadASCII_L2R(FormatDescription.FileName, ColumnSepT2D, LineEnd, False, False, I, Q)
 								Case eASCIIIQ1stValue.Q
+									iRecordLen = LoadASCII_L2R(FormatDescription.FileName, ColumnSepT2D, LineEnd, False, True, I, Q)
 							End Select
 						Case eASCIIIQDataOrder.Block_Q_beside_I
 							Select Case FormatDescription.ASCIIIQ1stValue
 								Case eASCIIIQ1stValue.I
+									iRecordLen = LoadASCII_L2R(FormatDescription.FileName, ColumnSepT2D, LineEnd, False, False, I, Q)
 								Case eASCIIIQ1stValue.Q
-
+									iRecordLen = LoadASCII_L2R(FormatDescription.FileName, ColumnSepT2D, LineEnd, False, True, I, Q)
 							End Select
 					End Select
 				Case eASCIIDataDirection.SampleIndexInTopToDown
@@ -780,6 +785,27 @@ Namespace FileIO
 			' non-negative numbers, which Trim removes. Example: 3.25 with "," gives "3,25". An
 			' empty separator removes the dot, so 3.25 is written as "325".
 			Return Str(Value).Trim.Replace(".", DecimalSeparator)
+		End Function
+
+		''' <summary>
+		''' Reads the left-to-right layouts SaveASCII writes: the rows (split by LineEnd) are joined
+		''' and split by the sample separator. Interleaved gives 1st,2nd,1st,2nd...; the block layouts
+		''' (Q after I, Q beside I) give all 1st values, then all 2nd values. Returns the sample count.
+		''' </summary>
+		Private Shared Function LoadASCII_L2R(ByVal FileName As String, ByVal SampleSep As String, ByVal LineEnd As String, ByVal Interleaved As Boolean, ByVal QFirst As Boolean, ByRef I() As Double, ByRef Q() As Double) As Integer
+			Dim asL2R() As String = Manipulation.SplitFast(File.ReadAllText(FileName).Replace(LineEnd, SampleSep), SampleSep)
+			Dim First(0 To asL2R.Length \ 2 - 1) As Double
+			Dim Second(0 To asL2R.Length \ 2 - 1) As Double
+			For idx As Integer = 0 To First.GetUpperBound(0) Step 1
+				First(idx) = Val(StringToVal.FormatRegIndep(asL2R(If(Interleaved, 2 * idx, idx)).Trim))
+				Second(idx) = Val(StringToVal.FormatRegIndep(asL2R(If(Interleaved, 2 * idx + 1, idx + First.Length)).Trim))
+			Next idx
+			If QFirst Then
+				Q = First : I = Second
+			Else
+				I = First : Q = Second
+			End If
+			Return I.Length
 		End Function
 
 #Region "Get separator"

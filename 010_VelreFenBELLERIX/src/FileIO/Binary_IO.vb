@@ -68,6 +68,8 @@ Public Class Binary_IO
         ' This IQ loader passes True where the single-vector loaders pass False. StartPos, StopPos
         ' and ElementCount come back from this call and drive everything below.
         ReadParameter.GetReadParam_Binary(FStream.Length, WordWidth, True, FormatDescription.IgnoreStart, FormatDescription.ValuesToRead, StartPos, StopPos, ElementCount)
+        ' Block orders skip IgnoreStart words in each block: I at IgnoreStart*W, Q at FileSize\2 + IgnoreStart*W.
+        If FormatDescription.IQDataOrder = eIQDataOrder.DataOrderIIIQQQ OrElse FormatDescription.IQDataOrder = eIQDataOrder.DataOrderQQQIII Then StartPos \= 2 : ElementCount -= StartPos
 
         LoadBinaryData = StopPos
         If StopPos > 0 Then
@@ -90,9 +92,9 @@ Public Class Binary_IO
                         Case eBinaryDataType.Fixed_8Bit_UnSigned
                             For Cnt = 0 To I.GetUpperBound(0)
                                 ReadValueFromStream(BinReader, FormatDescription.ByteOrder, ByteValue)
-                                I(Cnt) = ByteValue
+                                I(Cnt) = CF_Converter.ToSingle(ByteValue)
                                 ReadValueFromStream(BinReader, FormatDescription.ByteOrder, ByteValue)
-                                Q(Cnt) = ByteValue
+                                Q(Cnt) = CF_Converter.ToSingle(ByteValue)
                             Next
 
                         Case eBinaryDataType.Fixed_16Bit_Signed
@@ -515,6 +517,8 @@ Public Class Binary_IO
         ' The True argument and the returned StartPos, StopPos and ElementCount play the same role
         ' as in the Single overload.
         ReadParameter.GetReadParam_Binary(FStream.Length, WordWidth, True, FormatDescription.IgnoreStart, FormatDescription.ValuesToRead, StartPos, StopPos, ElementCount)
+        ' Block orders skip IgnoreStart words in each block: I at IgnoreStart*W, Q at FileSize\2 + IgnoreStart*W.
+        If FormatDescription.IQDataOrder = eIQDataOrder.DataOrderIIIQQQ OrElse FormatDescription.IQDataOrder = eIQDataOrder.DataOrderQQQIII Then StartPos \= 2 : ElementCount -= StartPos
 
         ' The returned value is StopPos, which can be zero or negative when nothing can be read.
         LoadBinaryData = StopPos
@@ -1377,10 +1381,10 @@ Public Class Binary_IO
                                 Next
                             Else
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToByte(ReverseByteOrder(I(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToByte(I(Cnt))))
                                 Next
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToByte(ReverseByteOrder(Q(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToByte(Q(Cnt))))
                                 Next
                             End If
 
@@ -1394,10 +1398,10 @@ Public Class Binary_IO
                                 Next
                             Else
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToInt16(ReverseByteOrder(I(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToInt16(I(Cnt))))
                                 Next
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToInt16(ReverseByteOrder(Q(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToInt16(Q(Cnt))))
                                 Next
                             End If
 
@@ -1411,10 +1415,10 @@ Public Class Binary_IO
                                 Next
                             Else
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToUInt16(ReverseByteOrder(I(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToUInt16(I(Cnt))))
                                 Next
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToUInt16(ReverseByteOrder(Q(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToUInt16(Q(Cnt))))
                                 Next
                             End If
 
@@ -1428,10 +1432,10 @@ Public Class Binary_IO
                                 Next
                             Else
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToInt32(ReverseByteOrder(I(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToInt32(I(Cnt))))
                                 Next
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToInt32(ReverseByteOrder(Q(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToInt32(Q(Cnt))))
                                 Next
                             End If
 
@@ -1445,10 +1449,10 @@ Public Class Binary_IO
                                 Next
                             Else
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToUInt32(ReverseByteOrder(I(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToUInt32(I(Cnt))))
                                 Next
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToUInt32(ReverseByteOrder(Q(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToUInt32(Q(Cnt))))
                                 Next
                             End If
 
@@ -1462,10 +1466,10 @@ Public Class Binary_IO
                                 Next
                             Else
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToInt64(ReverseByteOrder(I(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToInt64(I(Cnt))))
                                 Next
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToInt64(ReverseByteOrder(Q(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToInt64(Q(Cnt))))
                                 Next
                             End If
 
@@ -1479,10 +1483,10 @@ Public Class Binary_IO
                                 Next
                             Else
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToUInt64(ReverseByteOrder(I(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToUInt64(I(Cnt))))
                                 Next
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToUInt64(ReverseByteOrder(Q(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToUInt64(Q(Cnt))))
                                 Next
                             End If
 
@@ -1496,10 +1500,10 @@ Public Class Binary_IO
                                 Next
                             Else
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToSingle(ReverseByteOrder(I(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToSingle(I(Cnt))))
                                 Next
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToSingle(ReverseByteOrder(Q(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToSingle(Q(Cnt))))
                                 Next
                             End If
 
@@ -1535,10 +1539,10 @@ Public Class Binary_IO
                                 Next
                             Else
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToByte(ReverseByteOrder(Q(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToByte(Q(Cnt))))
                                 Next
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToByte(ReverseByteOrder(I(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToByte(I(Cnt))))
                                 Next
                             End If
 
@@ -1552,10 +1556,10 @@ Public Class Binary_IO
                                 Next
                             Else
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToInt16(ReverseByteOrder(Q(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToInt16(Q(Cnt))))
                                 Next
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToInt16(ReverseByteOrder(I(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToInt16(I(Cnt))))
                                 Next
                             End If
 
@@ -1569,10 +1573,10 @@ Public Class Binary_IO
                                 Next
                             Else
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToUInt16(ReverseByteOrder(Q(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToUInt16(Q(Cnt))))
                                 Next
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToUInt16(ReverseByteOrder(I(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToUInt16(I(Cnt))))
                                 Next
                             End If
 
@@ -1586,10 +1590,10 @@ Public Class Binary_IO
                                 Next
                             Else
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToInt32(ReverseByteOrder(Q(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToInt32(Q(Cnt))))
                                 Next
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToInt32(ReverseByteOrder(I(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToInt32(I(Cnt))))
                                 Next
                             End If
 
@@ -1603,10 +1607,10 @@ Public Class Binary_IO
                                 Next
                             Else
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToUInt32(ReverseByteOrder(Q(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToUInt32(Q(Cnt))))
                                 Next
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToUInt32(ReverseByteOrder(I(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToUInt32(I(Cnt))))
                                 Next
                             End If
 
@@ -1620,10 +1624,10 @@ Public Class Binary_IO
                                 Next
                             Else
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToInt64(ReverseByteOrder(Q(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToInt64(Q(Cnt))))
                                 Next
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToInt64(ReverseByteOrder(I(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToInt64(I(Cnt))))
                                 Next
                             End If
 
@@ -1637,10 +1641,10 @@ Public Class Binary_IO
                                 Next
                             Else
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToUInt64(ReverseByteOrder(Q(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToUInt64(Q(Cnt))))
                                 Next
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToUInt64(ReverseByteOrder(I(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToUInt64(I(Cnt))))
                                 Next
                             End If
 
@@ -1654,10 +1658,10 @@ Public Class Binary_IO
                                 Next
                             Else
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToSingle(ReverseByteOrder(Q(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToSingle(Q(Cnt))))
                                 Next
                                 For Cnt As Integer = 0 To I.GetUpperBound(0)
-                                    BinWriter.Write(CF_Converter.ToSingle(ReverseByteOrder(I(Cnt))))
+                                    BinWriter.Write(ReverseByteOrder(CF_Converter.ToSingle(I(Cnt))))
                                 Next
                             End If
 
@@ -1702,7 +1706,7 @@ Public Class Binary_IO
             ' to reads neither IQFileType nor IQDataOrder.
             IQFile1.IQFileType = eIQFileTypes.Binary_1File
             IQFile2.IQFileType = eIQFileTypes.Binary_1File
-            IQFile2.FileName = IQFile1.FileNameSecondary
+            IQFile2.FileName = FormatDescription.FileNameSecondary
 
             If SaveBinaryData(IQFile1, I) AndAlso SaveBinaryData(IQFile2, Q) Then
                 SaveBinaryData = True
@@ -2189,7 +2193,7 @@ Public Class Binary_IO
             ' calls at i = 0, 1000 and 2000. BlockSize must be positive: with Step 0 the loop
             ' never ends, and with a negative step it stops after at most one block.
             For i As Integer = 0 To Vector.GetUpperBound(0) Step BlockSize
-                ReadVectorFromStream(BinReader, Vector, i, BlockSize, ByteOrder)
+                ReadVectorFromStream(BinReader, Vector, i, System.Math.Min(BlockSize, Vector.Length - i), ByteOrder)
             Next
         Else
             ' Vector is ByRef, so the caller's array becomes Nothing. Callers must check the
@@ -2247,7 +2251,7 @@ Public Class Binary_IO
             ' Blocks are read sequentially from the current position, so BlockSize must be
             ' positive here as well.
             For i As Integer = 0 To Vector.GetUpperBound(0) Step BlockSize
-                ReadVectorFromStream(BinReader, Vector, i, BlockSize, ByteOrder)
+                ReadVectorFromStream(BinReader, Vector, i, System.Math.Min(BlockSize, Vector.Length - i), ByteOrder)
             Next
         Else
             Vector = Nothing
@@ -2299,7 +2303,7 @@ Public Class Binary_IO
 
             BinReader.BaseStream.Seek(StartPos, SeekOrigin.Begin)
             For i As Integer = 0 To Vector.GetUpperBound(0) Step BlockSize
-                ReadVectorFromStream(BinReader, Vector, i, BlockSize, ByteOrder)
+                ReadVectorFromStream(BinReader, Vector, i, System.Math.Min(BlockSize, Vector.Length - i), ByteOrder)
             Next
         Else
             Vector = Nothing
@@ -2351,7 +2355,7 @@ Public Class Binary_IO
 
             BinReader.BaseStream.Seek(StartPos, SeekOrigin.Begin)
             For i As Integer = 0 To Vector.GetUpperBound(0) Step BlockSize
-                ReadVectorFromStream(BinReader, Vector, i, BlockSize, ByteOrder)
+                ReadVectorFromStream(BinReader, Vector, i, System.Math.Min(BlockSize, Vector.Length - i), ByteOrder)
             Next
         Else
             Vector = Nothing
@@ -2403,7 +2407,7 @@ Public Class Binary_IO
 
             BinReader.BaseStream.Seek(StartPos, SeekOrigin.Begin)
             For i As Integer = 0 To Vector.GetUpperBound(0) Step BlockSize
-                ReadVectorFromStream(BinReader, Vector, i, BlockSize, ByteOrder)
+                ReadVectorFromStream(BinReader, Vector, i, System.Math.Min(BlockSize, Vector.Length - i), ByteOrder)
             Next
         Else
             Vector = Nothing
@@ -2455,7 +2459,7 @@ Public Class Binary_IO
 
             BinReader.BaseStream.Seek(StartPos, SeekOrigin.Begin)
             For i As Integer = 0 To Vector.GetUpperBound(0) Step BlockSize
-                ReadVectorFromStream(BinReader, Vector, i, BlockSize, ByteOrder)
+                ReadVectorFromStream(BinReader, Vector, i, System.Math.Min(BlockSize, Vector.Length - i), ByteOrder)
             Next
         Else
             Vector = Nothing
@@ -2507,7 +2511,7 @@ Public Class Binary_IO
 
             BinReader.BaseStream.Seek(StartPos, SeekOrigin.Begin)
             For i As Integer = 0 To Vector.GetUpperBound(0) Step BlockSize
-                ReadVectorFromStream(BinReader, Vector, i, BlockSize, ByteOrder)
+                ReadVectorFromStream(BinReader, Vector, i, System.Math.Min(BlockSize, Vector.Length - i), ByteOrder)
             Next
         Else
             Vector = Nothing
@@ -2560,7 +2564,7 @@ Public Class Binary_IO
 
             BinReader.BaseStream.Seek(StartPos, SeekOrigin.Begin)
             For i As Integer = 0 To Vector.GetUpperBound(0) Step BlockSize
-                ReadVectorFromStream(BinReader, Vector, i, BlockSize, ByteOrder)
+                ReadVectorFromStream(BinReader, Vector, i, System.Math.Min(BlockSize, Vector.Length - i), ByteOrder)
             Next
         Else
             Vector = Nothing
@@ -2613,7 +2617,7 @@ Public Class Binary_IO
             BinReader.BaseStream.Seek(StartPos, SeekOrigin.Begin)
 
             For i As Integer = 0 To Vector.GetUpperBound(0) Step BlockSize
-                ReadVectorFromStream(BinReader, Vector, i, BlockSize, ByteOrder)
+                ReadVectorFromStream(BinReader, Vector, i, System.Math.Min(BlockSize, Vector.Length - i), ByteOrder)
             Next
         Else
             Vector = Nothing

@@ -591,8 +591,8 @@ Namespace FileIO
                 RMS += TempVal
                 If TempVal > Peak Then Peak = TempVal
             Next
-            RMS = (-20) * System.Math.Log(Math.Sqrt(RMS / I.Length), 10)
-            Peak = (-20) * System.Math.Log(Math.Sqrt(Peak), 10)
+            RMS = (-20) * System.Math.Log(System.Math.Sqrt(RMS / I.Length), 10)
+            Peak = (-20) * System.Math.Log(System.Math.Sqrt(Peak), 10)
         End Sub
 
         ''' <summary>
@@ -607,8 +607,8 @@ Namespace FileIO
                 RMS += TempVal
                 If TempVal > Peak Then Peak = TempVal
             Next
-            RMS = (-20) * System.Math.Log(Math.Sqrt(RMS / I.Length), 10)
-            Peak = (-20) * System.Math.Log(Math.Sqrt(Peak), 10)
+            RMS = (-20) * System.Math.Log(System.Math.Sqrt(RMS / I.Length), 10)
+            Peak = (-20) * System.Math.Log(System.Math.Sqrt(Peak), 10)
         End Sub
 
 
