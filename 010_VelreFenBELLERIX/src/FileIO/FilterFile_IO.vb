@@ -33,8 +33,8 @@ Namespace FileIO
 						s = s.Replace(" ", String.Empty)
 
 						' A complex term such as "-0.25-0.5i" loses its trailing "i", then is
-						' split on its inner sign. That example gives real -0.25 and imaginary
-						' -0.5.
+						' split on its inner sign (not an exponent's sign). That example gives
+						' real -0.25 and imaginary -0.5.
 						If s.EndsWith("i") Then
 							s = s.Substring(0, s.Length - 1)
 							RecSplit = {}
@@ -45,18 +45,12 @@ Namespace FileIO
 								s = s.Substring(1)
 								RecMulti = -1
 							End If
-							If s.Contains("-") Then
-								RecSplit = Split(s, "-")
-
-								TmpList.Add(RecMulti * Val(RecSplit(0)))
-								TmpList_imag.Add(-Val(RecSplit(1)))
-							Else
-								RecSplit = Split(s, "+")
-								TmpList.Add(RecMulti * Val(RecSplit(0)))
-								TmpList_imag.Add(Val(RecSplit(1)))
-							End If
+							RecSplit = System.Text.RegularExpressions.Regex.Split(s, "(?<=[^eE])(?=[+-])")
+							TmpList.Add(RecMulti * Val(RecSplit(0)))
+							TmpList_imag.Add(Val(RecSplit(1)))
 						Else
 							TmpList.Add(Val(s))
+							TmpList_imag.Add(0)
 						End If
 					End If
 

@@ -237,7 +237,7 @@ Namespace FileIO
         ''' <returns>list of elements found in the tar</returns>
         Public Function LoadTarElementList() As List(Of sTARElement)
             If Not Me.StreamMode AndAlso IsNothing(MyInputStream) Then
-                MyInputStream = File.Open(Me.MyFileName, FileMode.Open, FileAccess.Read)
+                MyInputStream = File.Open(Me.MyFileName, FileMode.Open, FileAccess.Read, FileShare.Read)
             End If
             Dim MyBinaryReader As New BinaryReader(MyInputStream)
             Me.MyInputStream.Seek(0, SeekOrigin.Begin)
@@ -268,7 +268,7 @@ Namespace FileIO
         ''' <returns>The element</returns>
         Public Function ExtractTarContent(ByVal ElementDescription As sTARElement) As String
             If Not Me.StreamMode AndAlso IsNothing(MyInputStream) Then
-                MyInputStream = File.Open(Me.MyFileName, FileMode.Open, FileAccess.Read)
+                MyInputStream = File.Open(Me.MyFileName, FileMode.Open, FileAccess.Read, FileShare.Read)
             End If
             Dim MyBinaryReader As New BinaryReader(MyInputStream)
             Me.MyInputStream.Seek(0, SeekOrigin.Begin)
@@ -386,7 +386,7 @@ Namespace FileIO
         Public Function ExtractIQData(ByVal Channel As Integer, ByRef I() As Single, ByRef Q() As Single, ByVal InitialSample As Integer, ByVal SamplesToRead As Integer) As Boolean
             ' Requirement Message Eclipse 284347
             If Not Me.StreamMode AndAlso IsNothing(MyInputStream) Then
-                MyInputStream = File.Open(Me.MyFileName, FileMode.Open, FileAccess.Read)
+                MyInputStream = File.Open(Me.MyFileName, FileMode.Open, FileAccess.Read, FileShare.Read)
             End If
             Dim MyBinaryReader As New BinaryReader(MyInputStream)
             Me.MyInputStream.Seek(0, SeekOrigin.Begin)
@@ -457,6 +457,21 @@ Namespace FileIO
                             MyBinaryReader.ReadBytes(SeekForward)
                         Next
                     End If
+
+                Case eDataType.Int8, eDataType.Int16, eDataType.Int32
+                    ' Integer words, I then Q for complex/polar data (I only for real data).
+                    For count As Integer = 0 To I.GetUpperBound(0)
+                        For v As Integer = 1 To ValuesPerSample
+                            Dim Raw As Single
+                            Select Case Me.DataType
+                                Case eDataType.Int8 : Raw = MyBinaryReader.ReadSByte
+                                Case eDataType.Int16 : Raw = MyBinaryReader.ReadInt16
+                                Case Else : Raw = MyBinaryReader.ReadInt32
+                            End Select
+                            If v = 1 Then I(count) = Raw Else Q(count) = Raw
+                        Next
+                        MyBinaryReader.ReadBytes(SeekForward)
+                    Next
             End Select
 
             ' Lets Scale the data if necessary

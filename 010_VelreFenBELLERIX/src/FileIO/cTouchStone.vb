@@ -160,8 +160,8 @@ Public Class cTouchStone
         Dim TempLoadError As Boolean
         TempLoadError = False
 
-        Dim Format1 As eFormatAspect
-        Dim Format2 As eFormatAspect
+        Dim Format1 As eFormatAspect = eFormatAspect.Magnitude   ' Touchstone default MA
+        Dim Format2 As eFormatAspect = eFormatAspect.Angle
 
         Dim NumSame As Integer
         Dim NumCurrent As Integer
@@ -257,9 +257,8 @@ Public Class cTouchStone
                                 MyParameterType = CommaSplit(I)
                             Case 2
                                 MyFormat = CommaSplit(I)
-                                ' The match is case-sensitive, so only upper-case DB, MA and RI
-                                ' choose the aspect pair.
-                                Select Case Me.Format
+                                ' The match ignores case, so db/ma/ri choose the aspect pair too.
+                                Select Case Me.Format.ToUpper
                                     Case "DB"
                                         Format1 = eFormatAspect.Decibel
                                         Format2 = eFormatAspect.Angle
@@ -305,7 +304,7 @@ Public Class cTouchStone
         Dim NumSecondLine As Integer
 
         NumFirstLine = Me.GetSplitted(RawFile(Position)).Length
-        NumSecondLine = CInt(IIf(Position + 1 <= RawFile.GetUpperBound(0), Me.GetSplitted(RawFile(Position + 1)).Length, 0))
+        NumSecondLine = CInt(If(Position + 1 <= RawFile.GetUpperBound(0), Me.GetSplitted(RawFile(Position + 1)).Length, 0))
         If NumFirstLine = 3 And NumSecondLine = 3 Then Me.MyParameterMatrixOrder = 1
         If NumFirstLine = 9 And NumSecondLine = 9 Then Me.MyParameterMatrixOrder = 2
         If NumFirstLine = 7 And NumSecondLine = 6 Then Me.MyParameterMatrixOrder = 3
@@ -412,7 +411,7 @@ Public Class cTouchStone
             End Select
         Loop While Not Position > RawFile.GetUpperBound(0)
 
-        Return TempLoadError
+        Return Not TempLoadError
     End Function
 
     ''' <summary>

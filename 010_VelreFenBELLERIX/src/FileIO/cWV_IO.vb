@@ -234,9 +234,9 @@ Namespace FileIO
             If HeaderLines.Length = 1 Then
                 HeaderLines = sHeader.ToString.Substring(0, WaveformStartPos).Split(New Char() {"}"c})
             End If
-            ' Skips the three characters ": #" that WriteWVHeader writes before the samples for
-            ' the SMU target.
-            IntProps.WaveformStartPos += 3
+            ' The samples start after the "#" that follows the colon (": #" for SMU, ": 0,#" for
+            ' the other targets).
+            IntProps.WaveformStartPos = sHeader.ToString.IndexOf("#", WaveformStartPos) + 1
 
             For q As Integer = 0 To HeaderLines.GetUpperBound(0)
                 If HeaderLines(q).StartsWith("{") Then
@@ -249,14 +249,15 @@ Namespace FileIO
             Next
 
             For Each Line As String In HeaderLines
-                ' Each Substring offset is the tag length plus one, for the colon.
-                If Line.StartsWith("COMMENT") Then MyComment = Line.Substring(8)
-                If Line.StartsWith("COPYRIGHT") Then MyCopyright = Line.Substring(10)
+                ' Each Substring offset is the tag length plus one, for the colon; the texts also
+                ' skip the one space written after it.
+                If Line.StartsWith("COMMENT") Then MyComment = Line.Substring(9)
+                If Line.StartsWith("COPYRIGHT") Then MyCopyright = Line.Substring(11)
                 If Line.StartsWith("DATE") Then
                     Try
-                        ' DATE is written as "yyyy-MM-dd;HH-mm-ss", so ";" becomes a space before
-                        ' parsing. If parsing fails, the current time is used.
-                        If Not DateTime.TryParse(Line.Substring(5).Replace(";", " "), IntProps.DateTime) Then IntProps.DateTime = Now
+                        ' DATE is written as "yyyy-MM-dd;HH-mm-ss" and parsed with that pattern. If
+                        ' parsing fails, the current time is used.
+                        If Not DateTime.TryParseExact(Line.Substring(5).Trim, "yyyy-MM-dd;HH-mm-ss", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, IntProps.DateTime) Then IntProps.DateTime = Now
                     Catch ex As Exception
                         IntProps.DateTime = Now
                     End Try
@@ -290,7 +291,7 @@ Namespace FileIO
 
             Next
             WVStream.Close()
-
+            Return True
         End Function
 
 
@@ -361,6 +362,7 @@ Namespace FileIO
 
             NewWVBW.Flush()
             NewWVBW.Close()
+            Return True
         End Function
 
         ''' <summary>
@@ -391,6 +393,7 @@ Namespace FileIO
 
             NewWVBW.Flush()
             NewWVBW.Close()
+            Return True
         End Function
 
 #End Region
@@ -431,7 +434,7 @@ Namespace FileIO
                 PeakOffset = "0.00"
             Else
                 RMSOffset = VelreFen.BELLERIX.StringOp.StringToVal.FormatRegIndep(RMSValue, "0.00")
-                PeakOffset = VelreFen.BELLERIX.StringOp.StringToVal.FormatRegIndep(0, "0.00")
+                PeakOffset = VelreFen.BELLERIX.StringOp.StringToVal.FormatRegIndep(PeakValue, "0.00")
             End If
 
             Dim WVTarget As String

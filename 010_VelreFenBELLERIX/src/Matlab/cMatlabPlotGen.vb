@@ -109,7 +109,7 @@ Public Class cMatlabPlotGen
     End Sub
 
     Public Function Command() As String
-      Return Plot & ";" & LineStyle.Command & ";"
+      Return Plot
     End Function
 
   End Structure
@@ -153,7 +153,7 @@ Public Class cMatlabPlotGen
         ' Row-major position plus one, because sub-plot positions count from 1. For example, with
         ' Cols=3, cell (1,2) gives 1*3+2=5, which becomes position 6.
         Dim Index As Integer = ((Kvp.Key.Row) * Cols) + Kvp.Key.Col
-        Ret.Append("subplot(" & Me.Cols.ToString.Trim & "," & Me.Rows.ToString.Trim & "," & (Index + 1).ToString.Trim & ");")
+        Ret.Append("subplot(" & Me.Rows.ToString.Trim & "," & Me.Cols.ToString.Trim & "," & (Index + 1).ToString.Trim & ");")
         Ret.Append("hold on;")
         For Each PlotSpec As sPlotSpec In Plots(Kvp.Value).Plots
           Ret.Append(PlotSpec.Command)

@@ -244,8 +244,8 @@ Public Class cResultDB
 
     ''' <summary>
     ''' Walks MatchingResults and adds up value counts (1 for a scalar, the length for an array, 0
-    ''' for Nothing) until the running count reaches Idx. It then returns the result where the walk
-    ''' stopped.
+    ''' for Nothing) until the running count passes the 0-based Idx. It then returns the result
+    ''' holding value Idx.
     ''' </summary>
     Public Function GetMatchingResultDetails(ByVal Idx As Integer) As cSingleResult
         If IsNothing(MatchingResults) = True Then
@@ -267,7 +267,7 @@ Public Class cResultDB
                     End If
                 End If
             End With
-        Loop Until MyIdx >= Idx
+        Loop Until MyIdx > Idx
         Return MatchingResults(ResultIterator)
     End Function
     ''' <summary>
@@ -309,7 +309,7 @@ Public Class cSingleResult
         End Get
     End Property
     ''' <summary>
-    ''' A boxed Short, Integer, Long, Single or Double, a Single() or Double() array, or Nothing
+    ''' A String, a boxed Short, Integer, Long, Single or Double, a Single() or Double() array, or Nothing
     ''' when the type is not supported.
     ''' </summary>
     Public ReadOnly Property Value() As Object
@@ -321,7 +321,7 @@ Public Class cSingleResult
         LoadFromXML(Node, Attributes)
     End Sub
     ''' <summary>
-    ''' "T" selects the type: s Int16, i Int32, l Int64, f Single, d Double. "V" is Base64 of the
+    ''' "T" selects the type: S String (plain text), s Int16, i Int32, l Int64, f Single, d Double. "V" is Base64 of the
     ''' raw bytes in BitConverter's machine byte order. Returns False for an unsupported type or
     ''' dimension count and leaves Value as Nothing. A missing "T" or "V" throws.
     ''' </summary>
@@ -344,6 +344,8 @@ Public Class cSingleResult
             TypeDimensions = StringToVal.SplitToInteger(MyTypeDimsNode.InnerText, ".")
         End If
         Select Case ItemType
+            Case "S"
+                MyValue = Node.Attributes("V").InnerText
             Case "s"
                 Select Case TypeDimensions.Length
                     Case 0
@@ -478,7 +480,7 @@ Public Module XMLParameterIO
         For Each Str As String In Value
             AppendNode(MyNode, Name, Str)
         Next
-        Return MyNode
+        Return Node.AppendChild(MyNode)
     End Function
     Public Function AppendNode(ByRef Node As XmlNode, ByVal Name As String, ByVal Value As String) As XmlNode
         Return AppendNode(Node, Name, Value, Nothing)
@@ -666,7 +668,7 @@ Public Module XMLParameterIO
     Public Function InsertBefore(ByRef Node As XmlNode, ByVal Name As String) As XmlNode
         Dim MyNewNode As XmlNode
         MyNewNode = Node.OwnerDocument.CreateNode(Xml.XmlNodeType.Element, Name, String.Empty)
-        Return Node.InsertBefore(MyNewNode, Node)
+        Return Node.ParentNode.InsertBefore(MyNewNode, Node)
     End Function
     Public Function GetNodeString(ByRef Node As XmlNode, ByVal Name As String) As String
         Return GetNodeString(Node, Name, String.Empty)

@@ -115,7 +115,7 @@ Namespace XML_IO
         ' supported types ( complex* removed for .net)
         '  *Bool, *Str, *Double, *Long, *Real, *DArr, *RArr, *RArrArr, *CounterList, *Statistics, *CArr, *CArrArr
         ''' <summary>
-        ''' Add a new result with type code s to the current result atom
+        ''' Add a new result with type code S (text) to the current result atom
         ''' </summary>
         ''' <param name="ID">ID to refer the new result</param>
         ''' <param name="Value">Result value</param>
@@ -125,7 +125,7 @@ Namespace XML_IO
             Try
                 ResultNode = AtomNode.AppendChild(XMLDoc.CreateNode(XmlNodeType.Element, "R", String.Empty))
                 NewAttrib(ResultNode, ItemNameID, ID)
-                NewAttrib(ResultNode, "T", "s")
+                NewAttrib(ResultNode, "T", "S")
                 ' Text values are stored as plain text, not base64.
                 NewAttrib(ResultNode, "V", Value)
                 Return True
