@@ -69,12 +69,12 @@ Public Class FSx
     End Enum
 
     Public Enum eTraceMode
-        <ComponentModel.Description("Average")> AVERage
-        <ComponentModel.Description("Blank")> BLANk
-        <ComponentModel.Description("MAX hold")> MAXHold
-        <ComponentModel.Description("MIN hold")> MINHold
-        <ComponentModel.Description("View")> VIEW
-        <ComponentModel.Description("Write")> WRITe
+        <System.ComponentModel.Description("Average")> AVERage
+        <System.ComponentModel.Description("Blank")> BLANk
+        <System.ComponentModel.Description("MAX hold")> MAXHold
+        <System.ComponentModel.Description("MIN hold")> MINHold
+        <System.ComponentModel.Description("View")> VIEW
+        <System.ComponentModel.Description("Write")> WRITe
     End Enum
 
     Public Enum eFilterType
@@ -98,14 +98,14 @@ Public Class FSx
     End Enum
 
     Public Enum eTriggerSource
-        <ComponentModel.Description("Immediate")> Immediate
-        <ComponentModel.Description("External")> External
-        <ComponentModel.Description("Video")> Video
-        <ComponentModel.Description("IF Power")> IFPower
-        <ComponentModel.Description("AF")> AF
-        <ComponentModel.Description("FM")> FM
-        <ComponentModel.Description("AM")> AM
-        <ComponentModel.Description("PM")> PM
+        <System.ComponentModel.Description("Immediate")> Immediate
+        <System.ComponentModel.Description("External")> External
+        <System.ComponentModel.Description("Video")> Video
+        <System.ComponentModel.Description("IF Power")> IFPower
+        <System.ComponentModel.Description("AF")> AF
+        <System.ComponentModel.Description("FM")> FM
+        <System.ComponentModel.Description("AM")> AM
+        <System.ComponentModel.Description("PM")> PM
     End Enum
 
     Public Enum eTriggerSlope

@@ -716,7 +716,7 @@ Public Class FSx_K10
     ''' </summary>
     Public Shared Function ScpirToAlpha(ByVal SCPIR As Double) As Double
         Dim Erg As Double
-        Erg = Math.Atan(10 ^ (SCPIR / 20))
+        Erg = System.Math.Atan(10 ^ (SCPIR / 20))
         Return Erg
     End Function
 
@@ -727,7 +727,7 @@ Public Class FSx_K10
     ''' </summary>
     Public Shared Function AlphaToScpir(ByVal Alpha As Double) As Double
         Dim Erg As Double
-        Erg = 20 * Math.Log10(Math.Tan(Alpha))
+        Erg = 20 * System.Math.Log10(System.Math.Tan(Alpha))
         Return Erg
     End Function
 

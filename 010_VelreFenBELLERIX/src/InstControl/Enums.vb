@@ -283,4 +283,70 @@ Namespace InstControl
         <Description("Access to the remote machine is denied.")> _
         NPERMISSION = &HBFFF00A8
     End Enum
+
+    ''' <summary>
+    ''' How much of each VISA call cVISACaller reports through its VISACall event. Off is the default.
+    ''' </summary>
+    Public Enum eVI_DebugMode As Byte
+        Off = 0
+        [Short] = 1
+        Full = 2
+    End Enum
+
+    Public Enum eVI_ATTR
+        SEND_END_EN = &H3FFF0016
+        TERMCHAR = &H3FFF0018
+        TMO_VALUE = &H3FFF001A
+        GPIB_READDR_EN = &H3FFF001B
+        SUPPRESS_END_EN = &H3FFF0036
+        TERMCHAR_EN = &H3FFF0038
+    End Enum
+
+    Public Enum eVI_AccessMode
+        NO_LOCK = 0
+    End Enum
+
+    Public Enum eVI_BOOLEAN
+        VI_FALSE = 0
+        VI_TRUE = 1
+    End Enum
+
+    Public Enum eVISAFunction
+        OpenDefaultRM
+        Open
+        Close
+        Clear
+        Write
+        Read
+        ReadToFile
+        ReadSTB
+        GetAttribute
+        SetAttribute
+        StatusDesc
+    End Enum
+
+    Public Enum eVISACallMoment
+        CallEntry = 0
+        CallComplete = 1
+    End Enum
+
+    Public Enum eInstrument
+        Unknown = 0
+        <Attributes.InfoEx("Analyzer")> FSP
+        <Attributes.InfoEx("Analyzer")> FSU
+        <Attributes.InfoEx("Analyzer")> FSUP
+        <Attributes.InfoEx("Analyzer")> FSQ
+        <Attributes.InfoEx("Analyzer")> FSG
+        <Attributes.InfoEx("Analyzer")> FMU
+        <Attributes.InfoEx("Analyzer")> FSL
+        <Attributes.InfoEx("Analyzer")> FSMR
+        <Attributes.InfoEx("Analyzer")> FSV
+        <Attributes.InfoEx("Analyzer")> FSVR
+        <Attributes.InfoEx("Analyzer")> FSW
+        <Attributes.InfoEx("Analyzer")> FSWG
+        <Attributes.InfoEx("Generator")> SMU
+        <Attributes.InfoEx("Generator")> SMATE
+        <Attributes.InfoEx("Generator")> SMJ
+        <Attributes.InfoEx("Generator")> SMBV
+    End Enum
 End Namespace

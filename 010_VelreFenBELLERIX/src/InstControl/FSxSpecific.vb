@@ -460,7 +460,7 @@ Namespace InstControl
                     ' one. For example, FSQ model 3 at 1 GHz with FilterBW = 1000 and RFAtt = 10
                     ' gives -145 + 20 + 10 = -115. FilterBW = 0 makes Math.Log return negative
                     ' infinity, and a negative FilterBW gives NaN.
-                    DANL = DANL - 10 + 10 * Math.Log(FilterBW, 10)
+                    DANL = DANL - 10 + 10 * System.Math.Log(FilterBW, 10)
                     DANL = DANL + RFAtt
 
                 Case eInstrument.FSG
@@ -496,7 +496,7 @@ Namespace InstControl
                             End Select
                     End Select
 
-                    DANL = DANL - 10 + 10 * Math.Log(FilterBW, 10)
+                    DANL = DANL - 10 + 10 * System.Math.Log(FilterBW, 10)
                     DANL = DANL + RFAtt
 
                 Case eInstrument.FSUP
@@ -550,7 +550,7 @@ Namespace InstControl
                             End Select
                     End Select
 
-                    DANL = DANL - 10 + 10 * Math.Log(FilterBW, 10)
+                    DANL = DANL - 10 + 10 * System.Math.Log(FilterBW, 10)
                     DANL = DANL + RFAtt
 
 
@@ -612,7 +612,7 @@ Namespace InstControl
                             End Select
                     End Select
 
-                    DANL = DANL - 10 + 10 * Math.Log(FilterBW, 10)
+                    DANL = DANL - 10 + 10 * System.Math.Log(FilterBW, 10)
                     DANL = DANL + RFAtt
                     ' For FSL the same scaling is used, with a further 20 added on top.
                     DANL = DANL + 20
@@ -676,7 +676,7 @@ Namespace InstControl
                             End Select
                     End Select
 
-                    DANL = DANL - 10 + 10 * Math.Log(FilterBW, 10)
+                    DANL = DANL - 10 + 10 * System.Math.Log(FilterBW, 10)
                     DANL = DANL + RFAtt
 
                 Case eInstrument.FSV, eInstrument.FSVR
@@ -711,7 +711,7 @@ Namespace InstControl
                             End Select
                     End Select
 
-                    DANL = DANL - 10 + 10 * Math.Log(FilterBW, 10)
+                    DANL = DANL - 10 + 10 * System.Math.Log(FilterBW, 10)
                     DANL = DANL + RFAtt
                     ' FSV and FSVR also get the extra 20 added after attenuation, as FSL does.
                     DANL = DANL + 20

@@ -942,7 +942,7 @@ Namespace InstControl
                     ' This wait has no time limit and ends only when STBHandle sets
                     ' ServiceRequestReceived. Sleep(1) yields the thread between checks.
                     Do
-                        Threading.Thread.Sleep(1)
+                        System.Threading.Thread.Sleep(1)
                     Loop Until ServiceRequestReceived = True
                     DisableSTBEvent()
             End Select
@@ -2140,7 +2140,7 @@ Namespace InstControl
                     NoError = True
                     Exit Do
                 End If
-                If STBPollInterval > 0 Then Threading.Thread.Sleep(STBPollInterval)
+                If STBPollInterval > 0 Then System.Threading.Thread.Sleep(STBPollInterval)
                 ' DoEvents keeps a Windows Forms UI responsive and can also run other handlers,
                 ' including ones that use this object. Example: with an interval of 200 it runs
                 ' near 200, 400 and 600 ms. The loop body runs at least once, even with a timeout

@@ -37,18 +37,18 @@ Namespace InstControl
         ''' <remarks></remarks>
         Public Function ShortMessage(ByVal AddTimeAndAdr As Boolean) As String
             Dim ReducedData As Boolean = False
-            If Moment = eVISACallMoment.Start And VISAFunction = eVISAFunction.viWrite Then ReducedData = True
-            If Moment = eVISACallMoment.End And VISAFunction = eVISAFunction.viRead Then ReducedData = True
+            If Moment = eVISACallMoment.CallEntry And VISAFunction = eVISAFunction.Write Then ReducedData = True
+            If Moment = eVISACallMoment.CallComplete And VISAFunction = eVISAFunction.Read Then ReducedData = True
 
             If Not ReducedData Then Return Nothing
             Dim TimeAndAdr As String = String.Empty
             ' "hh" is a 12-hour clock without AM/PM, so 01:05 may be morning or afternoon.
             If AddTimeAndAdr Then TimeAndAdr = Format(TimeStamp, "hh:mm:ss.fff") & ":" & Me.InstrumentID
-            If Moment = eVISACallMoment.Start Then TimeAndAdr &= "-> " Else TimeAndAdr &= "<- "
+            If Moment = eVISACallMoment.CallEntry Then TimeAndAdr &= "-> " Else TimeAndAdr &= "<- "
             ' Arguments must not be Nothing here, unlike in VerboseMessage. A missing "Buffer" key
             ' appends an empty string.
-            If Moment = eVISACallMoment.Start And VISAFunction = eVISAFunction.viWrite Then TimeAndAdr &= Arguments.Item("Buffer")
-            If Moment = eVISACallMoment.End And VISAFunction = eVISAFunction.viRead Then TimeAndAdr &= Arguments.Item("Buffer")
+            If Moment = eVISACallMoment.CallEntry And VISAFunction = eVISAFunction.Write Then TimeAndAdr &= Arguments.Item("Buffer")
+            If Moment = eVISACallMoment.CallComplete And VISAFunction = eVISAFunction.Read Then TimeAndAdr &= Arguments.Item("Buffer")
             Return TimeAndAdr
         End Function
 
@@ -56,7 +56,7 @@ Namespace InstControl
             Dim s As String
             ' There is no separator between InstrumentID and the arrow.
             s = Format(TimeStamp, "hh:mm:ss.fff") & ":" & Me.InstrumentID
-            If Moment = eVISACallMoment.Start Then s &= "-> " Else s &= "<- "
+            If Moment = eVISACallMoment.CallEntry Then s &= "-> " Else s &= "<- "
             s &= System.Enum.GetName(GetType(eVISAFunction), VISAFunction)
             If Not IsNothing(Arguments) Then
                 Dim argListStr As New List(Of String)
