@@ -143,17 +143,18 @@ Namespace InstControl
             Result.AddRange(Enc.GetBytes("{DATA LIST-" & (ByteCount + 1).ToString.Trim & ": #"))
 
             ' Writes every byte except the last. The last, possibly partial, byte is built below
-            ' from the remaining bits followed by False padding.
+            ' from the remaining bits followed by False padding, then reversed like the full bytes.
             For i As Integer = 0 To ByteCount - 1 - 1
                 Result.Add(Converter.BitLevelConverter.GetByte(Generics.GetArrayPart(Bits, Dummy, 8, True)))
                 Dummy += 8
             Next
 
             BitArrayAsList = New System.Collections.Generic.List(Of Boolean)
-            BitArrayAsList.AddRange(Generics.GetArrayPart(Bits, Dummy, Bits.Length - Dummy, True))
-            For BitFiller As Integer = Bits.Length To ByteCount * 8
+            BitArrayAsList.AddRange(Generics.GetArrayPart(Bits, Dummy, Bits.Length - Dummy, False))
+            For BitFiller As Integer = Bits.Length To ByteCount * 8 - 1
                 BitArrayAsList.Add(False)
             Next
+            BitArrayAsList.Reverse()
             Result.Add(Converter.BitLevelConverter.GetByte(BitArrayAsList.ToArray))
             Result.AddRange(Enc.GetBytes("}"))
 

@@ -286,13 +286,14 @@ Public Class cAutoLevel
         'Self Initiate
         PrepareForAuto()
         'sweep once and read data
-        AquireAutolevelTraceData(PeakVsTime, RMSVsTime)
+        AquireAutolevelTraceData(RMSVsTime, PeakVsTime)
 
         Dim Max As Single = ArrayMath.Max(PeakVsTime)       'Maximum datapoint
         Dim Min As Single = ArrayMath.Min(PeakVsTime)       'Minimum datapoint
 
         ' Example: Min -60 dBm and Max -20 dBm give -40 dBm.
         Level = Min + (Max - Min) / 2
+        Return True
 
     End Function
 

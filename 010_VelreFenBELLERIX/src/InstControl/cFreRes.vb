@@ -106,6 +106,7 @@ Public Class cFreRes
 
             RaiseEvent NewData(FreArray(i), SweepControl.Level - Result)
         Next
+        Return True
 
 
 Quick_Exit:

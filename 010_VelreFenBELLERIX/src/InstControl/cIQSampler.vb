@@ -494,9 +494,8 @@ Namespace InstControl
 #Region "Measurements"
         Public Function Measure(ByRef Connection As cVIF, ByRef I() As Single, ByRef Q() As Single) As Boolean
             PrepareIQ(Connection)
-            MeasureIQ(Connection, I, Q)
+            Measure = MeasureIQ(Connection, I, Q)
             DeactivateIQ(Connection)
-            Return Nothing
         End Function
 
         Public Function PrepareIQ(ByRef Connection As cVIF) As Boolean

@@ -73,6 +73,7 @@ Public Class cIQSamplerServices
                 End If
             Loop Until (SampleStop - SampleStart) < 2
             'Found
+            retVal = SampleStart
 
 
             ErrorOccured = False

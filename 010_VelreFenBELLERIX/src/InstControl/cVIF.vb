@@ -139,9 +139,18 @@ Namespace InstControl
                 ' then cached for all instances, so a VISA installed later is seen only after a
                 ' restart.
                 If VISAInstalledChecked = -1 Then
-                    ' Looks for visa32.dll in the Windows system folder only.
+                    ' Looks for visa32.dll in the Windows system folder; on Unix (Mono) VISA counts as
+                    ' installed when the library Mono finds for VISA32.DLL (libVISA32.DLL.so or a dllmap) loads.
                     Dim myFilePath As String = Environment.GetFolderPath(Environment.SpecialFolder.System) & "\visa32.dll"
-                    If File.Exists(myFilePath) = False Then
+                    If Environment.OSVersion.Platform = PlatformID.Unix Then
+                        Try
+                            Dim rm As Integer
+                            If viOpenDefaultRM(rm) = eVI_ERROR.VI_SUCCESS Then viClose(rm)
+                            VISAInstalledChecked = 1
+                        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+                            VISAInstalledChecked = 0
+                        End Try
+                    ElseIf File.Exists(myFilePath) = False Then
                         VISAInstalledChecked = 0
                     Else
                         VISAInstalledChecked = 1
@@ -1336,7 +1345,7 @@ Namespace InstControl
                 End If
             End If
 
-            Return True
+            Return ReadingRes
         End Function
         ''' <summary>
         ''' IQArray data read function
@@ -1397,7 +1406,7 @@ Namespace InstControl
                 End If
             End If
 
-            Return True
+            Return ReadingRes
         End Function
         ''' <summary>
         ''' reads ascii string from device, assuming a buffer of MyStringBufferSize
@@ -1773,6 +1782,7 @@ Namespace InstControl
                 ' to it as well.
                 WriteString("*CLS")
                 RaiseEvent VIFInformation(PairCount.ToString & " IQ pairs transfered")
+                Result = True
             End If
 
             Return Result
@@ -1839,6 +1849,7 @@ Namespace InstControl
                 TimeToExecute = Watch.ElapsedMilliseconds / 1000
                 WriteString("*CLS")
                 RaiseEvent VIFInformation(PairCount.ToString & " IQ pairs transfered")
+                Result = True
             End If
 
             Return Result
@@ -2051,6 +2062,7 @@ Namespace InstControl
             ' -113,"Undefined header" gives -113 and another pass. An answer numbered 0 ends the
             ' loop. So does a pass that did not query at all, because ErrorNumber then stays 0.
             Do
+                ErrorNumber = 0
                 Dim Reading As Boolean = False
                 If ForceReading = True Then
                     Reading = True
@@ -2097,9 +2109,9 @@ Namespace InstControl
                 MyDevice.LastError = ErrorText
                 MyDevice.LastErrorCommand = MyDevice.LastCommand
                 If RaiseErrorEvent Then
-                    ' LastError is joined with Environment.NewLine, which is CR LF on Windows, so
-                    ' splitting on vbCrLf gives back one array entry per queue entry.
-                    RaiseEvent VIFSCPIError(MyDevice.LastErrorCommand, Manipulation.SplitFast(MyDevice.LastError, vbCrLf))
+                    ' LastError is joined with Environment.NewLine, so splitting on it gives back
+                    ' one array entry per queue entry.
+                    RaiseEvent VIFSCPIError(MyDevice.LastErrorCommand, Manipulation.SplitFast(MyDevice.LastError, Environment.NewLine))
                 End If
             End If
 

@@ -929,7 +929,7 @@ Friend Class cVISACaller
         ' value read lands in Buffer(10) and elements 0 to 9 keep their contents. The native read
         ' writes into this memory directly, so callers must keep WritePosition and Count inside
         ' the array. No bounds check is made here.
-        Dim BufferPtr = New IntPtr(BufferHandle.AddrOfPinnedObject.ToInt32 + WritePosition * TypeSizeInBytes)
+        Dim BufferPtr = New IntPtr(BufferHandle.AddrOfPinnedObject.ToInt64 + WritePosition * TypeSizeInBytes)
         Dim returnValue = eVI_ERROR.VI_SUCCESS
         If cVIF.VISAInstalled = True Then
             ' This overload of viRead receives a raw pointer, not the managed array, so the array
@@ -999,7 +999,7 @@ Friend Class cVISACaller
         ' The byte offset equals WritePosition because each element is 1 byte. For example,
         ' WritePosition 16 makes the read start at Buffer(16). Callers must keep WritePosition and
         ' Count inside the array, since the native read writes straight into the pinned memory.
-        Dim BufferPtr = New IntPtr(BufferHandle.AddrOfPinnedObject.ToInt32 + WritePosition * TypeSizeInBytes)
+        Dim BufferPtr = New IntPtr(BufferHandle.AddrOfPinnedObject.ToInt64 + WritePosition * TypeSizeInBytes)
         Dim returnValue = eVI_ERROR.VI_SUCCESS
         If cVIF.VISAInstalled = True Then
             ' The native read writes through BufferPtr into the pinned byte array, starting at
@@ -1099,7 +1099,7 @@ Friend Class cVISACaller
         ' Each Double is 8 bytes, so WritePosition 10 starts the read 80 bytes past the array
         ' start, at Buffer(10). The caller must keep WritePosition and Count inside the array,
         ' because no check is made before the native write.
-        Dim BufferPtr = New IntPtr(BufferHandle.AddrOfPinnedObject.ToInt32 + WritePosition * TypeSizeInBytes)
+        Dim BufferPtr = New IntPtr(BufferHandle.AddrOfPinnedObject.ToInt64 + WritePosition * TypeSizeInBytes)
         Dim returnValue = eVI_ERROR.VI_SUCCESS
         If cVIF.VISAInstalled = True Then
             ' The Double array is reached only through BufferPtr, so the pin taken above must
