@@ -143,8 +143,8 @@ Public Class cConsoleUtil
     '*********************************************
     Public Sub AddSeparator()
         ' One character less than the buffer width keeps the line from wrapping into an extra
-        ' empty line. A width of 80 writes 79 marks.
-        Dim Val As String = New String(Me.SeparatorMark, System.Console.BufferWidth - 1)
+        ' empty line. A width of 80 writes 79 marks; without a terminal (width 0) 80 is taken.
+        Dim Val As String = New String(Me.SeparatorMark, If(System.Console.BufferWidth > 0, System.Console.BufferWidth, 80) - 1)
         GenOutput(Val)
     End Sub
     '*********************************************

@@ -184,7 +184,8 @@ Public Class cSCPI
                         Me.RemoteClients(RemoteClientCNT).Client.GetStream.Read(ReceivedBytes, 0, ReceivedBytes.Length)
                         Me.RemoteClients(RemoteClientCNT).NetworkReceiveBuffer.AppendToBuffer(ReceivedBytes)
                         Do
-                            Dim NewSCPICommand As sSCPICommand = Me.GetNextCommand(Me.RemoteClients(RemoteClientCNT).NetworkReceiveBuffer, Me.RemoteClients(RemoteClientCNT).LastCommand)
+                            Dim NewSCPICommand As sSCPICommand = Me.GetNextCommand(Me.RemoteClients(RemoteClientCNT).NetworkReceiveBuffer, RemoteClient.LastCommand)
+                            Me.RemoteClients(RemoteClientCNT) = RemoteClient
                             Me.RemoteClients(RemoteClientCNT).NetworkReceiveBuffer.CleanUp()
                             If NewSCPICommand.IsEmpty Then
                                 Exit Do
@@ -272,6 +273,8 @@ Public Class cSCPI
                     Case Chars.SemCol
                         If ParameterMode Then
                             RetVal.SetParameter(ParameterValue.ToArray)
+                        Else
+                            RetVal.AddNode(NodeName)
                         End If
                         CommandIsComplete = True
                         LastSCPICommand = sSCPICommand.EmptyCommand()
