@@ -3,5 +3,7 @@ Module Program
     Sub Main(args As String())
         Example007.Run()
         Example006.Run()
+        Example003.Run()
+        Example004.Run()
     End Sub
 End Module

@@ -111,6 +111,69 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.ModSpectrumTests
             Xunit.Assert.True(L.All(Function(A) A.RBW = 30000.0F AndAlso A.Sweeps = 200))
         End Sub
 
+        ' 004: two 1024-point traces (dBm) at OvMultiplier 4, i.e. 6.5 MHz span; limits for MS4 at ref 30.
+        Private Shared Function Graph(ByVal Mode As GSMEnum.ECompatibleMode, ByVal Current() As Single, ByVal Average() As Single) As GSMStructure.SScrnModAndTransSpectrumFreqDom
+            Dim Screen As GSMPrepareScrnModSpectrumGraph.IGSMPrepareScrnModSpectrumGraph = New GSMPrepareScrnModSpectrumGraph.CGSMPrepareScrnModSpectrumGraph()
+            Dim Result As GSMStructure.SScrnModAndTransSpectrumFreqDom = Nothing
+            Screen.Calculate(GSMEnum.EFrequencyBand.EGSM900, GSMEnum.EDeviceType.MSNORMAL, GSMEnum.EPowerClass.MS4, Frame(), 0, New GSMStructure.SMultiCarrierConfig,
+                             True, True, 30, 4, Mode, Current, Average, 30, 0, Result)
+            Return Result
+        End Function
+
+        Private Shared Function Flat(ByVal Level As Single) As Single()
+            Dim T(1023) As Single
+            For i As Integer = 0 To 1023 : T(i) = Level : Next
+            Return T
+        End Function
+
+        <Xunit.Fact>
+        Public Sub J6_GraphScreen_FspMode()
+            Dim R = Graph(GSMEnum.ECompatibleMode.FSP, Flat(-80), Flat(-80))
+            Xunit.Assert.True(R.LimitCheckPassed)
+            Xunit.Assert.True(R.LimitCheckedAllTraces.Current.LimitCheckPassed And R.LimitCheckedAllTraces.Average.LimitCheckPassed)
+            Xunit.Assert.Equal(512, R.LimitCheckedAllTraces.Current.Trace.Length)
+            Xunit.Assert.Equal(512, R.LimitCheckedAllTraces.Average.Trace.Length)
+            Xunit.Assert.Equal(512, R.LimitCheckedAllTraces.xValues.Length)
+            Xunit.Assert.Equal(-1796387.0, R.LimitCheckedAllTraces.xStart, 0)
+            Xunit.Assert.Equal(7017.1, R.LimitCheckedAllTraces.xStep, 1)
+            Dim X = R.UpperLimitLine.xValues, Y = R.UpperLimitLine.yValues
+            Xunit.Assert.Equal(23, X.Length)
+            Xunit.Assert.Equal({-1800000.0F, -100000.0F, Single.NaN, 100000.0F, 1800000.0F}, {X(0), X(10), X(11), X(12), X(22)})
+            Xunit.Assert.Equal({-33.0F, 30.5F, Single.NaN, 30.5F, 0.0F, -3.0F, -30.0F, -30.0F, -33.0F}, {Y(0), Y(10), Y(11), Y(12), Y(13), Y(14), Y(15), Y(21), Y(22)})
+            Xunit.Assert.Equal({-70.0, 30.0}, {R.Grid.yGridAxis.Minimum, R.Grid.yGridAxis.Maximum})
+            Xunit.Assert.Equal("30 dB", R.Grid.yGridAxis.MaximumString)
+        End Sub
+
+        ' A -20 dBm bump at +600 kHz (limit -30 dBm): the Average trace clears its own and the overall
+        ' flag, the Current trace only its own. FSV keeps all 567 points of the cut.
+        <Xunit.Theory>
+        <Xunit.InlineData(False)>
+        <Xunit.InlineData(True)>
+        Public Sub LimitCheck_PerTrace(ByVal InAverage As Boolean)
+            Dim Current = Flat(-80), Average = Flat(-80)
+            For i As Integer = 0 To 1023
+                If Math.Abs(-3250000.0 + i * 6500000.0 / 1024 - 600000.0) <= 7000 Then
+                    If InAverage Then Average(i) = -20 Else Current(i) = -20
+                End If
+            Next
+            Dim R = Graph(GSMEnum.ECompatibleMode.FSV, Current, Average)
+            Xunit.Assert.Equal(567, R.LimitCheckedAllTraces.Average.Trace.Length)
+            Xunit.Assert.Equal(6347.656, R.LimitCheckedAllTraces.xStep, 3)
+            Xunit.Assert.Equal(Not InAverage, R.LimitCheckPassed)
+            Xunit.Assert.Equal(Not InAverage, R.LimitCheckedAllTraces.Average.LimitCheckPassed)
+            Xunit.Assert.Equal(InAverage, R.LimitCheckedAllTraces.Current.LimitCheckPassed)
+        End Sub
+
+        ' An empty trace: the initialised screen, nothing cut, no limit line, checks passed.
+        <Xunit.Fact>
+        Public Sub EmptyTrace_GivesInitialisedScreen()
+            Dim R = Graph(GSMEnum.ECompatibleMode.FSP, New Single() {}, Flat(-80))
+            Xunit.Assert.True(R.LimitCheckPassed And R.LimitCheckedAllTraces.Current.LimitCheckPassed And R.LimitCheckedAllTraces.Average.LimitCheckPassed)
+            Xunit.Assert.Empty(R.LimitCheckedAllTraces.Current.Trace)
+            Xunit.Assert.Empty(R.LimitCheckedAllTraces.Average.Trace)
+            Xunit.Assert.Empty(R.UpperLimitLine.xValues)
+        End Sub
+
     End Class
 
 End Namespace
