@@ -47,14 +47,15 @@ Public Class cAuthentification
         Dim retValue As Boolean = False
         Dim DirEntry As DirectoryEntry = Nothing
 
-        ' DirectoryEntry binds lazily. Reading NativeObject forces the bind with these
-        ' credentials, so a wrong password or an unreachable domain throws at that point.
+        ' DirectoryEntry binds lazily. RefreshCache forces the bind with these credentials (as
+        ' reading NativeObject does, which Mono lacks), so a wrong password or an unreachable
+        ' domain throws at that point.
         Try
             'create new directory entry
             DirEntry = GetDirectoryEntry(Me.Domain, Username, Password)
 
-            'get native object from directory
-            Dim oO = DirEntry.NativeObject
+            'bind to the directory
+            DirEntry.RefreshCache()
 
             'if code is reached then authentification was successful ...
             retValue = True

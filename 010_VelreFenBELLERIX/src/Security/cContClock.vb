@@ -27,6 +27,8 @@ Namespace Security
 
         'get systemfolder ...
         Dim CurrentFolder As String = System.Environment.GetFolderPath(System.Environment.SpecialFolder.System)
+        ' Linux has no such folder (""): /usr/lib, the system libraries, changes with system updates as it does.
+        If CurrentFolder.Length = 0 Then CurrentFolder = "/usr/lib"
 
         'read last value
         Value = CStr(Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Rohde&Schwarz", KeyID, String.Empty))
