@@ -97,8 +97,8 @@ Public Class cAuthentification
             'create new directory searcher
             DirSearch = New DirectorySearcher(DirEntry)
 
-            'set filter to group-membership
-            DirSearch.Filter = "(&(objectClass=User) (sAMAccountName=" & EscapeLdapFilterValue(Username) & "))"
+            'set filter to group-membership (no blank between the parts: RFC 4515 allows none, and Mono refuses it)
+            DirSearch.Filter = "(&(objectClass=User)(sAMAccountName=" & EscapeLdapFilterValue(Username) & "))"
             DirSearch.PropertiesToLoad.Add("MemberOf")
 
             'find first entry
