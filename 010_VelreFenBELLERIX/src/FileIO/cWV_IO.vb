@@ -234,9 +234,9 @@ Namespace FileIO
             If HeaderLines.Length = 1 Then
                 HeaderLines = sHeader.ToString.Substring(0, WaveformStartPos).Split(New Char() {"}"c})
             End If
-            ' Skips the three characters ": #" that WriteWVHeader writes before the samples for
-            ' the SMU target.
-            IntProps.WaveformStartPos += 3
+            ' The samples start after the "#" that follows the colon (": #" for SMU, ": 0,#" for
+            ' the other targets).
+            IntProps.WaveformStartPos = sHeader.ToString.IndexOf("#", WaveformStartPos) + 1
 
             For q As Integer = 0 To HeaderLines.GetUpperBound(0)
                 If HeaderLines(q).StartsWith("{") Then
@@ -249,14 +249,15 @@ Namespace FileIO
             Next
 
             For Each Line As String In HeaderLines
-                ' Each Substring offset is the tag length plus one, for the colon.
-                If Line.StartsWith("COMMENT") Then MyComment = Line.Substring(8)
-                If Line.StartsWith("COPYRIGHT") Then MyCopyright = Line.Substring(10)
+                ' Each Substring offset is the tag length plus one, for the colon; the texts also
+                ' skip the one space written after it.
+                If Line.StartsWith("COMMENT") Then MyComment = Line.Substring(9)
+                If Line.StartsWith("COPYRIGHT") Then MyCopyright = Line.Substring(11)
                 If Line.StartsWith("DATE") Then
                     Try
-                        ' DATE is written as "yyyy-MM-dd;HH-mm-ss", so ";" becomes a space before
-                        ' parsing. If parsing fails, the current time is used.
-                        If Not DateTime.TryParse(Line.Substring(5).Replace(";", " "), IntProps.DateTime) Then IntProps.DateTime = Now
+                        ' DATE is written as "yyyy-MM-dd;HH-mm-ss" and parsed with that pattern. If
+                        ' parsing fails, the current time is used.
+                        If Not DateTime.TryParseExact(Line.Substring(5).Trim, "yyyy-MM-dd;HH-mm-ss", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, IntProps.DateTime) Then IntProps.DateTime = Now
                     Catch ex As Exception
                         IntProps.DateTime = Now
                     End Try
@@ -290,7 +291,7 @@ Namespace FileIO
 
             Next
             WVStream.Close()
-
+            Return True
         End Function
 
 
@@ -361,6 +362,7 @@ Namespace FileIO
 
             NewWVBW.Flush()
             NewWVBW.Close()
+            Return True
         End Function
 
         ''' <summary>
@@ -391,6 +393,7 @@ Namespace FileIO
 
             NewWVBW.Flush()
             NewWVBW.Close()
+            Return True
         End Function
 
 #End Region
@@ -404,7 +407,7 @@ Namespace FileIO
         Private Sub WriteValue_SMIQFormat(ByRef WVStream As IO.BinaryWriter, Value As Double)
             'we have a double value with a dyn range of +/- 1
             'first we change the number to +/- 32000 around 32768, round it up and calc the normalization
-            Dim ByteDat() As Byte = BitConverter.GetBytes(CType(Math.Floor(32768 + (Value * 32000) + 0.5), UInt16))
+            Dim ByteDat() As Byte = BitConverter.GetBytes(CType(System.Math.Floor(32768 + (Value * 32000) + 0.5), UInt16))
             ' Byte 0 is the low byte on little-endian Windows; 207 clears its bits 4 and 5.
             ByteDat(0) = ByteDat(0) And 207
             WVStream.Write(ByteDat)
@@ -415,7 +418,7 @@ Namespace FileIO
         ''' 1.00002 or below about -1.00002 overflow Int16.
         ''' </summary>
         Private Sub WriteValue_SMUFormat(ByRef WVStream As IO.BinaryWriter, Value As Double)
-            Value = Math.Floor((Value * 32767) + 0.5)        'Math.Floor adjusts the value to away from zero for negativ numbers !
+            Value = System.Math.Floor((Value * 32767) + 0.5)        'Math.Floor adjusts the value to away from zero for negativ numbers !
             WVStream.Write(CType(Value, Int16))
         End Sub
 
@@ -431,7 +434,7 @@ Namespace FileIO
                 PeakOffset = "0.00"
             Else
                 RMSOffset = VelreFen.BELLERIX.StringOp.StringToVal.FormatRegIndep(RMSValue, "0.00")
-                PeakOffset = VelreFen.BELLERIX.StringOp.StringToVal.FormatRegIndep(0, "0.00")
+                PeakOffset = VelreFen.BELLERIX.StringOp.StringToVal.FormatRegIndep(PeakValue, "0.00")
             End If
 
             Dim WVTarget As String
@@ -591,8 +594,8 @@ Namespace FileIO
                 RMS += TempVal
                 If TempVal > Peak Then Peak = TempVal
             Next
-            RMS = (-20) * Math.Log(Math.Sqrt(RMS / I.Length), 10)
-            Peak = (-20) * Math.Log(Math.Sqrt(Peak), 10)
+            RMS = (-20) * System.Math.Log(System.Math.Sqrt(RMS / I.Length), 10)
+            Peak = (-20) * System.Math.Log(System.Math.Sqrt(Peak), 10)
         End Sub
 
         ''' <summary>
@@ -607,8 +610,8 @@ Namespace FileIO
                 RMS += TempVal
                 If TempVal > Peak Then Peak = TempVal
             Next
-            RMS = (-20) * Math.Log(Math.Sqrt(RMS / I.Length), 10)
-            Peak = (-20) * Math.Log(Math.Sqrt(Peak), 10)
+            RMS = (-20) * System.Math.Log(System.Math.Sqrt(RMS / I.Length), 10)
+            Peak = (-20) * System.Math.Log(System.Math.Sqrt(Peak), 10)
         End Sub
 
 
