@@ -2,5 +2,6 @@
 Module Program
     Sub Main(args As String())
         Example007.Run()
+        Example010.Run()
     End Sub
 End Module
