@@ -5,5 +5,6 @@ Module Program
         Example006.Run()
         Example003.Run()
         Example004.Run()
+        Example010.Run()
     End Sub
 End Module
