@@ -4,5 +4,9 @@ Module Program
         Example007.Run()
         Example008.Run()
         Example002.Run()
+        Example006.Run()
+        Example003.Run()
+        Example004.Run()
+        Example010.Run()
     End Sub
 End Module
