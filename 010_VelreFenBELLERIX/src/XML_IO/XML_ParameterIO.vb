@@ -675,7 +675,8 @@ Public Module XMLParameterIO
     End Function
     Public Function GetNodeString(ByRef Node As XmlNode, ByVal Name As String, ByVal DefaultValue As String) As String
         Dim MyValue As String = DefaultValue
-        GetNode(Node, Name, MyValue)
+        ' GetNode empties MyValue on no match, so the default is put back then.
+        If Not GetNode(Node, Name, MyValue) Then MyValue = DefaultValue
         Return MyValue
     End Function
 End Module
