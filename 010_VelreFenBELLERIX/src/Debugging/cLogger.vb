@@ -36,6 +36,10 @@ Public Class cLogger
                     Return "Unknown"
                 Case eDebugMessageLevel.Warning
                     Return "Warning"
+                Case eDebugMessageLevel.Trace
+                    Return "Trace"
+                Case eDebugMessageLevel.Error
+                    Return "Error"
                 Case Else
                     Return String.Empty
             End Select

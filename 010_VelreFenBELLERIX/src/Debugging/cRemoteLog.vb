@@ -106,6 +106,7 @@ Public Class cRemoteLog
         For Idx = 0 To Errors.GetUpperBound(0)
             ErrorList.Add(Idx, Errors(Idx))
         Next
+        NewAtom.Outputs = SerializerServices.SerializeHashTable(ErrorList)
         Me.SendData(NewAtom)
     End Sub
     Public Sub VISACallStart(ByVal Name As String, ByVal Inputs As Hashtable)

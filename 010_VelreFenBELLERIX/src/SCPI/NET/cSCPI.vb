@@ -287,6 +287,8 @@ Public Class cSCPI
                                 LastSCPICommand = RetVal.Inherited
                                 ReceiveBuffer.NextCommandPtr = CNT + 1
                             End If
+                        Else
+                            ReceiveBuffer.NextCommandPtr = CNT + 1
                         End If
                         Exit For
 
