@@ -172,6 +172,7 @@ Public Class Bellerix_SCPI_Log_Tests
     <InlineData("SENS:FREQ:CENT 1e9;SPAN 1e6" & vbLf, "", "SENS:FREQ:CENT 1e9|SENS:FREQ:SPAN 1e6")>
     <InlineData("SENS:FREQ:CENT 1;:INIT" & vbLf, "", "SENS:FREQ:CENT 1|INIT")>
     <InlineData("*CLS;", "", "*CLS")>
+    <InlineData("SENS:FREQ:CENT 1;SPAN 2;AVER:CO", "UNT 3" & vbLf, "SENS:FREQ:CENT 1|SENS:FREQ:SPAN 2||SENS:FREQ:AVER:COUNT 3")>
     Public Sub SCPI_SplitsCommands(ByVal Input As String, ByVal Later As String, ByVal Expected As String)
         Dim S As New cSCPI
         Dim Buf As New cSCPI.cReceiveBuffer(Input)

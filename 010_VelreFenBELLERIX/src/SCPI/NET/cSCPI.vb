@@ -246,6 +246,8 @@ Public Class cSCPI
 
     Public Function GetNextCommand(ByRef ReceiveBuffer As cReceiveBuffer, ByRef LastSCPICommand As sSCPICommand) As sSCPICommand
         Dim RetVal As sSCPICommand = LastSCPICommand
+        ' A command cut off at the end of the buffer is parsed again from its start: its nodes go to a copy.
+        If Not IsNothing(RetVal.Nodes) Then RetVal.Nodes = New List(Of Byte())(RetVal.Nodes)
         Dim CommandIsComplete As Boolean = False
         Dim ParameterMode As Boolean = False
         Dim NodeName As New List(Of Byte)
