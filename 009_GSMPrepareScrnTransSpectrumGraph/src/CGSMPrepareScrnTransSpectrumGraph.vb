@@ -58,14 +58,17 @@ Public Class CGSMPrepareScrnTransSpectrumGraph
             Run = False
         End If
 
-        Dim TransSpectrumTraceWorkCurrent() As Single = VelreFen.BELLERIX.Math.UnitConversion.ConvertPower(TransSpectrumTraceCurrent, VelreFen.BELLERIX.Math.UnitConversion.ePower.mW, VelreFen.BELLERIX.Math.UnitConversion.ePower.dBm, GSMConstants.Impedance(InputImpedance))
-        Dim TransSpectrumTraceWorkMaxHold() As Single = VelreFen.BELLERIX.Math.UnitConversion.ConvertPower(TransSpectrumTraceMaxHold, VelreFen.BELLERIX.Math.UnitConversion.ePower.mW, VelreFen.BELLERIX.Math.UnitConversion.ePower.dBm, GSMConstants.Impedance(InputImpedance))
+        Dim TransSpectrumTraceWorkCurrent() As Single = Nothing
+        Dim TransSpectrumTraceWorkMaxHold() As Single = Nothing
 
         ' TransSpectrumRefPower is ByVal, so only the local copy changes. Both the limit generator
         ' and the limit line y values use this attenuated reference.
         TransSpectrumRefPower = TransSpectrumRefPower + ExternalAttenuation
 
         If Run Then
+            ' Converted only once both traces are known valid, so a Nothing or empty trace gives the initialised result.
+            TransSpectrumTraceWorkCurrent = VelreFen.BELLERIX.Math.UnitConversion.ConvertPower(TransSpectrumTraceCurrent, VelreFen.BELLERIX.Math.UnitConversion.ePower.mW, VelreFen.BELLERIX.Math.UnitConversion.ePower.dBm, GSMConstants.Impedance(InputImpedance))
+            TransSpectrumTraceWorkMaxHold = VelreFen.BELLERIX.Math.UnitConversion.ConvertPower(TransSpectrumTraceMaxHold, VelreFen.BELLERIX.Math.UnitConversion.ePower.mW, VelreFen.BELLERIX.Math.UnitConversion.ePower.dBm, GSMConstants.Impedance(InputImpedance))
             VelreFen.BELLERIX.Math.Vector.AddC_I(TransSpectrumTraceWorkCurrent, ExternalAttenuation)
             VelreFen.BELLERIX.Math.Vector.AddC_I(TransSpectrumTraceWorkMaxHold, ExternalAttenuation)
         End If
@@ -223,7 +226,7 @@ Public Class CGSMPrepareScrnTransSpectrumGraph
 
                         Dim LimitXOffset As Integer
 
-                        Dim LimitSegment As New sLimitSegment( _
+                        Dim LimitSegment As New VelreFen.BELLERIX.Math.LimitChecking.sLimitSegment( _
                                                               ScrnTransSpectrumFreqDom.UpperLimitLine.xValues(Index), _
                                                               ScrnTransSpectrumFreqDom.UpperLimitLine.xValues(Index + 1S), _
                                                               ScrnTransSpectrumFreqDom.UpperLimitLine.yValues(Index), _
