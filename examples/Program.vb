@@ -5,5 +5,8 @@ Module Program
         Example006.Run()
         Example003.Run()
         Example004.Run()
+        Example001.Run()
+        Example005.Run()
+        Example009.Run()
     End Sub
 End Module
