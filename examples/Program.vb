@@ -8,5 +8,6 @@ Module Program
         Example001.Run()
         Example005.Run()
         Example009.Run()
+        Example010.Run()
     End Sub
 End Module

@@ -47,14 +47,15 @@ Public Class cAuthentification
         Dim retValue As Boolean = False
         Dim DirEntry As DirectoryEntry = Nothing
 
-        ' DirectoryEntry binds lazily. Reading NativeObject forces the bind with these
-        ' credentials, so a wrong password or an unreachable domain throws at that point.
+        ' DirectoryEntry binds lazily. RefreshCache forces the bind with these credentials (as
+        ' reading NativeObject does, which Mono lacks), so a wrong password or an unreachable
+        ' domain throws at that point.
         Try
             'create new directory entry
             DirEntry = GetDirectoryEntry(Me.Domain, Username, Password)
 
-            'get native object from directory
-            Dim oO = DirEntry.NativeObject
+            'bind to the directory
+            DirEntry.RefreshCache()
 
             'if code is reached then authentification was successful ...
             retValue = True
@@ -96,8 +97,8 @@ Public Class cAuthentification
             'create new directory searcher
             DirSearch = New DirectorySearcher(DirEntry)
 
-            'set filter to group-membership
-            DirSearch.Filter = "(&(objectClass=User) (sAMAccountName=" & EscapeLdapFilterValue(Username) & "))"
+            'set filter to group-membership (no blank between the parts: RFC 4515 allows none, and Mono refuses it)
+            DirSearch.Filter = "(&(objectClass=User)(sAMAccountName=" & EscapeLdapFilterValue(Username) & "))"
             DirSearch.PropertiesToLoad.Add("MemberOf")
 
             'find first entry
