@@ -3,12 +3,7 @@
 Module Example001
     Public Sub Run()
         Dim Gen As GSMTransSpectrumLimitGenerator.IGSMTransSpectrumLimitGenerator = New GSMTransSpectrumLimitGenerator.CGSMTransSpectrumLimitGenerator()
-        Dim Frame As New VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration
-        ReDim Frame.Slots(7)
-        For i As Integer = 0 To 7
-            Frame.Slots(i).BurstState = True
-            Frame.Slots(i).Modulation = VelreFen.GSMPlusPlusTypes.GSMEnum.EModulation.GMSK
-        Next
+        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleFrame.GMSKFrame(False)
         Dim Points() As VelreFen.GSMPlusPlusTypes.GSMStructure.SModTransSpectrumAtom = Nothing
 
         Console.WriteLine("== Example001 (GSMTransSpectrumLimitGenerator)")

@@ -3,13 +3,7 @@
 Module Example003
     Public Sub Run()
         Dim Screen As GSMPrepareScrnModSpectrumList.IGSMPrepareScrnModSpectrumList = New GSMPrepareScrnModSpectrumList.CGSMPrepareScrnModSpectrumList()
-        Dim Frame As New VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration
-        ReDim Frame.Slots(7)
-        For i As Integer = 0 To 7
-            Frame.Slots(i).BurstState = True
-            Frame.Slots(i).BurstType = VelreFen.GSMPlusPlusTypes.GSMEnum.EBurstType.NORMAL
-            Frame.Slots(i).Modulation = VelreFen.GSMPlusPlusTypes.GSMEnum.EModulation.GMSK
-        Next
+        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleFrame.GMSKFrame(False)
         Dim PosPowers() As Single = {-10, -40}
         Dim NegPowers() As Single = {-12, -25}
         Dim List As VelreFen.GSMPlusPlusTypes.GSMStructure.SScrnModAndTransSpectrumList = Nothing

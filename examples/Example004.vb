@@ -3,13 +3,7 @@
 Module Example004
     Public Sub Run()
         Dim Screen As GSMPrepareScrnModSpectrumGraph.IGSMPrepareScrnModSpectrumGraph = New GSMPrepareScrnModSpectrumGraph.CGSMPrepareScrnModSpectrumGraph()
-        Dim Frame As New VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration
-        ReDim Frame.Slots(7)
-        For i As Integer = 0 To 7
-            Frame.Slots(i).BurstState = True
-            Frame.Slots(i).BurstType = VelreFen.GSMPlusPlusTypes.GSMEnum.EBurstType.NORMAL
-            Frame.Slots(i).Modulation = VelreFen.GSMPlusPlusTypes.GSMEnum.EModulation.GMSK
-        Next
+        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleFrame.GMSKFrame(False)
         Dim Current(1023) As Single, Average(1023) As Single
         For i As Integer = 0 To 1023
             Current(i) = -80 : Average(i) = -80

@@ -3,12 +3,7 @@
 Module Example005
     Public Sub Run()
         Dim Screen As GSMPrepareScrnTransSpectrumList.IGSMPrepareScrnTransSpectrumList = New GSMPrepareScrnTransSpectrumList.CGSMPrepareScrnTransSpectrumList()
-        Dim Frame As New VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration
-        ReDim Frame.Slots(7)
-        For i As Integer = 0 To 7
-            Frame.Slots(i).BurstState = True
-            Frame.Slots(i).Modulation = VelreFen.GSMPlusPlusTypes.GSMEnum.EModulation.GMSK
-        Next
+        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleFrame.GMSKFrame(False)
         Dim List As VelreFen.GSMPlusPlusTypes.GSMStructure.SScrnModAndTransSpectrumList = Nothing
 
         Console.WriteLine("== Example005 (GSMPrepareScrnTransSpectrumList)")

@@ -3,13 +3,7 @@
 Module Example006
     Public Sub Run()
         Dim Gen As GSMModSpectrumLimitGenerator.IGSMModSpectrumLimitGenerator = New GSMModSpectrumLimitGenerator.CGSMModSpectrumLimitGenerator()
-        Dim Frame As New VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration
-        ReDim Frame.Slots(7)
-        For i As Integer = 0 To 7
-            Frame.Slots(i).BurstState = True
-            Frame.Slots(i).BurstType = VelreFen.GSMPlusPlusTypes.GSMEnum.EBurstType.NORMAL
-            Frame.Slots(i).Modulation = VelreFen.GSMPlusPlusTypes.GSMEnum.EModulation.GMSK
-        Next
+        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleFrame.GMSKFrame(False)
         Dim MC As New VelreFen.GSMPlusPlusTypes.GSMStructure.SMultiCarrierConfig
         Dim Points() As VelreFen.GSMPlusPlusTypes.GSMStructure.SModTransSpectrumAtom = Nothing
 

@@ -4,14 +4,7 @@
 Module Example008
     Public Sub Run()
         Dim ES As New VelreFen.GSMPlusPlusTypes.GSMEnum.CEnumServices()
-        Dim Frame As New VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration
-        ReDim Frame.Slots(7)
-        For i As Integer = 0 To 7
-            Frame.Slots(i).BurstState = (i = 0)
-            Frame.Slots(i).BurstType = VelreFen.GSMPlusPlusTypes.GSMEnum.EBurstType.NORMAL
-            Frame.Slots(i).Modulation = VelreFen.GSMPlusPlusTypes.GSMEnum.EModulation.GMSK
-            Frame.Slots(i).PCL = -1
-        Next
+        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleFrame.GMSKFrame(True)
         Dim Powers() As Single = {30, 30, 30, 30, 30, 30, 30, 30}
         Dim Starts() As Single = {Single.NaN, Single.NaN, Single.NaN, Single.NaN, Single.NaN, Single.NaN, Single.NaN, Single.NaN}
         Dim Upper, Lower As VelreFen.GSMPlusPlusTypes.GSMStructure.SLimitLine

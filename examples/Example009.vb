@@ -3,12 +3,7 @@
 Module Example009
     Public Sub Run()
         Dim Screen As GSMPrepareScrnTransSpectrumGraph.IGSMPrepareScrnTransSpectrumGraph = New GSMPrepareScrnTransSpectrumGraph.CGSMPrepareScrnTransSpectrumGraph()
-        Dim Frame As New VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration
-        ReDim Frame.Slots(7)
-        For i As Integer = 0 To 7
-            Frame.Slots(i).BurstState = True
-            Frame.Slots(i).Modulation = VelreFen.GSMPlusPlusTypes.GSMEnum.EModulation.GMSK
-        Next
+        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleFrame.GMSKFrame(False)
         Dim Current(1023) As Single, MaxHold(1023) As Single
         For i As Integer = 0 To 1023
             Current(i) = 0.00000001F : MaxHold(i) = 0.00000001F  ' -80 dBm
