@@ -57,7 +57,7 @@ static pthread_mutex_t mu;
 __attribute__((constructor)) static void init(void) {   /* recursive: handlers run inside calls */
   pthread_mutexattr_t a; pthread_mutexattr_init(&a); pthread_mutexattr_settype(&a, PTHREAD_MUTEX_RECURSIVE); pthread_mutex_init(&mu, &a);
 }
-static ses_t S[64]; static inst_t *D[16]; static int nD;
+static ses_t S[64]; static inst_t *D[64]; static int nD;
 static const int attrid[6] = {ATTR_SEND_END, ATTR_TERMCHAR, ATTR_TMO, ATTR_READDR, ATTR_SUPPRESS_END, ATTR_TERMCHAR_EN};
 static const int attrdef[6] = {1, 10, 2000, 1, 0, 0};
 
@@ -120,8 +120,9 @@ static void values(inst_t *d, const double *v, long n) {  /* ASCII list or REAL 
 static const char *model(inst_t *d) { return env(d->gen ? "VISA_STUB_GEN_IDN" : "VISA_STUB_IDN", d->gen ? "SMU200A" : "FSQ26"); }
 static double fmax_of(inst_t *d) { const char *m = model(d);
   while (*m && !isdigit((unsigned char)*m)) m++; double g = atof(m); return (g == 26 ? 26.5 : g > 0 ? g : 3) * 1e9; }
-static int input(double *f, double *l) { /* the signal at the analyser input: generator output, else a tone */
-  for (int i = 0; i < nD; i++) if (D[i]->gen) {
+static int opened(inst_t *d) { for (int i = 1; i < 64; i++) if (S[i].used && S[i].d == d) return 1; return 0; }
+static int input(double *f, double *l) { /* the signal at the analyser input: open generator's output, else a tone */
+  for (int i = 0; i < nD; i++) if (D[i]->gen && opened(D[i])) {
     if (getd(D[i], "OUTP") == 0) return 0;
     *f = getd(D[i], "FREQ"); *l = getd(D[i], "POW") - atof(env("VISA_STUB_PATHLOSS_DB", "0")); return 1; }
   return -1;
@@ -257,7 +258,7 @@ static void command1(inst_t *d, char *c, int len, char *path) {
     else if (!strcmp(key, "STAT:QUES:POW:COND")) outf(d, "%.0f", powcond(d));
     else if (!strcmp(key, "STAT:QUES:FREQ:COND")) outf(d, "%.0f", getd(d, d->gen ? "FREQ" : "FREQ:CENT") > fmax_of(d));
     else if (!strcmp(key, "DIAG:SERV:HWIN")) { char b[200]; int n = strcspn(model(d), "0123456789 -");
-      snprintf(b, 200, "\"%.*s|1130.2396.02|100001|4.75\",\"RF_ATT|1130.2000.02|100002|1.0\",\"IF_FILTER|1130.2100.02|100003|1.0\"", n, model(d)); outs(d, b); }
+      snprintf(b, 200, "\"%.*s|100001|1130.2396.02|4.75\",\"RF_ATT|100002|1130.2000.02|1.0\",\"IF_FILTER|100003|1130.2100.02|1.0\"", n, model(d)); outs(d, b); }
     else if (!strcmp(key, "DIAG:SERV:SFUN")) { const char *s = strstr(arg, "SELFTEST"); int ch = s ? atoi(s + 8) : 0; outf(d, "%.4f", 0.5 * ch + 0.001 * getd(d, "INP:ATT")); }
     else if (!strcmp(key, "DIAG:BGIN:CAT")) outs(d, "BBMB1,BAR1,DACIF1,SYNEX1");
     else if (!strcmp(key, "DIAG:BGIN")) { char b[240]; snprintf(b, 240, "\"%s|1141.%04d.02|%06d|1.0\"", name, (int)strlen(name) * 100, 100000 + (int)strlen(name)); outs(d, b); }
@@ -340,7 +341,7 @@ int viOpen(int rm, const char *desc, int mode, int tmo, int *vi) {
   if (strstr(a, "nosuch")) RET(ERR_RSRC_NFOUND);
   char *x = strstr(a, "::instr"); if (x) *x = 0;
   inst_t *d = NULL; for (int i = 0; i < nD; i++) if (!strcmp(D[i]->addr, a)) d = D[i];
-  if (!d) { if (nD == 16) RET(ERR_RSRC_NFOUND); d = D[nD++] = calloc(1, sizeof(inst_t)); snprintf(d->addr, 128, "%s", a);
+  if (!d) { if (nD == 64) RET(ERR_RSRC_NFOUND); d = D[nD++] = calloc(1, sizeof(inst_t)); snprintf(d->addr, 128, "%s", a);
     d->gen = strstr(a, "gen") || strstr(a, "smu"); d->mute = strstr(a, "tmo") != NULL; defaults(d); }
   int i = newses(); if (!i) RET(E(0x72)); S[i].d = d; S[i].owner = rm; *vi = i; RET(OK);
 }

@@ -525,10 +525,10 @@ Namespace InstControl
             With Connection
                 ' The I/Q system is switched on before the configuration is sent. DeactivateIQ
                 ' switches it off again.
-                .WriteString(InstCommand.FSx.IQSystem(True))
+                PrepareIQ = .WriteString(InstCommand.FSx.IQSystem(True))
                 ' QueryOPC makes this command finish before the digital input commands below are
                 ' written.
-                .WriteString(InstCommand.FSx.IQConfig(eInstrument.Unknown, "", IQConfig), cVIF.eVIFSyncMethod.QueryOPC)
+                PrepareIQ = .WriteString(InstCommand.FSx.IQConfig(eInstrument.Unknown, "", IQConfig), cVIF.eVIFSyncMethod.QueryOPC) And PrepareIQ
                 ' The digital I/Q input is only selected here. ConfRFFrontEnd writes nothing for
                 ' this source.
                 If IntProp.IQSampler.IQDataSource.Value = seSampleSource.eSampleSource.DigIQ Then
@@ -544,7 +544,7 @@ Namespace InstControl
         End Function
 
         Public Function DeactivateIQ(ByRef Connection As cVIF) As Boolean
-            Connection.WriteString(InstCommand.FSx.IQSystem(False))
+            Return Connection.WriteString(InstCommand.FSx.IQSystem(False))
         End Function
 
         Public Function IsQuestionable(ByRef Connection As cVIF, ByVal bDoMeasurement As Boolean) As String()

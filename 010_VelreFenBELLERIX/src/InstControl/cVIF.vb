@@ -739,8 +739,9 @@ Namespace InstControl
                     ' VIFSCPIError is raised.
                     PollErrors(ErrorText, False, True)
                 End If
-                'Set Timeout
-                If Not ProcessVISACall(vi.SetAttribute(MyDevice.Handle, eVI_ATTR.TMO_VALUE, Me.TimeOut)) Then Return False
+                'Set Timeout (a failure falls through to the reset of both handles below, so that a
+                ' session that did not open is not reported as open)
+                If Not ProcessVISACall(vi.SetAttribute(MyDevice.Handle, eVI_ATTR.TMO_VALUE, Me.TimeOut)) Then ContinueOpen = False
 
                 Connected = True
 
@@ -1019,7 +1020,7 @@ Namespace InstControl
                 Return False
             End If
 
-            MyDevice.LastCommand = Command()
+            MyDevice.LastCommand = Header
 
             ' The sync suffixes go into the tail after the data. The termination character is
             ' appended last so it ends the whole message.
