@@ -104,6 +104,7 @@ Namespace Global.VelreFen.BELLERIX.Tests
             Registry.CurrentUser.DeleteSubKeyTree(SubKey, False)
             Registry.SetValue(Root, "DEVICE1", "GPIB::20")
             Registry.SetValue(Root, "USAGE1", "SA")
+            Registry.SetValue(Root, "DEVICE2", "TCPIP::other")
             Dim f As New frmInstConfig
             Try
                 Xunit.Assert.NotNull(f.Icon)
@@ -112,12 +113,11 @@ Namespace Global.VelreFen.BELLERIX.Tests
                 Application.DoEvents()
                 Dim Grid As DataGridView = Ctl(Of DataGridView)(f, "dgvInstMap")
                 Dim Composed As TextBox = Ctl(Of TextBox)(f, "tbCompleteVISARsc")
-                Xunit.Assert.Equal(New String() {"GPIB::20"}, f.VISARscList)
+                Xunit.Assert.Equal(New String() {"GPIB::20", "TCPIP::other"}, f.VISARscList)
                 Xunit.Assert.Equal("SA", CStr(Grid.Rows(0).Cells("AssignedAs").Value))
                 Xunit.Assert.Equal("GPIB::20", f("SA"))
                 Xunit.Assert.Equal("", f("SG"))
                 Xunit.Assert.Null(f("XX"))
-                Xunit.Assert.Equal("GPIB::20", Composed.Text)   ' the selected row, parsed back
 
                 Ctl(Of ComboBox)(f, "cbInterfaceType").SelectedIndex = 1
                 Ctl(Of ComboBox)(f, "cbInterfaceNumber").SelectedIndex = 1
@@ -126,22 +126,24 @@ Namespace Global.VelreFen.BELLERIX.Tests
                 Xunit.Assert.Equal("TCPIP1::myhost::inst0", Composed.Text)
                 Ctl(Of Button)(f, "btnAddInstrument").PerformClick()
                 Ctl(Of Button)(f, "btnAddInstrument").PerformClick()  ' already listed: nothing written
-                Xunit.Assert.Equal("TCPIP1::myhost::inst0", Registry.GetValue(Root, "DEVICE2", Nothing))
-                Xunit.Assert.Null(Registry.GetValue(Root, "DEVICE3", Nothing))
-                Xunit.Assert.Equal(New String() {"GPIB::20", "TCPIP1::myhost::inst0"}, f.VISARscList)
+                Xunit.Assert.Equal("TCPIP1::myhost::inst0", Registry.GetValue(Root, "DEVICE3", Nothing))
+                Xunit.Assert.Null(Registry.GetValue(Root, "DEVICE4", Nothing))
+                Xunit.Assert.Equal(New String() {"GPIB::20", "TCPIP::other", "TCPIP1::myhost::inst0"}, f.VISARscList)
 
                 ' Selecting a row parses it; a TCPIP row without digits resets the interface number.
-                Grid.CurrentCell = Grid.Rows(1).Cells(0)
+                Grid.CurrentCell = Grid.Rows(2).Cells(0)
                 Xunit.Assert.Equal("TCPIP1::myhost::inst0", Composed.Text)
+                Grid.CurrentCell = Grid.Rows(1).Cells(0)
+                Xunit.Assert.Equal("TCPIP::other", Composed.Text)
                 Ctl(Of Button)(f, "btnRemoveInstrument").PerformClick()
                 Xunit.Assert.Equal("", Registry.GetValue(Root, "DEVICE2", Nothing))
-                Xunit.Assert.Equal(New String() {"GPIB::20"}, f.VISARscList)
+                Xunit.Assert.Equal(New String() {"GPIB::20", "TCPIP1::myhost::inst0"}, f.VISARscList)
 
                 Ctl(Of Button)(f, "btnCheckAvailableInstruments").PerformClick()
-                Dim Id As String = CStr(Grid.Rows(0).Cells("InstrumentID").Value)
+                Dim Ids As String() = {CStr(Grid.Rows(0).Cells("InstrumentID").Value), CStr(Grid.Rows(1).Cells("InstrumentID").Value)}
                 Dim Status As Color = Ctl(Of Label)(f, "lbAllInstStatus").BackColor
-                If Not InstControl.cVIF.VISAInstalled Then Xunit.Assert.Equal("--NOT CONNECTED--", Id)
-                Xunit.Assert.Equal(If(Id = "--NOT CONNECTED--", Color.Red, Color.LimeGreen), Status)
+                If Not InstControl.cVIF.VISAInstalled Then Xunit.Assert.Equal(New String() {"--NOT CONNECTED--", "--NOT CONNECTED--"}, Ids)
+                Xunit.Assert.Equal(If(Ids.Contains("--NOT CONNECTED--"), Color.Red, Color.LimeGreen), Status)
             Finally
                 f.Close()
                 Registry.CurrentUser.DeleteSubKeyTree("Software\Bellefen&Prisator", False)
