@@ -96,7 +96,8 @@ Namespace Global.VelreFen.BELLERIX.Tests
         End Sub
 
         ' J3, J4: pool and roles from the registry, composing, parsing, Add/Remove in the registry, and the
-        ' connection check (without VISA every row is "--NOT CONNECTED--" and the status turns red).
+        ' connection check (without VISA every row is "--NOT CONNECTED--" and the status turns red; with the VISA
+        ' stand-in on LD_LIBRARY_PATH every row shows its *IDN? reply and the status turns green).
         <Xunit.Fact>
         Public Sub UI_InstConfig_PoolRolesComposeAndCheck()
             Const Root As String = "HKEY_CURRENT_USER\Software\Bellefen&Prisator\InstrumentPool"
@@ -142,8 +143,13 @@ Namespace Global.VelreFen.BELLERIX.Tests
                 Ctl(Of Button)(f, "btnCheckAvailableInstruments").PerformClick()
                 Dim Ids As String() = {CStr(Grid.Rows(0).Cells("InstrumentID").Value), CStr(Grid.Rows(1).Cells("InstrumentID").Value)}
                 Dim Status As Color = Ctl(Of Label)(f, "lbAllInstStatus").BackColor
-                If Not InstControl.cVIF.VISAInstalled Then Xunit.Assert.Equal(New String() {"--NOT CONNECTED--", "--NOT CONNECTED--"}, Ids)
-                Xunit.Assert.Equal(If(Ids.Contains("--NOT CONNECTED--"), Color.Red, Color.LimeGreen), Status)
+                If InstControl.cVIF.VISAInstalled Then      ' the VISA stand-in (stubs/visa) answers *IDN? at every address
+                    Xunit.Assert.All(Ids, Sub(Id) Xunit.Assert.Contains(",", Id))
+                    Xunit.Assert.Equal(Color.LimeGreen, Status)
+                Else
+                    Xunit.Assert.Equal(New String() {"--NOT CONNECTED--", "--NOT CONNECTED--"}, Ids)
+                    Xunit.Assert.Equal(Color.Red, Status)
+                End If
             Finally
                 f.Close()
                 Registry.CurrentUser.DeleteSubKeyTree("Software\Bellefen&Prisator", False)
