@@ -163,7 +163,7 @@ Public Class SlapdServer
     End Property
 
     Private Shared Function Script(args As String) As String
-        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim dir As String = Path.GetDirectoryName(GetType(SlapdServer).Assembly.Location)
         Do Until File.Exists(Path.Combine(dir, "tests/ldap/start-slapd.sh"))
             dir = Path.GetDirectoryName(dir.TrimEnd("/"c))
         Loop
