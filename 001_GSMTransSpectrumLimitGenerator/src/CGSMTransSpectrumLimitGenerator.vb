@@ -137,7 +137,7 @@ Public Class CGSMTransSpectrumLimitGenerator
                 ElseIf FrequencyBand = EFrequencyBand.DCS1800 Then
                     ' line with GSM/DCS1800 according to GSM05.05 - Table 6 col 2-3
                     LwrEndPSL_dbm = Double.MinValue : UprEndPSL_dbm = 20
-                    ' Up to 32 dBm this table matches the DCS_PCS1900 one value for value. They
+                    ' Up to 32 dBm this table matches the PCS1900 one value for value. They
                     ' differ only in the top bands: this one is fixed above 33 dBm, the other
                     ' above 36 dBm.
                     If (SlotPower > LwrEndPSL_dbm And SlotPower <= UprEndPSL_dbm) Then
@@ -203,7 +203,7 @@ Public Class CGSMTransSpectrumLimitGenerator
                 Else
                     'Get GSM with GSM900 according to GSM05.05 - Table 1 col 2-4
                     Dim lwrPSL, uprPSL As Double 'lower end PSL, upper end PSL
-                    ' Every band other than DCS_PCS1900 and E_GSM_DCS1800 takes this table, not
+                    ' Every band other than PCS1900 and DCS1800 takes this table, not
                     ' only GSM900. Its edges sit 1 dB above the DCS ones (21, 23, up to 39). Only
                     ' the 400 kHz limit keeps rising above 33 dBm, reaching -13 from 39 dBm on.
                     lwrPSL = Double.MinValue : uprPSL = 21

@@ -39,8 +39,8 @@ Namespace FileIO
 							s = s.Substring(0, s.Length - 1)
 							RecSplit = {}
 							RecMulti = 1
-							' The leading minus is removed first; otherwise the split on "-" would
-							' put an empty string in the first field.
+							' The leading minus is removed first and kept as the sign of the real part;
+							' the split then cuts before the sign of the imaginary part (not an exponent's).
 							If s.StartsWith("-") Then
 								s = s.Substring(1)
 								RecMulti = -1

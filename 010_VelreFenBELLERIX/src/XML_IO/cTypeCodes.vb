@@ -3,7 +3,7 @@ Namespace XML_IO
     ''' <summary>
     ''' Element and attribute names shared by the result writer (cXMLResultWriter) and the
     ''' readers (cResultDB, cSingleResult). The value attribute "V", the type attribute "T", the
-    ''' elements "A" and "R" and the plain type codes (s, i, l, f, d) are literals in the callers.
+    ''' elements "A" and "R" and the plain type codes (s, i, l, f, d, and S for text) are literals in the callers.
     ''' </summary>
     Public Class cTypeCodes
 
