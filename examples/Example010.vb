@@ -37,5 +37,15 @@ Module Example010
             VelreFen.BELLERIX.StringOp.ValToString.Convert(30000, VelreFen.BELLERIX.StringOp.ePredefFormats.Hz),
             VelreFen.BELLERIX.StringOp.StringToVal.ToDouble("2 kHz", "Hz"),
             VelreFen.BELLERIX.StringOp.StringToVal.ToSingle("abc"))
+
+        ' An I/Q recording written as IQ-TAR and read back
+        Dim TarFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "Example010.iq.tar")
+        VelreFen.BELLERIX.FileIO.cIQTAR.SaveIQData(TarFile, "Example010", 1000000.0, "", New Single() {1, 0, -1}, New Single() {0, 1, 0})
+        Dim Recording As New VelreFen.BELLERIX.FileIO.cIQTAR(TarFile)
+        Dim ReadI() As Single = Nothing, ReadQ() As Single = Nothing
+        Recording.ExtractIQData(1, ReadI, ReadQ)
+        Console.WriteLine("IQ-TAR: {0} channel at {1} Hz, I = {2}, Q = {3}", Recording.Channels, Recording.Clock,
+            String.Join(" ", ReadI), String.Join(" ", ReadQ))
+        IO.File.Delete(TarFile)
     End Sub
 End Module
