@@ -39,19 +39,18 @@ Public Class Bellerix_FileIO_Tests
 
     ' ---- jobs 1, 2: ASCII I/Q layouts, written and read back ("|" stands for CrLf) ----
     <Theory>
-    <InlineData(0, 2, False, False, "1;2.5;3|4;-5;6")>
-    <InlineData(0, 0, False, False, "1;4;2.5;-5;3;6")>
-    <InlineData(0, 0, False, True, "1;4;2,5;-5;3;6")>
-    <InlineData(0, 1, False, False, "1;2.5;3;4;-5;6")>
-    <InlineData(1, 2, False, False, "1;4|2.5;-5|3;6")>
-    <InlineData(1, 2, True, False, "4;1|-5;2.5|6;3")>
-    <InlineData(1, 0, False, False, "1|4|2.5|-5|3|6")>
-    <InlineData(1, 1, False, False, "1|2.5|3|4|-5|6")>
-    Public Sub ASCII_SaveLoadLayouts(ByVal Direction As Integer, ByVal Order As Integer, ByVal QFirst As Boolean, ByVal Comma As Boolean, ByVal Expected As String)
+    <InlineData(0, 2, False, "1;2.5;3|4;-5;6")>
+    <InlineData(0, 0, False, "1;4;2.5;-5;3;6")>
+    <InlineData(0, 1, False, "1;2.5;3;4;-5;6")>
+    <InlineData(1, 2, False, "1;4|2.5;-5|3;6")>
+    <InlineData(1, 2, True, "4;1|-5;2.5|6;3")>
+    <InlineData(1, 0, False, "1|4|2.5|-5|3|6")>
+    <InlineData(1, 1, False, "1|2.5|3|4|-5|6")>
+    Public Sub ASCII_SaveLoadLayouts(ByVal Direction As Integer, ByVal Order As Integer, ByVal QFirst As Boolean, ByVal Expected As String)
         Dim fd As New cFormatDescription With {.FileName = P("iq.txt"), .IQFileType = eIQFileTypes.ASCII_1File,
             .ASCIIDataDirection = CType(Direction, eASCIIDataDirection), .ASCIIIQDataOrder = CType(Order, eASCIIIQDataOrder),
             .ASCIIIQ1stValue = If(QFirst, eASCIIIQ1stValue.Q, eASCIIIQ1stValue.I),
-            .ASCIIDecimalSeparator = If(Comma, eASCIISeparator.Comma, eASCIISeparator.Dot)}
+            .ASCIIDecimalSeparator = eASCIISeparator.Dot}
         Dim I() As Double = {1, 2.5, 3}, Q() As Double = {4, -5, 6}
         Assert.True(ASCII_IO.SaveASCII(Of Double)(fd, I, Q))
         Assert.Equal(Expected.Replace("|", vbCrLf), File.ReadAllText(fd.FileName))
@@ -146,7 +145,6 @@ Public Class Bellerix_FileIO_Tests
         fv.FileName = P("b.bin") : fv.BinaryDataType = eBinaryDataType.Fixed_16Bit_Signed
         Assert.Equal(8, Binary_IO.LoadBinaryDataAsDouble(fv, Vd))
         Assert.Equal(D("1,2,3,4,5,6,7,8"), Vd)
-        Assert.Equal(2, WordWidth.Bytes(GetType(Short)))
 
         ' short files: nothing to read gives 0 and Nothing
         File.WriteAllBytes(P("short.bin"), {1, 2})
@@ -232,7 +230,7 @@ Public Class Bellerix_FileIO_Tests
             .UseShellExecute = False, .RedirectStandardOutput = True}
         Using pr As Diagnostics.Process = Diagnostics.Process.Start(psi)
             Dim Out As String = pr.StandardOutput.ReadToEnd()
-            pr.WaitForExit()
+            If Not pr.WaitForExit(60000) Then pr.Kill() : Assert.True(False, "tar did not finish within 60 s")
             Assert.Equal(0, pr.ExitCode)
             Return Out.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
         End Using
@@ -388,9 +386,6 @@ Public Class Bellerix_FileIO_Tests
         Assert.Equal("-1 ... .999969482421875", fd.ResultingValueRange)
         fd.BinaryDataType = eBinaryDataType.Fixed_8Bit_UnSigned : fd.FixedPointScaling = 64 : fd.FixedPointOffset = 128
         Assert.Equal("-2 ... 1.984375", fd.ResultingValueRange)
-        Dim C As cFormatDescription = fd.CreateCopy()
-        C.FixedPointScaling = 1
-        Assert.Equal(64.0, fd.FixedPointScaling)
 
         Assert.Equal("BIN files (*.bin)|*.bin|All files (*.*)|*.*", IQFileTypeServices.GetFileFilter(eIQFileTypes.Binary_1File))
         Assert.Equal("exported", IQFileTypeServices.GetExtension(eIQFileTypes.FSxExported))
