@@ -229,10 +229,10 @@ Public Class Bellerix_FileIO_Tests
         Dim psi As New Diagnostics.ProcessStartInfo("tar", String.Join(" ", Args.Select(Function(a) """" & a & """"))) With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
         Using pr As Diagnostics.Process = Diagnostics.Process.Start(psi)
-            Dim Out As String = pr.StandardOutput.ReadToEnd()
+            Dim Out As Task(Of String) = pr.StandardOutput.ReadToEndAsync()
             If Not pr.WaitForExit(60000) Then pr.Kill() : Assert.True(False, "tar did not finish within 60 s")
             Assert.Equal(0, pr.ExitCode)
-            Return Out.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+            Return Out.Result.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
         End Using
     End Function
 

@@ -75,7 +75,9 @@ member: $USER
 LDIF
 slapadd -q -f "$DIR/slapd.conf" -l "$DIR/data.ldif"
 slapd -f "$DIR/slapd.conf" -h "ldap://127.0.0.1:$PORT/"
+UP=
 for i in $(seq 100); do
-  ldapwhoami -x -H "ldap://127.0.0.1:$PORT" -D "$USER" -w "$PASSWORD" >/dev/null 2>&1 && break; sleep 0.1
+  ldapwhoami -x -H "ldap://127.0.0.1:$PORT" -D "$USER" -w "$PASSWORD" >/dev/null 2>&1 && { UP=1; break; }; sleep 0.1
 done
+[ -n "$UP" ] || { echo "slapd did not answer on port $PORT" >&2; bash "$0" --stop "$DIR"; exit 1; }
 echo "$PASSWORD" > "$DIR/password"; echo "$PORT" > "$DIR/port"; echo "$PORT"
