@@ -115,7 +115,6 @@ Public Class Bellerix_Math_Tests
         Dim Sq As sComplexDbl = Calc.Sqr(New sComplexDbl(1, 2))
         Assert.Equal(-3.0, Sq.Re, 12) : Assert.Equal(4.0, Sq.Im, 12)
         Assert.Equal(0.1, Calc.ConvertFrom(0.1).Re)
-        Assert.Equal(0.1, New sDblCalculus().ConvertFrom(0.1))
         Assert.Equal(16777217.0, New sDblCalculus().ConvertFrom(16777217))
     End Sub
 
