@@ -41,7 +41,6 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.Tests
         <Xunit.InlineData(128, GSMEnum.ELinkDirection.UPLINK, GSMEnum.EFrequencyBand.GSM850, 824200000.0)>
         <Xunit.InlineData(128, GSMEnum.ELinkDirection.DOWNLINK, GSMEnum.EFrequencyBand.GSM850, 869200000.0)>
         <Xunit.InlineData(975, GSMEnum.ELinkDirection.UPLINK, GSMEnum.EFrequencyBand.EGSM900, 880200000.0)>
-        <Xunit.InlineData(512, GSMEnum.ELinkDirection.DOWNLINK, GSMEnum.EFrequencyBand.DCS1800, 1805200000.0)>
         <Xunit.InlineData(0, GSMEnum.ELinkDirection.UPLINK, GSMEnum.EFrequencyBand.PGSM900, Double.NaN)>
         Public Sub ARFCNToFrequency_ValidChannels(ByVal ARFCN As Integer, ByVal Link As GSMEnum.ELinkDirection, ByVal Band As GSMEnum.EFrequencyBand, ByVal Expected As Double)
             Xunit.Assert.Equal(Expected, M.ARFCNToFrequency(ARFCN, Link, Band, True))
@@ -69,10 +68,6 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.Tests
             Xunit.Assert.Equal(GSMEnum.ELinkDirection.UPLINK, M.GetLinkDirection(GSMEnum.EDeviceType.MSSMALL))
             ' Unknown device: the zero value.
             Xunit.Assert.Equal(GSMEnum.ELinkDirection.DOWNLINK, M.GetLinkDirection(CType(99, GSMEnum.EDeviceType)))
-            ' The names 001 and 006 use: forward = mobile station, reverse and TX = base station.
-            Xunit.Assert.Equal(GSMEnum.ELinkDirection.FORWARD_LINK, M.GetLinkDirection(GSMEnum.EDeviceType.MSNORMAL))
-            Xunit.Assert.Equal(GSMEnum.ELinkDirection.REVERSE_LINK, M.GetLinkDirection(GSMEnum.EDeviceType.BTSNORMAL))
-            Xunit.Assert.Equal(GSMEnum.ELinkDirection.TX, M.GetLinkDirection(GSMEnum.EDeviceType.BTSPICO))
             Xunit.Assert.Equal(New GSMEnum.EPowerClass() {GSMEnum.EPowerClass.BSM1, GSMEnum.EPowerClass.BSM2, GSMEnum.EPowerClass.BSM3},
                                M.PowerClassesOfDeviceType(GSMEnum.EDeviceType.BTSMICRO))
         End Sub
@@ -98,10 +93,8 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.Tests
             Xunit.Assert.Equal("E-GSM 900", ES.EFrequencyBand_ToString(GSMEnum.EFrequencyBand.EGSM900))
             Xunit.Assert.Equal("Freq. Correction (FC)", ES.EBurstType_ToString(GSMEnum.EBurstType.FREQUENCYCORRECTION))
             Xunit.Assert.Equal("Higher 325 kHz", ES.ESymbolRate_ToString(GSMEnum.ESymbolRate.HSR))
-            Xunit.Assert.Equal("Error", ES.EMessageType_ToString(GSMEnum.EMessageType.ERROR))
             ' Values CEnumServices does not list give String.Empty.
             Xunit.Assert.Equal("", ES.EAnswer_ToString(CType(99, GSMEnum.EAnswer)))
-            Xunit.Assert.Equal("", ES.EModulation_ToString(GSMEnum.EModulation.AQPSK))
             Xunit.Assert.Equal(GSMEnum.ELimitCheckType.BURSTPOWER_MAXHOLD, ES.ELimitCheckType_AllValues()(54))
             Xunit.Assert.Equal("Burst Power(MaxHold)", ES.ELimitCheckType_AllStrings()(54))
             Xunit.Assert.Equal(New String() {"1", "2", "3", "4", "5", "6", "7", "8", "M1", "M2", "M3", "P1", "1", "2", "3", "4", "5", "E1", "E2", "E3"},

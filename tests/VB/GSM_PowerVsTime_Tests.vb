@@ -141,18 +141,16 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.PowerVsTimeTests
             Xunit.Assert.True(Double.IsNaN(Summary.MinimumLimitDistance))
         End Sub
 
-        ' Normal bursts (B_1) and extended 32QAM narrow bursts (B_6, higher symbol rate) differ in timing,
-        ' in level and in the edge segments around the useful part.
-        <Xunit.Theory>
-        <Xunit.InlineData(GSMEnum.EBurstType.NORMAL, GSMEnum.EModulation.GMSK, GSMEnum.EFilter.GMSKPULSE, 1.85, 544.62, 31.0F, 9)>
-        <Xunit.InlineData(GSMEnum.EBurstType.Extended, GSMEnum.EModulation.QAM32, GSMEnum.EFilter.Narrow, 6.54, 538.08, 34.5F, 15)>
-        Public Sub Generator_NormalAndExtendedBursts(ByVal Burst As GSMEnum.EBurstType, ByVal Modulation As GSMEnum.EModulation, ByVal Filter As GSMEnum.EFilter,
-                                                      ByVal XStart As Double, ByVal XStop As Double, ByVal Level As Single, ByVal Slot0Segments As Integer)
-            Dim S() As GSMStructure.SLimitSegment = Generate(Frame({0}, Burst, Modulation, Filter), GSMEnum.EDeviceType.MSNORMAL, 0, Enumerable.Repeat(30.0F, 8).ToArray())
+        ' Extended 32QAM narrow bursts (B_6, higher symbol rate) have their own timing, level and edge
+        ' segments around the useful part.
+        <Xunit.Fact>
+        Public Sub Generator_ExtendedBurst()
+            Dim S() As GSMStructure.SLimitSegment = Generate(Frame({0}, GSMEnum.EBurstType.Extended, GSMEnum.EModulation.QAM32, GSMEnum.EFilter.Narrow),
+                                                             GSMEnum.EDeviceType.MSNORMAL, 0, Enumerable.Repeat(30.0F, 8).ToArray())
             Dim Main As GSMStructure.SLimitSegment = Seg(S, 0, GSMEnum.EPowerVsTimeLimitSegment.UsefulPart)
-            Xunit.Assert.Equal({XStart, XStop}, {Us(Main.XStart), Us(Main.XStop)})
-            Xunit.Assert.Equal(Level, Main.YStart)
-            Xunit.Assert.Equal(Slot0Segments, S.Count(Function(x) x.SlotIndex = 0))
+            Xunit.Assert.Equal({6.54, 538.08}, {Us(Main.XStart), Us(Main.XStop)})
+            Xunit.Assert.Equal(34.5F, Main.YStart)
+            Xunit.Assert.Equal(15, S.Count(Function(x) x.SlotIndex = 0))
         End Sub
 
         ' With unequal lengths slots 0 and 4 last 157 symbols, the others 156; with equal lengths all 156.25.

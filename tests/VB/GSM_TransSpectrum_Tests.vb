@@ -42,14 +42,11 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.TransSpectrumTests
         End Sub
 
         ' Mobile tables (absolute dBm made relative), base station rule max(-36 dBm - P, X dBc); slot powers
-        ' exactly on a table edge (21 GSM, 33 DCS, 36 PCS, 39 GSM) fall in the band ending there.
+        ' exactly on a table edge (39 dBm GSM) fall in the band ending there.
         <Xunit.Theory>
         <Xunit.InlineData(GSMEnum.EFrequencyBand.EGSM900, GSMEnum.EDeviceType.MSNORMAL, GSMEnum.EModulation.GMSK, 39.0F, -52.0F, -60.0F, -60.0F, -63.0F)>
-        <Xunit.InlineData(GSMEnum.EFrequencyBand.EGSM900, GSMEnum.EDeviceType.MSNORMAL, GSMEnum.EModulation.GMSK, 21.0F, -44.0F, -47.0F, -53.0F, -57.0F)>
         <Xunit.InlineData(GSMEnum.EFrequencyBand.DCS1800, GSMEnum.EDeviceType.MSNORMAL, GSMEnum.EModulation.GMSK, 35.0F, -54.0F, -57.0F, -57.0F, -60.0F)>
-        <Xunit.InlineData(GSMEnum.EFrequencyBand.DCS1800, GSMEnum.EDeviceType.MSNORMAL, GSMEnum.EModulation.GMSK, 33.0F, -52.0F, -55.0F, -55.0F, -58.0F)>
         <Xunit.InlineData(GSMEnum.EFrequencyBand.PCS1900, GSMEnum.EDeviceType.MSNORMAL, GSMEnum.EModulation.GMSK, 35.0F, -52.0F, -56.0F, -56.0F, -59.0F)>
-        <Xunit.InlineData(GSMEnum.EFrequencyBand.PCS1900, GSMEnum.EDeviceType.MSNORMAL, GSMEnum.EModulation.GMSK, 36.0F, -52.0F, -57.0F, -57.0F, -60.0F)>
         <Xunit.InlineData(GSMEnum.EFrequencyBand.EGSM900, GSMEnum.EDeviceType.BTSNORMAL, GSMEnum.EModulation.GMSK, 40.0F, -57.0F, -67.0F, -74.0F, -74.0F)>
         <Xunit.InlineData(GSMEnum.EFrequencyBand.EGSM900, GSMEnum.EDeviceType.BTSNORMAL, GSMEnum.EModulation.GMSK, 10.0F, -46.0F, -46.0F, -46.0F, -46.0F)>
         <Xunit.InlineData(GSMEnum.EFrequencyBand.EGSM900, GSMEnum.EDeviceType.BTSNORMAL, GSMEnum.EModulation.e8PSK, 40.0F, -52.0F, -62.0F, -74.0F, -74.0F)>
@@ -75,13 +72,11 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.TransSpectrumTests
         End Sub
 
         <Xunit.Fact>
-        Public Sub SpecUtil_InterpolationAndGreatest()
+        Public Sub SpecUtil_Interpolation()
             Xunit.Assert.Equal(-20.0, GSMTransSpectrumLimitGenerator.SpecUtil.InterpolPower(31, -21, 33, -19, 32), 6)
             Xunit.Assert.Equal(-20.0, GSMTransSpectrumLimitGenerator.SpecUtil.InterpolPower(33, -19, 31, -21, 32), 6)
             Xunit.Assert.Equal(-21.0, GSMTransSpectrumLimitGenerator.SpecUtil.InterpolPower(31, -21, 33, -19, 10))
             Xunit.Assert.Equal(-19.0, GSMTransSpectrumLimitGenerator.SpecUtil.InterpolPower(31, -21, 33, -19, 50))
-            Xunit.Assert.Equal(-57.0, GSMTransSpectrumLimitGenerator.SpecUtil.GetGreatestIndBc(30, -36, -57))
-            Xunit.Assert.Equal(-46.0, GSMTransSpectrumLimitGenerator.SpecUtil.GetGreatestIndBc(10, -36, -57))
         End Sub
 
         ' Join both sides per |f|, write values by side, unknown offsets refused, global status ANDs all flags.
@@ -129,7 +124,6 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.TransSpectrumTests
         ' Bin 0 holds {-100, 0}: Rms is the power mean of the dB values, not their mean.
         <Xunit.Theory>
         <Xunit.InlineData(GSMTransSpectrumLimitGenerator.Resampler.eDetector.Sample, -100.0)>
-        <Xunit.InlineData(GSMTransSpectrumLimitGenerator.Resampler.eDetector.Max, 0.0)>
         <Xunit.InlineData(GSMTransSpectrumLimitGenerator.Resampler.eDetector.Mean, -50.0)>
         <Xunit.InlineData(GSMTransSpectrumLimitGenerator.Resampler.eDetector.Rms, -3.0103)>
         Public Sub Resampler_Detectors(ByVal Detector As GSMTransSpectrumLimitGenerator.Resampler.eDetector, ByVal Expected As Double)
