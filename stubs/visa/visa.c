@@ -226,7 +226,7 @@ static void command1(inst_t *d, char *c, int len, char *path) {
   if (*hdr == '*') {                                  /* common commands */
     for (char *p = hdr; *p; p++) *p = toupper((unsigned char)*p);
     if (!strcmp(hdr, "*IDN") && q) { char b[200];
-      snprintf(b, 200, "%s,%s,%s,%s", VENDOR, model(d), d->gen ? "1141.2005k02/100001" : "1155.5001k26/100001", d->gen ? "1.60" : "4.75"); outs(d, b); }
+      snprintf(b, 200, "%s,%s,%s,%s", VENDOR, model(d), "000000/000", d->gen ? "1.60" : "4.75"); outs(d, b); }
     else if (!strcmp(hdr, "*OPT") && q) outs(d, d->gen ? env("VISA_STUB_GEN_OPT", "SMU-B9,SMU-B10,SMU-B13,SMU-K40") : env("VISA_STUB_OPT", "B4,B25,B72,K70"));
     else if (!strcmp(hdr, "*OPC")) { if (q) outs(d, "1"); else d->esr |= 1; }
     else if (!strcmp(hdr, "*RST")) defaults(d);
@@ -258,10 +258,10 @@ static void command1(inst_t *d, char *c, int len, char *path) {
     else if (!strcmp(key, "STAT:QUES:POW:COND")) outf(d, "%.0f", powcond(d));
     else if (!strcmp(key, "STAT:QUES:FREQ:COND")) outf(d, "%.0f", getd(d, d->gen ? "FREQ" : "FREQ:CENT") > fmax_of(d));
     else if (!strcmp(key, "DIAG:SERV:HWIN")) { char b[200]; int n = strcspn(model(d), "0123456789 -");
-      snprintf(b, 200, "\"%.*s|100001|1130.2396.02|4.75\",\"RF_ATT|100002|1130.2000.02|1.0\",\"IF_FILTER|100003|1130.2100.02|1.0\"", n, model(d)); outs(d, b); }
+      snprintf(b, 200, "\"%.*s|000001|0000.0001.00|4.75\",\"RF_ATT|000002|0000.0002.00|1.0\",\"IF_FILTER|000003|0000.0003.00|1.0\"", n, model(d)); outs(d, b); }
     else if (!strcmp(key, "DIAG:SERV:SFUN")) { const char *s = strstr(arg, "SELFTEST"); int ch = s ? atoi(s + 8) : 0; outf(d, "%.4f", 0.5 * ch + 0.001 * getd(d, "INP:ATT")); }
-    else if (!strcmp(key, "DIAG:BGIN:CAT")) outs(d, "BBMB1,BAR1,DACIF1,SYNEX1");
-    else if (!strcmp(key, "DIAG:BGIN")) { char b[240]; snprintf(b, 240, "\"%s|1141.%04d.02|%06d|1.0\"", name, (int)strlen(name) * 100, 100000 + (int)strlen(name)); outs(d, b); }
+    else if (!strcmp(key, "DIAG:BGIN:CAT")) outs(d, "MAINBOARD1,ATTENUATOR1,DAC1,SYNTH1");
+    else if (!strcmp(key, "DIAG:BGIN")) { char b[240]; snprintf(b, 240, "\"%s|0000.%04d.00|%06d|1.0\"", name, (int)strlen(name), (int)strlen(name)); outs(d, b); }
     else if (*arg && dflt_range(key, &lo, &hi, d) && (!strncasecmp(arg, "MIN", 3) || !strncasecmp(arg, "MAX", 3))) outf(d, "%.12g", toupper((unsigned char)arg[1]) == 'I' ? lo : hi);
     else { const char *s = getv(d, key); if (!s) s = "0";
       int ok; num(s, &ok); if (ok || !*s) outs(d, *s ? s : "\"\""); else if (*s == '\'' || *s == '"') { char b[240]; unquote(s, name, 200); snprintf(b, 240, "\"%s\"", name); outs(d, b); } else outs(d, s); }

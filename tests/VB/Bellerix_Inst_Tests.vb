@@ -301,8 +301,8 @@ Public Class Bellerix_Inst_Tests
         Assert.Equal(30, AnswerParser.FSx_ModelIDFromIDN("x,FSP-30,1"))
         Assert.Equal(eInstrument.SMU, AnswerParser.SMx_InstTypeFromIDNQuery("Rohde&Schwarz,SMU200A,1,2"))
         Assert.Equal(eInstrument.FSQ, AnswerParser.FSx_InstTypeFromOPTQuery("""FSQ|1|2"",""RF|3|4"""))
-        Assert.Equal("100001", AnswerParser.FSx_GetSerialNumber("R&S,FSQ26,1155.5001k26/100001,4.75"))
-        Assert.Equal("4.75", AnswerParser.FSx_GetFwVersion("R&S,FSQ26,1155.5001k26/100001,4.75"))
+        Assert.Equal("123456", AnswerParser.FSx_GetSerialNumber("R&S,FSQ26,0000.0000k00/123456,4.75"))
+        Assert.Equal("4.75", AnswerParser.FSx_GetFwVersion("R&S,FSQ26,0000.0000k00/123456,4.75"))
         Dim hw() As sHWInfo = AnswerParser.FSx_DIAG_SERV_HWIN("""A|1"",""B|2"",")
         Assert.Equal(2, hw.Length)
         Assert.Equal({"A", "B"}, hw.Select(Function(h) h.Name).ToArray)
@@ -397,8 +397,8 @@ Public Class Bellerix_Inst_Tests
             Assert.Equal(wv, File.ReadAllBytes(local))
             ' board list
             Dim boards = SMxMacros.BGInfoList(gen)
-            Assert.Equal({"BBMB1", "BAR1", "DACIF1", "SYNEX1"}, boards.Keys.ToArray)
-            Assert.StartsWith("""BBMB1|", boards("BBMB1"))
+            Assert.Equal({"MAINBOARD1", "ATTENUATOR1", "DAC1", "SYNTH1"}, boards.Keys.ToArray)
+            Assert.StartsWith("""MAINBOARD1|", boards("MAINBOARD1"))
         Finally
             File.Delete(local)
             gen.CloseDevice()
