@@ -3,7 +3,7 @@
 Module Example001
     Public Sub Run()
         Dim Gen As GSMTransSpectrumLimitGenerator.IGSMTransSpectrumLimitGenerator = New GSMTransSpectrumLimitGenerator.CGSMTransSpectrumLimitGenerator()
-        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleFrame.GMSKFrame(False)
+        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleShared.GMSKFrame(False)
         Dim Points() As VelreFen.GSMPlusPlusTypes.GSMStructure.SModTransSpectrumAtom = Nothing
 
         Console.WriteLine("== Example001 (GSMTransSpectrumLimitGenerator)")

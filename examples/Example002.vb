@@ -5,7 +5,7 @@
 ' summary (position = sample index).
 Module Example002
     Public Sub Run()
-        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleFrame.GMSKFrame(True)
+        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleShared.GMSKFrame(True)
         Dim Powers() As Single = {30, 30, 30, 30, 30, 30, 30, 30}
         Dim Starts() As Single = {Single.NaN, Single.NaN, Single.NaN, Single.NaN, Single.NaN, Single.NaN, Single.NaN, Single.NaN}
         Dim Upper, Lower As VelreFen.GSMPlusPlusTypes.GSMStructure.SLimitLine

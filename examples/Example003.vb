@@ -3,7 +3,7 @@
 Module Example003
     Public Sub Run()
         Dim Screen As GSMPrepareScrnModSpectrumList.IGSMPrepareScrnModSpectrumList = New GSMPrepareScrnModSpectrumList.CGSMPrepareScrnModSpectrumList()
-        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleFrame.GMSKFrame(False)
+        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleShared.GMSKFrame(False)
         Dim PosPowers() As Single = {-10, -40}
         Dim NegPowers() As Single = {-12, -25}
         Dim List As VelreFen.GSMPlusPlusTypes.GSMStructure.SScrnModAndTransSpectrumList = Nothing

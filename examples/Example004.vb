@@ -3,7 +3,7 @@
 Module Example004
     Public Sub Run()
         Dim Screen As GSMPrepareScrnModSpectrumGraph.IGSMPrepareScrnModSpectrumGraph = New GSMPrepareScrnModSpectrumGraph.CGSMPrepareScrnModSpectrumGraph()
-        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleFrame.GMSKFrame(False)
+        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleShared.GMSKFrame(False)
         Dim Current(1023) As Single, Average(1023) As Single
         For i As Integer = 0 To 1023
             Current(i) = -80 : Average(i) = -80
@@ -20,15 +20,7 @@ Module Example004
             Console.WriteLine("MS4 E-GSM 900, ref 30 dBm, FSP mode: {0} / {1} points, x from {2:F0} Hz step {3:F1} Hz",
                               .Current.Trace.Length, .Average.Trace.Length, .xStart, .xStep)
         End With
-        Dim Points As New List(Of String)
-        For i As Integer = 0 To Graph.UpperLimitLine.xValues.Length - 1
-            If Single.IsNaN(Graph.UpperLimitLine.xValues(i)) Then
-                Points.Add("|")
-            Else
-                Points.Add(String.Format("{0}:{1}", Graph.UpperLimitLine.xValues(i) / 1000, Graph.UpperLimitLine.yValues(i)))
-            End If
-        Next
-        Console.WriteLine("Limit line (kHz:dBm): {0}", String.Join(" ", Points))
+        Console.WriteLine("Limit line (kHz:dBm): {0}", ExampleShared.LimitLineText(Graph.UpperLimitLine))
         Console.WriteLine("Grid y {0} .. {1}, x {2} .. {3}", Graph.Grid.yGridAxis.MinimumString, Graph.Grid.yGridAxis.MaximumString,
                           Graph.Grid.xGridAxis.MinimumString, Graph.Grid.xGridAxis.MaximumString)
         Console.WriteLine("Current passed {0}, Average passed {1}, overall {2}", Graph.LimitCheckedAllTraces.Current.LimitCheckPassed,

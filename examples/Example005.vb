@@ -3,7 +3,7 @@
 Module Example005
     Public Sub Run()
         Dim Screen As GSMPrepareScrnTransSpectrumList.IGSMPrepareScrnTransSpectrumList = New GSMPrepareScrnTransSpectrumList.CGSMPrepareScrnTransSpectrumList()
-        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleFrame.GMSKFrame(False)
+        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleShared.GMSKFrame(False)
         Dim List As VelreFen.GSMPlusPlusTypes.GSMStructure.SScrnModAndTransSpectrumList = Nothing
 
         Console.WriteLine("== Example005 (GSMPrepareScrnTransSpectrumList)")

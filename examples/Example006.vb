@@ -3,7 +3,7 @@
 Module Example006
     Public Sub Run()
         Dim Gen As GSMModSpectrumLimitGenerator.IGSMModSpectrumLimitGenerator = New GSMModSpectrumLimitGenerator.CGSMModSpectrumLimitGenerator()
-        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleFrame.GMSKFrame(False)
+        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleShared.GMSKFrame(False)
         Dim MC As New VelreFen.GSMPlusPlusTypes.GSMStructure.SMultiCarrierConfig
         Dim Points() As VelreFen.GSMPlusPlusTypes.GSMStructure.SModTransSpectrumAtom = Nothing
 

@@ -4,7 +4,7 @@
 Module Example008
     Public Sub Run()
         Dim ES As New VelreFen.GSMPlusPlusTypes.GSMEnum.CEnumServices()
-        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleFrame.GMSKFrame(True)
+        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleShared.GMSKFrame(True)
         Dim Powers() As Single = {30, 30, 30, 30, 30, 30, 30, 30}
         Dim Starts() As Single = {Single.NaN, Single.NaN, Single.NaN, Single.NaN, Single.NaN, Single.NaN, Single.NaN, Single.NaN}
         Dim Upper, Lower As VelreFen.GSMPlusPlusTypes.GSMStructure.SLimitLine

@@ -3,7 +3,7 @@
 Module Example009
     Public Sub Run()
         Dim Screen As GSMPrepareScrnTransSpectrumGraph.IGSMPrepareScrnTransSpectrumGraph = New GSMPrepareScrnTransSpectrumGraph.CGSMPrepareScrnTransSpectrumGraph()
-        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleFrame.GMSKFrame(False)
+        Dim Frame As VelreFen.GSMPlusPlusTypes.GSMStructure.SFrameConfiguration = ExampleShared.GMSKFrame(False)
         Dim Current(1023) As Single, MaxHold(1023) As Single
         For i As Integer = 0 To 1023
             Current(i) = 0.00000001F : MaxHold(i) = 0.00000001F  ' -80 dBm
@@ -22,15 +22,7 @@ Module Example009
                                   If(Mode = VelreFen.GSMPlusPlusTypes.GSMEnum.ECompatibleMode.FSV, "FSV", "Curve (FSP)"),
                                   .Current.Trace.Length, .MaxHold.Trace.Length, .xStart, .xStep)
             End With
-            Dim Points As New List(Of String)
-            For i As Integer = 0 To Graph.UpperLimitLine.xValues.Length - 1
-                If Single.IsNaN(Graph.UpperLimitLine.xValues(i)) Then
-                    Points.Add("|")
-                Else
-                    Points.Add(String.Format("{0}:{1}", Graph.UpperLimitLine.xValues(i) / 1000, Graph.UpperLimitLine.yValues(i)))
-                End If
-            Next
-            Console.WriteLine("  Limit line (kHz:dBm): {0}", String.Join(" ", Points))
+            Console.WriteLine("  Limit line (kHz:dBm): {0}", ExampleShared.LimitLineText(Graph.UpperLimitLine))
             Console.WriteLine("  Grid y {0} .. {1}; Current passed {2}, MaxHold passed {3}, overall {4}",
                               Graph.Grid.yGridAxis.MinimumString, Graph.Grid.yGridAxis.MaximumString,
                               Graph.LimitCheckedAllTraces.Current.LimitCheckPassed, Graph.LimitCheckedAllTraces.MaxHold.LimitCheckPassed, Graph.LimitCheckPassed)
