@@ -386,7 +386,7 @@ Partial Public Class CGSMPowerVsTimeLimitGenerator
     ''' Takes the earliest finite XStart and the latest finite XStop of the slot's segments as
     ''' its FirstTime/LastTime. Infinite ends (guards, the Off mask) are skipped. A slot with
     ''' only such segments, or with Limits Nothing (out of scope), falls back to its useful
-    ''' part.
+    ''' part, shifted by the frame start like the segments.
     ''' </summary>
     Private Sub CalculateSlotBounds(ByVal SlotIdx As Integer)
         Dim fX1 As Single = Single.PositiveInfinity
@@ -415,13 +415,13 @@ Partial Public Class CGSMPowerVsTimeLimitGenerator
         If Not Single.IsPositiveInfinity(fX1) Then
             Slots(SlotIdx).Template.FirstTime = fX1
         Else
-            Slots(SlotIdx).Template.FirstTime = Slots(SlotIdx).Template.UsefulStart
+            Slots(SlotIdx).Template.FirstTime = Slots(SlotIdx).Template.UsefulStart + Config.TimeAtFrameStart
         End If
 
         If Not Single.IsNegativeInfinity(fX2) Then
             Slots(SlotIdx).Template.LastTime = fX2
         Else
-            Slots(SlotIdx).Template.LastTime = Slots(SlotIdx).Template.UsefulEnd
+            Slots(SlotIdx).Template.LastTime = Slots(SlotIdx).Template.UsefulEnd + Config.TimeAtFrameStart
         End If
 
     End Sub

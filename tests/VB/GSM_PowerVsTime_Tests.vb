@@ -19,10 +19,10 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.PowerVsTimeTests
 
         Private Shared Function Generate(ByVal F As GSMStructure.SFrameConfiguration, ByVal Device As GSMEnum.EDeviceType, ByVal MeasureSlot As Integer,
                                          ByVal Powers() As Single, Optional ByRef Upper As GSMStructure.SLimitLine = Nothing,
-                                         Optional ByRef Lower As GSMStructure.SLimitLine = Nothing) As GSMStructure.SLimitSegment()
+                                         Optional ByRef Lower As GSMStructure.SLimitLine = Nothing, Optional ByVal FrameStart As Single = 0) As GSMStructure.SLimitSegment()
             Dim Segments() As GSMStructure.SLimitSegment = Nothing
             Dim G As GSMPowerVsTimeLimitGenerator.IGSMPowerVsTimeLimitGenerator = New GSMPowerVsTimeLimitGenerator.CGSMPowerVsTimeLimitGenerator()
-            G.Calculate(F, GSMEnum.EFrequencyBand.EGSM900, Device, MeasureSlot, 0, Powers, Enumerable.Repeat(Single.NaN, 8).ToArray(), Upper, Lower, Segments)
+            G.Calculate(F, GSMEnum.EFrequencyBand.EGSM900, Device, MeasureSlot, FrameStart, Powers, Enumerable.Repeat(Single.NaN, 8).ToArray(), Upper, Lower, Segments)
             Return Segments
         End Function
 
@@ -177,6 +177,20 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.PowerVsTimeTests
             Xunit.Assert.Equal(50.0F, Seg(S, 1, GSMEnum.EPowerVsTimeLimitSegment.Guard1).YStart)
             Xunit.Assert.Equal(13.0F, Seg(S, 1, GSMEnum.EPowerVsTimeLimitSegment.Post30dB).YStart)
             Xunit.Assert.Equal(13.0F, Seg(S, 2, GSMEnum.EPowerVsTimeLimitSegment.UsefulPart).YStart)
+        End Sub
+
+        ' A frame start of 100 µs gives the same segments and line points as frame start 0, each 100 µs later,
+        ' off slots included.
+        <Xunit.Fact>
+        Public Sub Generator_FrameStartShiftsAllSegments()
+            Dim F As GSMStructure.SFrameConfiguration = Frame({2, 3}, GSMEnum.EBurstType.NORMAL, GSMEnum.EModulation.GMSK)
+            Dim Powers() As Single = {5, 5, 5, 7, 5, 5, 5, 5}
+            Dim Upper0, Upper100 As GSMStructure.SLimitLine
+            Dim S0() As GSMStructure.SLimitSegment = Generate(F, GSMEnum.EDeviceType.MSNORMAL, 2, Powers, Upper0)
+            Dim S100() As GSMStructure.SLimitSegment = Generate(F, GSMEnum.EDeviceType.MSNORMAL, 2, Powers, Upper100, FrameStart:=0.0001F)
+            Xunit.Assert.Equal(S0.Select(Function(x) (x.SlotIndex, x.PowerVsTimeLimitSegment, Us(x.XStart) + 100, Us(x.XStop) + 100)),
+                               S100.Select(Function(x) (x.SlotIndex, x.PowerVsTimeLimitSegment, Us(x.XStart), Us(x.XStop))))
+            Xunit.Assert.Equal(Upper0.xValues.Select(Function(x) Us(x) + 100), Upper100.xValues.Select(AddressOf Us))
         End Sub
 
     End Class
