@@ -64,12 +64,12 @@ Public Class CGSMPrepareScrnTransSpectrumList
         ' Readings are converted using the impedance chosen by InputImpedance. An unknown
         ' setting falls back to 50 ohm.
         TransSpectrumPositive = VelreFen.BELLERIX.Math.UnitConversion.ConvertPower( _
-                                (TransSpectrumPowerPositiveFrequencies), UnitConversion.ePower.UnitdBm, _
-                                UnitConversion.ePower.UnitDbm_Watt, GSMConstants.Impedance(InputImpedance))
+                                (TransSpectrumPowerPositiveFrequencies), UnitConversion.ePower.dBm, _
+                                UnitConversion.ePower.dBm, GSMConstants.Impedance(InputImpedance))
 
         TransSpectrumNegative = VelreFen.BELLERIX.Math.UnitConversion.ConvertPower( _
-                                (TransSpectrumPowerNegativeFrequencies), UnitConversion.ePower.UnitdBm, _
-                                UnitConversion.ePower.UnitDbm_Watt, GSMConstants.Impedance(InputImpedance))
+                                (TransSpectrumPowerNegativeFrequencies), UnitConversion.ePower.dBm, _
+                                UnitConversion.ePower.dBm, GSMConstants.Impedance(InputImpedance))
 
         '=========================================================
         ' Store the external attenuation in the reference levels

@@ -299,7 +299,7 @@ Public Class Bellerix_FileIO_Tests
         Assert.Equal(D("0.1,0.3"), T.ParameterMatrix(1, 1, cTouchStone.eFormatAspect.Real))
         Assert.Equal(D("0.2,0.4"), T.ParameterMatrix(1, 1, cTouchStone.eFormatAspect.Imaginary))
 
-        File.WriteAllLines(P("v2.s1p"), {"[Version] 2.0", "# GHZ S MA R 50", "[Number of Ports] 1", "[Network Data]", "1 0.5 10", "2 0.6 20"})
+        File.WriteAllLines(P("v2.s1p"), {"[Version] 2.0", "# GHZ S MA R 50", "[Number of Ports] 1", "[Network Data]", "1 0.5 10", "2 0.6 20", "[End]"})
         Assert.True(T.LoadFile(P("v2.s1p")))
         Assert.Equal(D("0.5,0.6"), T.ParameterMatrix(1, 1, cTouchStone.eFormatAspect.Magnitude))
         Assert.True(T.V2Parameters.Count > 0)
@@ -481,13 +481,15 @@ Public Class Bellerix_FileIO_Tests
         Dim OnNode As Xml.XmlNode = XMLParameterIO.AppendNode(Root, "On", True)
         XMLParameterIO.AppendNode(Root, "Dbg", CByte(2))
         XMLParameterIO.AppendNode(Root, "List", {"a", "b"})
+        XMLParameterIO.AppendNode(Root, "Unit", "Hz", "frequency unit")
         XMLParameterIO.InsertBefore(OnNode, "X")
         Doc.Save(P("cfg.xml"))
 
         Dim Doc2 As New Xml.XmlDocument
         Doc2.Load(P("cfg.xml"))
         Dim R As Xml.XmlNode = XMLParameterIO.GetRootNode(Doc2, "Cfg")
-        Assert.Equal("<Cfg ver=""3""><Freq>1.5</Freq><X /><On>1</On><Dbg>2</Dbg><List><List>a</List><List>b</List></List></Cfg>", R.OuterXml)
+        Assert.Equal("<Cfg ver=""3""><Freq>1.5</Freq><X /><On>1</On><Dbg>2</Dbg><List><List>a</List><List>b</List></List><Unit><!--frequency unit-->Hz</Unit></Cfg>", R.OuterXml)
+        Assert.Equal("Hz", XMLParameterIO.GetNodeString(R, "Unit"))
         Assert.Equal(3, XMLParameterIO.GetAttributeInteger(R, "ver"))
         Assert.Equal("1.5", XMLParameterIO.GetNodeString(R, "Freq"))
         Dim OnV As Boolean, Dbg As BX.InstControl.eVI_DebugMode, L() As String = Nothing, Missing As String = Nothing

@@ -490,7 +490,10 @@ Public Class Bellerix_Inst_Tests
         Assert.True(s.Measure(vif, i, q))
         Assert.Equal(3200, i.Length)
         Assert.Equal(0, vif.ReadInteger("TRAC:IQ:STAT?"))
+        s.Bandwidth = eIQBandwidth.BW_10MHz
         Assert.True(s.PrepareIQ(vif))
+        ' the bandwidth reaches the unit, picked from the FSQ's list
+        Assert.StartsWith("NORM,10000000Hz,32MHz,", vif.ReadString("TRAC:IQ:SET?"))
         Assert.True(s.DeactivateIQ(vif))
         Assert.Empty(s.IsQuestionable(vif))
         ' the largest depth the unit takes

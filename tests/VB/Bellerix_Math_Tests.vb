@@ -167,6 +167,10 @@ Public Class Bellerix_Math_Tests
         Near(D("0,-2"), BI, 0.000000001) : Near(D("1,0"), BQ, 0.000000001)
         Assert.Equal(System.Math.PI / 4, ArrayMath.Phase(1.0, 1.0), 9)
         Assert.Equal(0.7168147, ArrayMath.PhaseDeRotate(7), 6)
+        ' Unwrap folds by PI and carries the shift on to the later phases, past a second fold too.
+        Dim Folded() As Double = {0, 1.2, 2.4, 3.6 - System.Math.PI, 4.8 - System.Math.PI, 6.0 - System.Math.PI, 7.2 - 2 * System.Math.PI}
+        ArrayMath.Unwrap(Folded)
+        Near(D("0,1.2,2.4,3.6,4.8,6,7.2"), Folded)
     End Sub
 
     <Fact>
@@ -218,6 +222,12 @@ Public Class Bellerix_Math_Tests
         Assert.Equal(3.0102999566398121, UnitConversion.ConvertFromPowerRatio(2.0, UnitConversion.eLinear.dB), 12)
         Assert.Equal(-20.0, UnitConversion.ConvertFromVoltageRatio(0.1, UnitConversion.eLinear.dB), 6)
         Assert.Equal(180.0, UnitConversion.ConvertToDegree(System.Math.PI), 9)
+    End Sub
+
+    <Fact>
+    Public Sub UnitConversion_ePowerNames()
+        Assert.Equal("dBm", UnitConversion.ePower.dBm.ToString())
+        Assert.Equal("dBm", [Enum].GetName(GetType(UnitConversion.ePower), 0))
     End Sub
 
     <Fact>

@@ -328,9 +328,9 @@ Public Class cTouchStone
 
         ' Data Rows
         Do
-            ' Blank lines and "!" lines between records are skipped without taking a frequency
-            ' point.
-            If RawFile(Position).StartsWith("!") Or RawFile(Position).Trim.Length = 0 Then
+            ' Blank lines, "!" lines and bracketed keyword lines such as [End] between records are
+            ' skipped without taking a frequency point.
+            If RawFile(Position).StartsWith("!") Or RawFile(Position).StartsWith("[") Or RawFile(Position).Trim.Length = 0 Then
                 Position += 1
                 Continue Do
             End If

@@ -528,7 +528,7 @@ Namespace InstControl
                 PrepareIQ = .WriteString(InstCommand.FSx.IQSystem(True))
                 ' QueryOPC makes this command finish before the digital input commands below are
                 ' written.
-                PrepareIQ = .WriteString(InstCommand.FSx.IQConfig(eInstrument.Unknown, "", IQConfig), cVIF.eVIFSyncMethod.QueryOPC) And PrepareIQ
+                PrepareIQ = .WriteString(InstCommand.FSx.IQConfig(IntProp.SamplerModel, "", IQConfig), cVIF.eVIFSyncMethod.QueryOPC) And PrepareIQ
                 ' The digital I/Q input is only selected here. ConfRFFrontEnd writes nothing for
                 ' this source.
                 If IntProp.IQSampler.IQDataSource.Value = seSampleSource.eSampleSource.DigIQ Then

@@ -913,6 +913,7 @@ Public Module ArrayMath
     End Sub
 
     Sub Unwrap(ByRef Phase() As Double)
+        Dim Offset As Double = 0
         Dim LastValue As Double
         Dim Delta As Double
 
@@ -920,10 +921,13 @@ Public Module ArrayMath
 
         LastValue = Phase(0)
         For i As Integer = 1 To Phase.GetUpperBound(0)
+            Phase(i) += Offset
             Delta = Phase(i) - LastValue
             If Delta > System.Math.PI / 2 Then
+                Offset -= System.Math.PI
                 Phase(i) -= System.Math.PI
             ElseIf Delta < -(System.Math.PI / 2) Then
+                Offset += System.Math.PI
                 Phase(i) += System.Math.PI
             End If
             LastValue = Phase(i)

@@ -18,9 +18,6 @@ Namespace Math
             <Description("dBµV")> dBuV = 5
             <Description("Volt")> Volt = 6
             <Description("Volt²")> VoltSquare = 7
-            ' Other names for dBm, as the GSM list parts write it.
-            <Description("dBm")> UnitdBm = dBm
-            <Description("dBm")> UnitDbm_Watt = dBm
         End Enum
         Public Enum eLinear
             <Description("Linear")> Linear = 0

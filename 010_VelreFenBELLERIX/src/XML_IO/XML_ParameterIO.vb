@@ -493,12 +493,12 @@ Public Module XMLParameterIO
     Public Function AppendNode(ByRef Node As XmlNode, ByVal Name As String, ByVal Value As String, ByVal Comment As String) As XmlNode
         Dim MyNewNode As XmlNode
         MyNewNode = Node.OwnerDocument.CreateNode(XmlNodeType.Element, Name, String.Empty)
+        MyNewNode.InnerText = Value
         If IsNothing(Comment) = False Then
             If Comment.Length > 0 Then
-                MyNewNode.AppendChild(Node.OwnerDocument.CreateComment(Comment))
+                MyNewNode.PrependChild(Node.OwnerDocument.CreateComment(Comment))
             End If
         End If
-        MyNewNode.InnerText = Value
         Node.AppendChild(MyNewNode)
         Return MyNewNode
     End Function
