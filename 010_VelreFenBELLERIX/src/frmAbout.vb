@@ -93,7 +93,7 @@ Public Class frmAbout
 
         AddEntry("Memory information", "Physical memory", Utility.cCoreInformation.FormatMemory(My.Computer.Info.TotalPhysicalMemory))
         AddEntry("Memory information", "Physical memory free", Utility.cCoreInformation.FormatMemory(My.Computer.Info.AvailablePhysicalMemory))
-        AddEntry("Memory information", "This application consumes", Utility.cCoreInformation.FormatMemory(My.Application.Info.WorkingSet))
+        AddEntry("Memory information", "This application consumes", Utility.cCoreInformation.FormatMemory(System.Diagnostics.Process.GetCurrentProcess().WorkingSet64))
 
         ' IIf evaluates both branches; both are constants here, so this has no side effect.
         AddEntry("Remote control", "VISA installed", IIf(InstControl.cVIF.VISAInstalled, "YES", "NO"))

@@ -107,7 +107,7 @@ Public Class frmInstConfig
 
         cbInterfaceType.Items.Clear()
         ' RSIB is offered only when an RSIB driver is configured.
-        If Utility.cCoreInformation.MeasDrivers.RSIBDriver = String.Empty Then
+        If Utility.cCoreInformation.MeasDrivers.RSIBDriver = Utility.cCoreInformation.NotInstalled Then
             cbInterfaceType.Items.AddRange(New String() {"GPIB", "LAN (VXI-11)", "Free Entry"})
         Else
             cbInterfaceType.Items.AddRange(New String() {"GPIB", "LAN (VXI-11)", "LAN (RSIB)", "Free Entry"})
@@ -218,16 +218,23 @@ Public Class frmInstConfig
 
         'Check I/F
         If StringArr.Length = 1 Then
-            cbInterfaceType.SelectedIndex = 3
+            cbInterfaceType.SelectedIndex = cbInterfaceType.Items.Count - 1
             tbRSCParameter.Text = StringArr(0)
             InterpretationDone = True
         Else
             'GPIB
             If InterpretationDone Then
-                If StringArr(0).ToUpper = "GPIB" Then
+                If StringArr(0).ToUpper.StartsWith("GPIB") Then
                     cbInterfaceType.SelectedIndex = 0
-                    ' GPIB always resets the number to index 0, even for a prefix such as "GPIB1".
-                    cbInterfaceNumber.SelectedIndex = 0
+                    If StringArr(0).Length > 4 Then
+                        Try
+                            ' The digits after "GPIB" select the list index. Anything that does
+                            ' not convert falls back to index 0.
+                            cbInterfaceNumber.SelectedIndex = CInt(StringArr(0).Substring(4))
+                        Catch ex As Exception
+                            cbInterfaceNumber.SelectedIndex = 0
+                        End Try
+                    End If
                     If StringArr.GetUpperBound(0) >= 1 Then
                         tbRSCParameter.Text = StringArr(1)
                     End If
@@ -286,7 +293,7 @@ Public Class frmInstConfig
     ''' </summary>
     Private Sub RefreshVISARsc()
         Dim RefVISARsc As String = String.Empty
-        If cbInterfaceType.SelectedIndex <> 3 Then
+        If cbInterfaceType.Text <> "Free Entry" Then
             cbInterfaceNumber.Enabled = True
             tbSubSystem.Enabled = True
             Select Case cbInterfaceType.SelectedIndex

@@ -44,6 +44,7 @@ Public Class Bellerix_SCPI_Log_Tests
         Public WithEvents S As New cSCPI
         Public Received As New Concurrent.ConcurrentQueue(Of String)
         Public Source As eSrc = eSrc.Immediate
+        Public SetDelay As Integer = 0     ' ms a TRIG:SOUR setting takes
 
         Public Sub New()
             S.Port = FreePort()
@@ -62,6 +63,7 @@ Public Class Bellerix_SCPI_Log_Tests
             ElseIf C.IsQuery("TRIG:SOUR") Then
                 S.PushAnswer(Idx, C.GetBytesToSend(CType(Source, [Enum])))
             ElseIf C.IsSet("TRIG:SOUR") Then
+                Threading.Thread.Sleep(SetDelay)
                 Source = C.GetParameterEnum(Source)
             Else
                 S.PushError(Idx, New sSCPIError(-113, "Undefined header", C.FullCommand).GetBytesToSend())
@@ -159,6 +161,20 @@ Public Class Bellerix_SCPI_Log_Tests
                 Assert.Equal(1000000.0, Double.Parse(Ask(C2, "MEAS:FREQ?"), Globalization.CultureInfo.InvariantCulture))
                 Assert.Equal(2, D.S.RemoteClients.Count)
             End Using
+        End Using
+    End Sub
+
+    ' Commands and queries in one write are handled and answered one after the other, in the order
+    ' sent: a query waits for a slow setting before it, however many pool threads are free.
+    <Fact>
+    Public Sub SCPI_Server_OneWriteInOrder()
+        Using D As New Device() With {.SetDelay = 1000}, C As TcpClient = D.Connect()
+            For I As Integer = 1 To 2
+                Dim Src As String = If(I Mod 2 = 0, "EXT", "IMM")
+                Send(C, "TRIG:SOUR " & Src & vbLf & "TRIG:SOUR?;:MEAS:FREQ?" & vbLf)
+                Assert.Equal(Src, ReadLine(C))
+                Assert.Equal(1000000.0, Double.Parse(ReadLine(C), Globalization.CultureInfo.InvariantCulture))
+            Next
         End Using
     End Sub
 

@@ -84,6 +84,10 @@ Namespace Global.VelreFen.BELLERIX.Tests
                     Xunit.Assert.Contains(Expected, Html)
                 Next
                 Xunit.Assert.DoesNotContain("1.40", Html)
+                ' the process's own working set, not My's (0 under Mono)
+                Dim Consumes As String = System.Text.RegularExpressions.Regex.Match(Html, "This application consumes</td><td class=""\w+"">([^<]*)<").Groups(1).Value
+                Xunit.Assert.NotEqual(Utility.cCoreInformation.FormatMemory(0L), Consumes)
+                Xunit.Assert.NotEqual("", Consumes)
                 If Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\National Instruments\NI Spy", "InstDir", Nothing) Is Nothing Then
                     Dim Msg As String = CaptureMessageBox(Sub() Ctl(Of Button)(f, "btnStartNISpyLog").PerformClick())
                     Xunit.Assert.Contains("No registry entry found for NISpy.", Msg)
@@ -141,6 +145,25 @@ Namespace Global.VelreFen.BELLERIX.Tests
                 Ctl(Of Button)(f, "btnRemoveInstrument").PerformClick()
                 Xunit.Assert.Equal("", Registry.GetValue(Root, "DEVICE2", Nothing))
                 Xunit.Assert.Equal(New String() {"GPIB::20", "TCPIP1::myhost::inst0"}, f.VISARscList)
+
+                ' A GPIB row with a board number reads back as it was composed, so Remove finds it.
+                Ctl(Of ComboBox)(f, "cbInterfaceType").SelectedIndex = 0
+                Ctl(Of ComboBox)(f, "cbInterfaceNumber").SelectedIndex = 2
+                Ctl(Of TextBox)(f, "tbRSCParameter").Text = "12"
+                Ctl(Of TextBox)(f, "tbSubSystem").Text = "INSTR"
+                Ctl(Of Button)(f, "btnAddInstrument").PerformClick()
+                Grid.CurrentCell = Grid.Rows(0).Cells(0)
+                Grid.CurrentCell = Grid.Rows(Array.IndexOf(f.VISARscList, "GPIB2::12::INSTR")).Cells(0)
+                Xunit.Assert.Equal("GPIB2::12::INSTR", Composed.Text)
+                Ctl(Of Button)(f, "btnRemoveInstrument").PerformClick()
+                Xunit.Assert.Equal(New String() {"GPIB::20", "TCPIP1::myhost::inst0"}, f.VISARscList)
+
+                ' No RSIB driver here: RSIB is not offered, and Free Entry (the last item) takes the text as it is.
+                Dim Types As ComboBox = Ctl(Of ComboBox)(f, "cbInterfaceType")
+                Xunit.Assert.Equal(New Object() {"GPIB", "LAN (VXI-11)", "Free Entry"}, Types.Items.Cast(Of Object).ToArray())
+                Types.SelectedIndex = 2
+                Ctl(Of TextBox)(f, "tbRSCParameter").Text = "MyAlias"
+                Xunit.Assert.Equal("MyAlias", Composed.Text)
 
                 Ctl(Of Button)(f, "btnCheckAvailableInstruments").PerformClick()
                 Dim Ids As String() = {CStr(Grid.Rows(0).Cells("InstrumentID").Value), CStr(Grid.Rows(1).Cells("InstrumentID").Value)}
@@ -365,6 +388,8 @@ Namespace Global.VelreFen.BELLERIX.Tests
             Xunit.Assert.Equal(c.CompilerLocation & " /noconfig /nologo /imports:Microsoft.VisualBasic,System,System.Collections,System.Collections.Generic,System.Diagnostics" &
                                " /reference:C:\Windows\Microsoft.NET\Framework\v2.0.50727\System.dll /define:""CONFIG=\""Release\"",MyType=\""Windows\"",PLATFORM=\""AnyCPU\""""" &
                                " /debug- /optimize+ /removeintchecks+ /optionexplicit+ /optionstrict+ /target:Library /doc+ /doc:out\Lib1.xml /out:out\Lib1.dll a.vb b.vb", Cmd)
+            c.TargetType = Compiler.cVBCompilerCall.eTargetType.WinEXE
+            Xunit.Assert.Contains(" /target:WinEXE /doc+ /doc:out\App.xml /out:out\App.exe ", c.CreateCompileCommand("C:\Windows", New List(Of String) From {"a.vb"}, "App"))
             Dim g As Guid = Guid.NewGuid
             Dim Info As String = Compiler.cVBCompilerCall.CreateAssemblyInfo("Lib1", g, False, New Version(1, 2, 3, 4))
             Xunit.Assert.Contains("<Assembly: AssemblyTitle(""Lib1"")>", Info)

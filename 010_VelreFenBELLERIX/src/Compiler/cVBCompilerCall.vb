@@ -205,7 +205,14 @@ Public Class cVBCompilerCall
         Else
             Compile.Add("/doc-")
         End If
-        Compile.Add("/out:" & OutputPath & "\" & BaseName & ".dll")
+        Dim Extension As String = ".dll"
+        Select Case Me.TargetType
+            Case eTargetType.EXE, eTargetType.WinEXE
+                Extension = ".exe"
+            Case eTargetType.Module
+                Extension = ".netmodule"
+        End Select
+        Compile.Add("/out:" & OutputPath & "\" & BaseName & Extension)
         Dim Files As New List(Of String)
         For Each File As String In SourceCodeFiles
             Files.Add(File)

@@ -62,7 +62,7 @@ Public Class cSCPI
 
     End Class
 
-    Public Structure sRemoteClients
+    Public Class sRemoteClients
         Public Client As TcpClient
         Public NetworkReceiveBuffer As cReceiveBuffer
         Public AnswersToSend As Queue(Of Byte())
@@ -81,7 +81,7 @@ Public Class cSCPI
         Public Sub SetCommandProcessed(ByVal State As Boolean)
             CommandProcessed = State
         End Sub
-    End Structure
+    End Class
 
     Public Function ProcessCommonCommand(ByVal ConnectionIdx As Integer, ByVal Command As sSCPICommand, ByRef Answer() As Byte, ByRef SCPIError As sSCPIError) As Boolean
         Dim Processed As Boolean = False
@@ -208,6 +208,7 @@ Public Class cSCPI
                                     ' * NetListener_ProgressChanged *
                                     ' * routine                     *
                                     ' *******************************
+                                    RemoteClients(RemoteClientCNT).SetCommandProcessed(False)
                                     MyBackgroundWorker.ReportProgress(RemoteClientCNT, NewSCPICommand)
                                     Do Until RemoteClients.Item(RemoteClientCNT).CommandProcessed
                                     Loop
@@ -237,8 +238,8 @@ Public Class cSCPI
     Private Sub NetListener_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles NetListener.ProgressChanged
         Dim RemoteClientIdx As Integer = e.ProgressPercentage
         Dim SCPICommand As sSCPICommand = CType(e.UserState, sSCPICommand)
-        RemoteClients(RemoteClientIdx).SetCommandProcessed(False)
         RaiseEvent ReceivedCommand(e.ProgressPercentage, SCPICommand)
+        RemoteClients(RemoteClientIdx).SetCommandProcessed(True)
         Do Until RemoteClients.Item(RemoteClientIdx).CommandProcessed
             Thread.Sleep(1)
         Loop
