@@ -169,8 +169,7 @@ Public Class Bellerix_SCPI_Log_Tests
     <Fact>
     Public Sub SCPI_Server_OneWriteInOrder()
         Using D As New Device() With {.SetDelay = 1000}, C As TcpClient = D.Connect()
-            For I As Integer = 1 To 2
-                Dim Src As String = If(I Mod 2 = 0, "EXT", "IMM")
+            For Each Src As String In {"EXT", "IMM"}     ' each a change from the value before
                 Send(C, "TRIG:SOUR " & Src & vbLf & "TRIG:SOUR?;:MEAS:FREQ?" & vbLf)
                 Assert.Equal(Src, ReadLine(C))
                 Assert.Equal(1000000.0, Double.Parse(ReadLine(C), Globalization.CultureInfo.InvariantCulture))

@@ -240,9 +240,6 @@ Public Class cSCPI
         Dim SCPICommand As sSCPICommand = CType(e.UserState, sSCPICommand)
         RaiseEvent ReceivedCommand(e.ProgressPercentage, SCPICommand)
         RemoteClients(RemoteClientIdx).SetCommandProcessed(True)
-        Do Until RemoteClients.Item(RemoteClientIdx).CommandProcessed
-            Thread.Sleep(1)
-        Loop
     End Sub
 
     Public Function GetNextCommand(ByRef ReceiveBuffer As cReceiveBuffer, ByRef LastSCPICommand As sSCPICommand) As sSCPICommand
