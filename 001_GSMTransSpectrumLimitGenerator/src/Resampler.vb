@@ -48,9 +48,9 @@ Public Class Resampler
 
         ReDim OutData(-1)
 
-        ' Relies on implicit Integer to Boolean conversion: an odd output length moves the start
+        ' With an even input length, an odd output length moves the start
         ' up one sample to stay centred.
-        If (OutLen Mod 2) Then NewStartIndex += 1
+        If (OutLen Mod 2) = 1 AndAlso (InData.Length Mod 2) = 0 Then NewStartIndex += 1
 
         'indexes correct for output data
         EndIndex = OutLen - 1
