@@ -216,7 +216,7 @@ Public Class CGSMPrepareScrnModSpectrumGraph
 
                     If tempDistLimCurrent < 0.0 Then
                         ScrnModSpectrumFreqDom.LimitCheckedAllTraces.Current.LimitCheckPassed = False
-
+                        ScrnModSpectrumFreqDom.LimitCheckPassed = False
                     End If
 
                 End If

@@ -144,8 +144,8 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.ModSpectrumTests
             Xunit.Assert.Equal("30 dB", R.Grid.yGridAxis.MaximumString)
         End Sub
 
-        ' A -20 dBm bump at +600 kHz (limit -30 dBm): the Average trace clears its own and the overall
-        ' flag, the Current trace only its own. FSV keeps all 567 points of the cut.
+        ' A -20 dBm bump at +600 kHz (limit -30 dBm): either trace clears its own and the overall
+        ' flag. FSV keeps all 567 points of the cut.
         <Xunit.Theory>
         <Xunit.InlineData(False)>
         <Xunit.InlineData(True)>
@@ -159,7 +159,7 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.ModSpectrumTests
             Dim R = Graph(GSMEnum.ECompatibleMode.FSV, Current, Average)
             Xunit.Assert.Equal(567, R.LimitCheckedAllTraces.Average.Trace.Length)
             Xunit.Assert.Equal(6347.656, R.LimitCheckedAllTraces.xStep, 3)
-            Xunit.Assert.Equal(Not InAverage, R.LimitCheckPassed)
+            Xunit.Assert.False(R.LimitCheckPassed)
             Xunit.Assert.Equal(Not InAverage, R.LimitCheckedAllTraces.Average.LimitCheckPassed)
             Xunit.Assert.Equal(InAverage, R.LimitCheckedAllTraces.Current.LimitCheckPassed)
         End Sub
