@@ -19,12 +19,12 @@ Public Structure sSngCalculus
     End Function
     Public ReadOnly Property MinValue() As Single
         Get
-            MinValue = Int32.MinValue
+            MinValue = Single.MinValue
         End Get
     End Property
     Public ReadOnly Property MaxValue() As Single
         Get
-            MaxValue = Int32.MaxValue
+            MaxValue = Single.MaxValue
         End Get
     End Property
     Public ReadOnly Property Zero() As Single Implements INumOpBasic(Of Single).Zero
