@@ -21,6 +21,7 @@ Public Class UDPDebugAdapter
     Private Shared MyDebuggerPort As Integer = 11000
     Public Shared Property DebuggerAddress() As String
         Get
+            If IsNothing(UDPDebugAdapter.BroadcastAddress) Then Return String.Empty
             Return UDPDebugAdapter.BroadcastAddress.ToString()
         End Get
         Set(ByVal value As String)
@@ -89,15 +90,16 @@ Public Class UDPDebugAdapter
     Private Shared Sub SendMessageToFinalEndPoint(ByVal Address As System.Net.IPAddress, ByVal Port As Integer, ByVal Text As String)
         Try
             ' IPv4 only. Each message goes out as a single datagram with no delivery confirmation.
-            Dim s As Socket = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
-            Dim data As Byte()
-            ' Characters outside ASCII are sent as '?'.
-            data = System.Text.Encoding.ASCII.GetBytes(Text)
+            Using s As Socket = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
+                Dim data As Byte()
+                ' Characters outside ASCII are sent as '?'.
+                data = System.Text.Encoding.ASCII.GetBytes(Text)
 
-            ' Defines the target end point of the debug sink
-            Dim iep As System.Net.IPEndPoint = New System.Net.IPEndPoint(Address, Port)
+                ' Defines the target end point of the debug sink
+                Dim iep As System.Net.IPEndPoint = New System.Net.IPEndPoint(Address, Port)
 
-            Call s.SendTo(data, iep)
+                Call s.SendTo(data, iep)
+            End Using
         Catch ex As Exception
         End Try
     End Sub
