@@ -52,11 +52,11 @@ Public Class cLogger
                                     eDebugMessageLevel.Error}
         End Function
         Public Shared Function StringList() As String()
-            StringList = New String() {seDebugMessageLevel.ToString(eDebugMessageLevel.Unknown), _
+            StringList = New String() {seDebugMessageLevel.ToString(eDebugMessageLevel.Trace), _
                  seDebugMessageLevel.ToString(eDebugMessageLevel.Debug), _
                 seDebugMessageLevel.ToString(eDebugMessageLevel.Info), _
                  seDebugMessageLevel.ToString(eDebugMessageLevel.Warning), _
-                  seDebugMessageLevel.ToString(eDebugMessageLevel.Fatal)}
+                  seDebugMessageLevel.ToString(eDebugMessageLevel.Error)}
         End Function
     End Structure
     'Declare an error source structure that shall be used
