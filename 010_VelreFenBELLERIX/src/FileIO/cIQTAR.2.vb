@@ -592,6 +592,7 @@ Partial Public Class cIQTAR
 
     blobber = File.Open(FileName, FileMode.Create, FileAccess.Write)
     bw = New BinaryWriter(blobber)
+    Try
 
     ' This must run before the data block is written, because the block name, Channels, TimeSteps
     ' and isIQ used below are read only after this call.
@@ -681,8 +682,10 @@ Partial Public Class cIQTAR
     sTARElement.WriteFinalTwoZeroBlocks(bw)
 
     bw.Flush()
+    Finally
     bw.Close()
     blobber.Close()
+    End Try
 
     Return True
   End Function
