@@ -434,11 +434,11 @@ Partial Public Class cIQTAR
             BufferOfXMLContent.AddRange(LineAsBytes("<!-- Please open this xml file in the web browser. If the stylesheet 'open_IqTar_xml_file_in_web_browser.xslt' is in the same directory the web browser can nicely display the xml file. -->"))
             BufferOfXMLContent.AddRange(LineAsBytes("<?xml-stylesheet type=""text/xsl"" href=""open_IqTar_xml_file_in_web_browser.xslt""?>"))
             BufferOfXMLContent.AddRange(LineAsBytes("<RS_IQ_TAR_FileFormat fileFormatVersion=""1"" xsi:noNamespaceSchemaLocation=""http://schemas.example/file/RsIqTar.xsd"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"">"))
-            BufferOfXMLContent.AddRange(LineAsBytes("  <Name>" & Name & "</Name>"))
-            BufferOfXMLContent.AddRange(LineAsBytes("  <Comment>" & Comment & "</Comment>"))
+            BufferOfXMLContent.AddRange(LineAsBytes("  <Name>" & System.Security.SecurityElement.Escape(Name) & "</Name>"))
+            BufferOfXMLContent.AddRange(LineAsBytes("  <Comment>" & System.Security.SecurityElement.Escape(Comment) & "</Comment>"))
             BufferOfXMLContent.AddRange(LineAsBytes("  <DateTime>" & DateAndTimeAsXMLDefined() & "</DateTime>"))
             BufferOfXMLContent.AddRange(LineAsBytes("  <Samples>" & MaxSamplesPerChannel & "</Samples>"))
-            BufferOfXMLContent.AddRange(LineAsBytes("  <Clock unit=""Hz"">" & ClockRate & "</Clock>"))
+            BufferOfXMLContent.AddRange(LineAsBytes("  <Clock unit=""Hz"">" & ClockRate.ToString("R", System.Globalization.CultureInfo.InvariantCulture) & "</Clock>"))
             BufferOfXMLContent.AddRange(LineAsBytes("  <Format>" & DataFormat & "</Format>"))
             BufferOfXMLContent.AddRange(LineAsBytes("  <DataType>" & DataType & "</DataType>"))
             BufferOfXMLContent.AddRange(LineAsBytes("  <ScalingFactor unit=""V"">1</ScalingFactor>"))
@@ -446,7 +446,7 @@ Partial Public Class cIQTAR
             BufferOfXMLContent.AddRange(LineAsBytes("  <DataFilename>" & IQDataFileName & "</DataFilename>"))
             ' The UserData element is left out when UserData is empty or Nothing.
             If Not String.IsNullOrEmpty(UserData) Then
-                BufferOfXMLContent.AddRange(LineAsBytes("  <UserData>" & UserData & "</UserData>"))
+                BufferOfXMLContent.AddRange(LineAsBytes("  <UserData>" & System.Security.SecurityElement.Escape(UserData) & "</UserData>"))
             End If
             BufferOfXMLContent.AddRange(LineAsBytes("  <PreviewData>"))
             BufferOfXMLContent.AddRange(LineAsBytes("    <ArrayOfChannel length=""" & Channels.Count & """>"))
@@ -465,7 +465,7 @@ Partial Public Class cIQTAR
                             BufferOfXMLContent.AddRange(LineAsBytes("      <Name>Channel " & ChannelNo & "</Name>"))
                             BufferOfXMLContent.AddRange(LineAsBytes("      <Comment>Channel " & ChannelNo & " of " & Channels.Count & "</Comment>"))
                         Else
-                            BufferOfXMLContent.AddRange(LineAsBytes("      <Name>" & ChannelName_1 & "</Name>"))
+                            BufferOfXMLContent.AddRange(LineAsBytes("      <Name>" & System.Security.SecurityElement.Escape(ChannelName_1) & "</Name>"))
                         End If
 
                         StorePreviewData(BufferOfXMLContent, I_1, Q_1, IsPolarData)
@@ -476,7 +476,7 @@ Partial Public Class cIQTAR
                             BufferOfXMLContent.AddRange(LineAsBytes("      <Name>Channel " & ChannelNo & "</Name>"))
                             BufferOfXMLContent.AddRange(LineAsBytes("      <Comment>Channel " & ChannelNo & " of " & Channels.Count & "</Comment>"))
                         Else
-                            BufferOfXMLContent.AddRange(LineAsBytes("      <Name>" & ChannelName_2 & "</Name>"))
+                            BufferOfXMLContent.AddRange(LineAsBytes("      <Name>" & System.Security.SecurityElement.Escape(ChannelName_2) & "</Name>"))
                         End If
 
                         StorePreviewData(BufferOfXMLContent, I_2, Q_2, IsPolarData)
@@ -487,7 +487,7 @@ Partial Public Class cIQTAR
                             BufferOfXMLContent.AddRange(LineAsBytes("      <Name>Channel " & ChannelNo & "</Name>"))
                             BufferOfXMLContent.AddRange(LineAsBytes("      <Comment>Channel " & ChannelNo & " of " & Channels.Count & "</Comment>"))
                         Else
-                            BufferOfXMLContent.AddRange(LineAsBytes("      <Name>" & ChannelName_3 & "</Name>"))
+                            BufferOfXMLContent.AddRange(LineAsBytes("      <Name>" & System.Security.SecurityElement.Escape(ChannelName_3) & "</Name>"))
                         End If
 
 
@@ -499,7 +499,7 @@ Partial Public Class cIQTAR
                             BufferOfXMLContent.AddRange(LineAsBytes("      <Name>Channel " & ChannelNo & "</Name>"))
                             BufferOfXMLContent.AddRange(LineAsBytes("      <Comment>Channel " & ChannelNo & " of " & Channels.Count & "</Comment>"))
                         Else
-                            BufferOfXMLContent.AddRange(LineAsBytes("      <Name>" & ChannelName_4 & "</Name>"))
+                            BufferOfXMLContent.AddRange(LineAsBytes("      <Name>" & System.Security.SecurityElement.Escape(ChannelName_4) & "</Name>"))
                         End If
 
                         StorePreviewData(BufferOfXMLContent, I_4, Q_4, IsPolarData)
