@@ -16,6 +16,9 @@ Public Class FloatRangeSelector
     End Get
     Set(ByVal value As Double())
       GetParameters(value, ValStart, ValStep, ValStop)
+      tbStart.Text = StringOp.ValToString.Convert(ValStart, String.Empty, "", True, False, True)
+      tbStep.Text = StringOp.ValToString.Convert(ValStep, String.Empty, "", True, False, True)
+      tbStop.Text = StringOp.ValToString.Convert(ValStop, String.Empty, "", True, False, True)
     End Set
   End Property
 
