@@ -139,7 +139,7 @@ Public Class Generics
 		'Swaps the first and second half of this array
 		'Input:  1.Array
 		Dim MidLength As Integer = A.Length \ 2
-		For i As Integer = 0 To A.GetUpperBound(0) \ 2
+		For i As Integer = 0 To MidLength - 1
 			Swap(A(i), A(i + MidLength))
 		Next i
 	End Sub ' SwapHalfs
