@@ -58,7 +58,7 @@ Public Module GenericOps
   Public Sub SwapHalfs(Of T)(ByRef A() As T)
     ' For length 4, Middle is 2, and elements 0 and 1 trade places with 2 and 3.
     Dim Middle As Integer = A.Length \ 2
-    For i As Integer = 0 To A.GetUpperBound(0) \ 2
+    For i As Integer = 0 To Middle - 1
       Swap(A(i), A(i + Middle))
     Next
   End Sub
