@@ -142,9 +142,10 @@ Public Class cXYHelper
 
 		' X is divided by the ratio, so X and Y share a unit of one box height. For example, with
 		' ratio 2 and a 400x200 box, X = 1 lands at 200.
-		X = BBox.X + BBox.Width * X / BoundingBoxRatio
+		Dim Ratio As Double = If(Double.IsNaN(BoundingBoxRatio), 1, BoundingBoxRatio)
+		X = BBox.X + BBox.Width * X / Ratio
 		Y = BBox.Y + BBox.Height * Y
-		Width = BBox.Width * Width / BoundingBoxRatio
+		Width = BBox.Width * Width / Ratio
 		Height = BBox.Height * Height
 
 		Dim Area As New Drawing.RectangleF(X, Y, Width, Height)
@@ -165,7 +166,8 @@ Public Class cXYHelper
 	End Function
 
 	Public Function PointF(ByVal X As Single, ByVal Y As Single) As Drawing.PointF
-		X = BBox.X + BBox.Width * X / BoundingBoxRatio
+		Dim Ratio As Double = If(Double.IsNaN(BoundingBoxRatio), 1, BoundingBoxRatio)
+		X = BBox.X + BBox.Width * X / Ratio
 		Y = BBox.Y + BBox.Height * Y
 
 		Dim Area As New Drawing.PointF(X, Y)
@@ -197,8 +199,9 @@ Public Class cScreenCopy
 		' the image.
 		Dim ScreenRectangle As Rectangle = Windows.Forms.Screen.PrimaryScreen.Bounds
 		Dim Image As New Bitmap(ScreenRectangle.Width, ScreenRectangle.Height, PixelFormat.Format32bppArgb)
-		Dim Graph As Drawing.Graphics = Drawing.Graphics.FromImage(Image)
-		Graph.CopyFromScreen(ScreenRectangle.X, ScreenRectangle.Y, 0, 0, ScreenRectangle.Size, CopyPixelOperation.SourceCopy)
+		Using Graph As Drawing.Graphics = Drawing.Graphics.FromImage(Image)
+			Graph.CopyFromScreen(ScreenRectangle.X, ScreenRectangle.Y, 0, 0, ScreenRectangle.Size, CopyPixelOperation.SourceCopy)
+		End Using
 		Return Image
 	End Function
 End Class
