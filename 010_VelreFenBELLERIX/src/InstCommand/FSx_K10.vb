@@ -132,9 +132,9 @@ Public Class FSx_K10
                     Case eDemodResults.AmpDroop_StdDev
                         fmt = StringOp.ePredefFormats.dB
                     Case eDemodResults.EVM_95Percentile
-                        fmt = StringOp.ePredefFormats.dB
+                        fmt = StringOp.ePredefFormats.Percentage
                     Case eDemodResults.MagError_95Percentile
-                        fmt = StringOp.ePredefFormats.dB
+                        fmt = StringOp.ePredefFormats.Percentage
                     Case eDemodResults.PhaseError_95Percentile
                         fmt = StringOp.ePredefFormats.Degree
                     Case Else
