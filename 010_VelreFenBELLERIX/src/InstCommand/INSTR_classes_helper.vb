@@ -33,8 +33,9 @@ Public Structure sHWInfo
                 If tmp.GetUpperBound(0) >= 1 Then Serial = tmp(1)
                 If tmp.GetUpperBound(0) >= 2 Then OrderNumber = tmp(2)
                 If tmp.GetUpperBound(0) >= 3 Then Model = tmp(3)
-                If tmp.GetUpperBound(0) >= 4 Then Revision = tmp(4)
-                If tmp.GetUpperBound(0) >= 5 Then SubRevision = tmp(5)
+                If tmp.GetUpperBound(0) >= 4 Then HardwareCode = tmp(4)
+                If tmp.GetUpperBound(0) >= 5 Then Revision = tmp(5)
+                If tmp.GetUpperBound(0) >= 6 Then SubRevision = tmp(6)
 
                 ' Must run after OrderNumber is set, because the lookup reads that field. An
                 ' unlisted order number comes back unchanged, so AdditionalInfo is only empty when
