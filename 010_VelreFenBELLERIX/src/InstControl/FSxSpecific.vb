@@ -72,8 +72,8 @@ Namespace InstControl
                         ' Setting ForceMultFiveRFAtt makes FSV and FSVR use the same 0 to 75 grid
                         ' in steps of 5 as the other models.
                         If ForceMultFiveRFAtt = True Then Return {0, 5, 10, 15, 20, 25, 30, 35, 40, 45, 50, 55, 60, 65, 70, 75}
-                        ' ReDim with upper bound 75 gives 76 elements, indices 0 to 75.
-                        ReDim RFAtt(75)
+                        ' ReDim with upper bound 74 gives 75 elements, indices 0 to 74.
+                        ReDim RFAtt(74)
                         ' Index i holds i + 1, so index 0 is 1 and index 74 is 75.
                         For i = 0 To 74
                             RFAtt(i) = i + 1
@@ -131,7 +131,7 @@ Namespace InstControl
                         ' so the band edges must stay ascending.
                         If SRate >= 0 And SRate < 10.0e3 Then
                             Answer = SRate * 0.8
-                        ElseIf SRate >= 10.0e3 And SRate < 10.572805e3 Then
+                        ElseIf SRate >= 10.0e3 And SRate <= 10.572805e3 Then
                             Answer = 8.460509e3
                         ElseIf SRate > 10.572805e3 And SRate <= 11.741974e3 Then
                             Answer = 9.398049e3
