@@ -20,15 +20,18 @@ Public Class InstrumentMacros
         Dim tempfile As String = Path.GetTempFileName
 
         ' FileName is quoted directly here, not through SCPIString.
-        retval = InstLink.ReadToFile("MMEM:DATA? '" & FileName & "'", tempfile)
+        Try
+            retval = InstLink.ReadToFile("MMEM:DATA? '" & FileName & "'", tempfile)
 
-        If retval Then
-            hash = FileHash(tempfile)
+            If retval Then
+                hash = FileHash(tempfile)
+                Return hash
+            Else
+                Return "Reading " & FileName & " FAILED!"
+            End If
+        Finally
             File.Delete(tempfile)
-            Return hash
-        Else
-            Return "Reading " & FileName & " FAILED!"
-        End If
+        End Try
     End Function
 
 End Class
