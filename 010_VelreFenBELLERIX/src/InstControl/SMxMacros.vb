@@ -84,7 +84,7 @@ Namespace InstControl
                 Case "ARB"
                     ' For ARB the waveform already exists on the instrument, so the selected file
                     ' is downloaded instead of a new one being created.
-                    RemoteFilename = InstLink.ReadString("BB:ARB:WAV:SEL?")
+                    RemoteFilename = InstLink.ReadString(SMx.BBSource(Path) & ":BB:ARB:WAV:SEL?")
                 Case Else
                     If ActiveStandard.CanCreateWV Then
                         ' STBPoll synchronisation lets the file be finished before the MMEM:DATA?
