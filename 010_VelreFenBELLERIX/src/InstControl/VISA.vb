@@ -63,7 +63,7 @@ Namespace InstControl
     'viStatusDesc
     Friend Declare Function viStatusDesc Lib "VISA32.DLL" (ByVal vi As Integer, ByVal status As Integer, ByVal desc As String) As eVI_ERROR
 
-    Friend Declare Function viParseRsrcEx Lib "VISA32.DLL" (ByVal sesn As Integer, ByVal desc As String, ByVal intfType As Short, ByVal intfNum As Short, ByVal rsrcClass As String, ByVal expandedUnaliasedName As String, ByVal aliasIfExists As String) As eVI_ERROR
+    Friend Declare Function viParseRsrcEx Lib "VISA32.DLL" (ByVal sesn As Integer, ByVal desc As String, ByRef intfType As Short, ByRef intfNum As Short, ByVal rsrcClass As String, ByVal expandedUnaliasedName As String, ByVal aliasIfExists As String) As eVI_ERROR
 
     'viRead
     Friend Declare Function viRead Lib "VISA32.DLL" (ByVal instrumentHandle As Integer, ByVal Buffer As String, ByVal Count As Integer, ByRef returnCount As Integer) As eVI_ERROR
