@@ -425,12 +425,18 @@ Public Class Bellerix_Inst_Tests
             Assert.Equal(1000000000.0, fre.MeasFrequencies(90), 3)
             Assert.Equal(91, data.Count)
             ' RMS in the analyser's RBW = generator level: no loss on the bench
-            Assert.All(fre.MeasAttenuation, Sub(r) Assert.InRange(r, -10.5, -9.5))
+            Assert.Equal(data, fre.MeasAttenuation)
             Assert.All(data, Sub(a) Assert.InRange(a, -0.5, 0.5))
             Assert.Contains(messages, Function(m) m.StartsWith("Connected to generator") AndAlso m.Contains("SMU200A"))
             ' the generator is at the last frequency with its output on
             Assert.Equal(1, gen.ReadInteger("OUTP?"))
             Assert.Equal(-10.0, gen.ReadDouble("POW?"))
+            ' a frequency list is swept whatever start and stop say
+            ctl.SweepMode = cSweepControl.eSweepMode.ListBased
+            ctl.FrequencyList = {200000000.0, 300000000.0}
+            ctl.FrequencyStop = ctl.FrequencyStart
+            Assert.True(fre.Sweep(gen, ana, ctl))
+            Assert.Equal(ctl.FrequencyList, fre.MeasFrequencies)
         Finally
             gen.CloseDevice()
             ana.CloseDevice()

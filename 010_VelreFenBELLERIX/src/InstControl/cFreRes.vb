@@ -28,9 +28,9 @@ Public Class cFreRes
             'Generate an amplitude vector
             Step_ = IIf(.FrequencyStop > .FrequencyStart, .FrequencySteps, -.FrequencySteps)
 
-            ' Equal start and stop exits before connecting, in ListBased mode too, leaving both
+            ' Equal start and stop exits before connecting in Linear mode, leaving both
             ' lists empty.
-            If .FrequencyStart = .FrequencyStop Then
+            If .SweepMode = cSweepControl.eSweepMode.Linear AndAlso .FrequencyStart = .FrequencyStop Then
                 Exit Function
             End If
         End With
@@ -100,9 +100,9 @@ Public Class cFreRes
             Result = Analyzer.ReadDouble("CALC:MARK:FUNC:SUMM:RMS:RES?")
 
             MeasFrequencies.Add(FreArray(i))
-            ' Stores the raw RMS reading, while NewData reports Level minus it. Example: -10 dBm
+            ' Stores Level minus the RMS reading, as NewData reports. Example: -10 dBm
             ' sent and -13 dBm read gives 3.
-            MeasAttenuation.Add(Result)
+            MeasAttenuation.Add(SweepControl.Level - Result)
 
             RaiseEvent NewData(FreArray(i), SweepControl.Level - Result)
         Next
