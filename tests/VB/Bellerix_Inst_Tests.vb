@@ -505,7 +505,9 @@ Public Class Bellerix_Inst_Tests
         ' the largest depth the unit takes
         Dim svc As New cIQSamplerServices
         svc.AttachToInstrument(vif)
-        Assert.Equal(16776704L, svc.GetMaximumIQSamplingDepth(eInstrument.FSQ, "", 32000000.0))
+        ' at 1 MHz the capture takes over 10 s, so no block is read back: Mono cannot pass a binary
+        ' block through the String that the transfer check reads
+        Assert.Equal(16776704L, svc.GetMaximumIQSamplingDepth(eInstrument.FSQ, "", 1000000.0))
         Assert.Equal(cVIF.eErrorQueryMode.Off, vif.ErrorQueryMode)
         vif.CloseDevice()
     End Sub

@@ -77,12 +77,13 @@ Public Class cIQSamplerServices
 
 
             ErrorOccured = False
-            ' Samples still holds the last midpoint tried, which may equal either bound.
+            ' Samples is set back to SampleStart, the largest accepted size.
+            IQConfig.Samples = CInt(SampleStart)
             Ana.WriteString(InstCommand.FSx.IQConfig(InstrumentType, InstOpts, IQConfig))
             If (ErrorOccured = False) Then
                 ErrorOccured = False
                 Ana.WriteString(InstCommand.FSx.IQConfig(InstrumentType, InstOpts, IQConfig))
-                If (ErrorOccured = True) Then
+                If (ErrorOccured = False) Then
                     ' check if enough data can be transfered
                     Dim aquisitionTime As Double = SampleStart / SampleRate
                     ' Above 10 s of capture the transfer check is skipped. For example, 200e6
