@@ -107,7 +107,7 @@ Namespace Math
                 Next
                 Return Num / Den
             Else
-                For idx = 0 To Meas.GetUpperBound(0)
+                For idx = 0 To Ref.GetUpperBound(0)
                     Den += Meas(idx) * Meas(idx)
                 Next
                 Return Num / Den
