@@ -102,7 +102,7 @@ Public Class Vector
   ''' <summary>
   ''' The product is computed as a Double and narrowed back to Single when it is stored.
   ''' </summary>
-  Public Sub MulC_I(ByRef Vector As Single(), ByVal Constant As Double)
+  Public Shared Sub MulC_I(ByRef Vector As Single(), ByVal Constant As Double)
 
     If IsNothing(Vector) Then Exit Sub
 
@@ -253,7 +253,7 @@ Public Class Vector
 
   End Sub
 
-  Public Sub Negate_I(ByRef Vector As Single())
+  Public Shared Sub Negate_I(ByRef Vector As Single())
 
     If IsNothing(Vector) Then Exit Sub
 
