@@ -117,7 +117,8 @@ Namespace Pattern
     Public Function VerboseValid(ByVal Value As DataType) As String
       If SimpleMode Then
         ' Beliebige aber im Bereich eingeschränkte WERTE
-        VerboseValid = Value.ToString + " is within range (" & IntProp.Min.ToString & " ... " & IntProp.Max.ToString
+        VerboseValid = Value.ToString & " is valid, no range limits set"
+        If IntProp.MinValid AndAlso IntProp.MaxValid Then VerboseValid = Value.ToString + " is within range (" & IntProp.Min.ToString & " ... " & IntProp.Max.ToString
         If IntProp.MaxValid AndAlso Value.CompareTo(IntProp.Max) > 0 Then VerboseValid = Value.ToString & " exceeds upper limit " & IntProp.Max.ToString
         If IntProp.MinValid AndAlso Value.CompareTo(IntProp.Min) < 0 Then VerboseValid = Value.ToString & " falls below lower limit " & IntProp.Min.ToString
       Else
