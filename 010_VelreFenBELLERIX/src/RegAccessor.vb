@@ -88,6 +88,10 @@ Public Class RegAccessor
 
     ' CStr of Nothing yields Nothing, so callers should test with String.IsNullOrEmpty rather than
     ' compare against an empty string.
-    Return CStr(RetVal)
+    Try
+      Return CStr(RetVal)
+    Catch ex As InvalidCastException
+      Return Nothing
+    End Try
   End Function
 End Class
