@@ -228,8 +228,8 @@ Public Class cHTMLMeasReport
 
             ' A repeated item name shows as a non-breaking space, so the cell keeps its borders
             ' instead of collapsing.
-            Dim ItemText As String = CStr(IIf(Result.Item <> PrevItem, Result.Item, "&#160;"))
-            Dim ValueText As String = CStr(IIf(Result.Result.Length > 0, Result.Result, "&#160;"))
+            Dim ItemText As String = CStr(IIf(Result.Item <> PrevItem OrElse Result.Group <> PrevGroup, Result.Item, "&#160;"))
+            Dim ValueText As String = CStr(IIf(Not String.IsNullOrEmpty(Result.Result), Result.Result, "&#160;"))
             PrevGroup = Result.Group
             PrevItem = Result.Item
 
