@@ -74,6 +74,7 @@ Public Class RotatedLabel
 
         ' draw the rotated text string.
         e.Graphics.DrawString(Me.Text, Me.Font, string_brush, 0, 0)
+        string_brush.Dispose()
 
         ' reset the transformation.
         e.Graphics.ResetTransform()
