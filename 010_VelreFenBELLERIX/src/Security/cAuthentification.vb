@@ -66,8 +66,10 @@ Public Class cAuthentification
             retValue = False
         Finally
             'close and dispose directory entry
-            DirEntry.Close()
-            DirEntry.Dispose()
+            If DirEntry IsNot Nothing Then
+                DirEntry.Close()
+                DirEntry.Dispose()
+            End If
         End Try
 
         Return retValue
@@ -118,7 +120,8 @@ Public Class cAuthentification
             exeption = ex
 
         Finally
-            DirSearch.Dispose()
+            If DirSearch IsNot Nothing Then DirSearch.Dispose()
+            If DirEntry IsNot Nothing Then DirEntry.Dispose()
         End Try
 
         'return list
@@ -139,7 +142,12 @@ Public Class cAuthentification
                                               ByRef Password As SecureString) As DirectoryEntry
         ' DirectoryEntry takes the password as a String, so the SecureString is turned back into
         ' plain text here.
-        Return New DirectoryEntry("LDAP://" & Domain, UserName, Marshal.PtrToStringBSTR(GetPasswordPointer(Password)))
+        Dim PasswordPointer As IntPtr = GetPasswordPointer(Password)
+        Try
+            Return New DirectoryEntry("LDAP://" & Domain, UserName, Marshal.PtrToStringBSTR(PasswordPointer))
+        Finally
+            Marshal.ZeroFreeBSTR(PasswordPointer)
+        End Try
     End Function
 
     ''' <summary> Escapes special characters of a value used in an LDAP search filter </summary>
