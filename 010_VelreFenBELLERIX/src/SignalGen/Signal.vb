@@ -176,7 +176,7 @@ Public Class cMultiTone
         'positive...
         For toneidx As Integer = loweridx To pcount
             found = True
-            If toneidx = 0 And NoDC Then found = False
+            If toneidx = 0 And (NoDC Or loweridx = 0) Then found = False
             If found Then tones.Add(toneidx) : amp.Add(1.0R) : phase.Add(2 * RndGen.NextDouble * System.Math.PI)
         Next toneidx
 
@@ -337,6 +337,7 @@ Public Class cMultiTone
                         phases(maxidx) = phase : FinalCrestFactor = CrestTest
                     Else
                         phases(maxidx) = origphase
+                        gen.GenTonesFFT(fftidx.ToArray, amps.ToArray, phases.ToArray, I, Q)
                     End If
 
                     ' Check needed to calculate the phase, must result in a change of abs(I,Q) at Index
