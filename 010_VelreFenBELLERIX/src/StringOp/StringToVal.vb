@@ -149,12 +149,12 @@ Public Class StringToVal
         ' Multiplier, Divider, so the local Divider receives the prefix multiplier and the local
         ' Multiplier the prefix divider.
         ParseUnitExpression(Value, UsedUnit, Divider, Multiplier)
-        ' On a unit mismatch the stripped number is returned without any prefix factor.
-        If UsedUnit <> Unit Then Return ToInteger(Value)
-        ' Value now holds only the bare number, and Divider / Multiplier reapplies the prefix. "2
-        ' kHz" with Hz parses "2" and gives 2 * 1000 / 1 = 2000. The Double product is converted
-        ' back to Integer on return.
-        Return ToInteger(Value) * (Divider / Multiplier)
+        ' Value now holds only the bare number, and Divider / Multiplier reapplies the prefix, also
+        ' on a unit mismatch. "1.5 kHz" with Hz parses "1.5" and gives 1.5 * 1000 / 1 = 1500.
+        ' Empty, unparsable and out-of-range input give 0, as in ToInteger(String, String).
+        Dim Dbl As Double = ToDouble(Value) * (Divider / Multiplier)
+        If Double.IsNaN(Dbl) OrElse Dbl < Integer.MinValue OrElse Dbl > Integer.MaxValue Then Return 0
+        Return CInt(Dbl)
     End Function
 
     ''' <summary>
@@ -180,9 +180,12 @@ Public Class StringToVal
         Dim Text As String = String.Empty
         ExtractNumericParts(Value, Unit, Text, Multiplier, Divider)
         If Not String.IsNullOrEmpty(Text) Then
-            ' Parse throws if the text passed IsNumericEx but is not valid in the invariant
-            ' culture, whereas ToInteger falls back to 0.
-            Return Single.Parse(StdNumFormat(Text), NoCulture) * (Multiplier / Divider)
+            ' Text that passed IsNumericEx but is not valid in the invariant culture falls
+            ' through to NaN, whereas ToInteger falls back to 0.
+            Dim Sng As Single
+            If Single.TryParse(StdNumFormat(Text), NumberStyles.Float Or NumberStyles.AllowThousands, NoCulture, Sng) Then
+                Return Sng * (Multiplier / Divider)
+            End If
         End If
         ' NaN marks empty or non-numeric input. Test for it with Single.IsNaN, since NaN never
         ' equals itself.
@@ -212,9 +215,12 @@ Public Class StringToVal
         Dim Text As String = String.Empty
         ExtractNumericParts(Value, Unit, Text, Multiplier, Divider)
         If Not String.IsNullOrEmpty(Text) Then
-            ' Parse throws if the text passed IsNumericEx but is not valid in the invariant
-            ' culture.
-            Return Double.Parse(StdNumFormat(Text), NoCulture) * (Multiplier / Divider)
+            ' Text that passed IsNumericEx but is not valid in the invariant culture falls
+            ' through to NaN.
+            Dim Dbl As Double
+            If Double.TryParse(StdNumFormat(Text), NumberStyles.Float Or NumberStyles.AllowThousands, NoCulture, Dbl) Then
+                Return Dbl * (Multiplier / Divider)
+            End If
         End If
         ' NaN marks empty or non-numeric input. Test for it with Double.IsNaN.
         Return Double.NaN
@@ -234,9 +240,8 @@ Public Class StringToVal
         ' The local Divider receives the prefix multiplier, as in the Integer overload. "3 mV"
         ' with Volt leaves Value "3", Multiplier 1000 and Divider 1.
         ParseUnitExpression(Value, UsedUnit, Divider, Multiplier)
-        ' On a unit mismatch the stripped number is returned without any prefix factor.
-        If UsedUnit <> Unit Then Return ToDouble(Value)
-        ' 3 * 1 / 1000 = 0.003 for the "3 mV" example.
+        ' The prefix factor applies on a unit mismatch too. 3 * 1 / 1000 = 0.003 for the "3 mV"
+        ' example.
         Return ToDouble(Value) * (Divider / Multiplier)
     End Function
 
