@@ -188,7 +188,7 @@ Public Class cControlFader
                     AttachedControl.Height -= FadeStepping
                 End If
                 RefreshControl()
-                If AttachedControl.Height = HideSize Then
+                If Me.FadeState = eFadeState.FadingOut AndAlso AttachedControl.Height = HideSize Then
                     Me.FadeState = eFadeState.Hidden
                     Fader.Enabled = False
                 End If
