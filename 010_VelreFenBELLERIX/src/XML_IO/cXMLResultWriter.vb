@@ -414,6 +414,9 @@ Namespace XML_IO
             If IO.File.Exists(FileName) Then
                 Try
                     XMLDoc.Load(FileName)
+                    RootNode = XMLDoc.DocumentElement
+                    AtomNode = Nothing
+                    ResultNode = Nothing
                     Return True
                 Catch ex As Exception
                     Return False
@@ -471,13 +474,19 @@ Namespace XML_IO
             ' throws to the caller.
             reader = New StreamReader(XSLTFile)
 
-            If IO.File.Exists(TargetFile) Then
-                ' The old report is deleted before the transform, so after a failure no stale
-                ' report is left to be shown.
-                IO.File.Delete(TargetFile)
-            End If
-            xfrm.Load(XmlReader.Create(reader))
-            xfrm.Transform(Me.XMLDoc, XmlWriter.Create(TargetFile))
+            Using reader
+                If IO.File.Exists(TargetFile) Then
+                    ' The old report is deleted before the transform, so after a failure no stale
+                    ' report is left to be shown.
+                    IO.File.Delete(TargetFile)
+                End If
+                Using xslReader As XmlReader = XmlReader.Create(reader)
+                    xfrm.Load(xslReader)
+                End Using
+            End Using
+            Using writer As XmlWriter = XmlWriter.Create(TargetFile)
+                xfrm.Transform(Me.XMLDoc, writer)
+            End Using
 
             ' Success is judged only by the target file existing after the transform.
             If IO.File.Exists(TargetFile) Then
