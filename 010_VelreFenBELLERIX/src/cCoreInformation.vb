@@ -335,7 +335,7 @@ Public Class cCoreInformation
       ' Removes a single quote at each end, as entries containing spaces may be written quoted.
       If Left(Paths(ilauf), 1) = """" Then Paths(ilauf) = Mid(Paths(ilauf), 2)
       If Right(Paths(ilauf), 1) = """" Then Paths(ilauf) = Left(Paths(ilauf), Paths(ilauf).Length - 1)
-      If Left(Paths(ilauf), 1) <> "\" Then
+      If Paths(ilauf).Length > 0 AndAlso Right(Paths(ilauf), 1) <> "\" Then
         Paths(ilauf) &= "\"
       End If
     Next ilauf
