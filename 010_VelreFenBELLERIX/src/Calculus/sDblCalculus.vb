@@ -22,12 +22,12 @@ Public Structure sDblCalculus
     End Function
     Public ReadOnly Property MinValue() As Double
         Get
-            MinValue = Single.MinValue
+            MinValue = Double.MinValue
         End Get
     End Property
     Public ReadOnly Property MaxValue() As Double
         Get
-            MaxValue = Single.MaxValue
+            MaxValue = Double.MaxValue
         End Get
     End Property
     Public ReadOnly Property Zero() As Double Implements INumOpBasic(Of Double).Zero
