@@ -196,6 +196,12 @@ Public Class Bellerix_FileIO_Tests
         Assert.Equal(2, R2.Channels)
         Assert.True(R2.ExtractIQData(2, I, Q))
         Assert.Equal(S("5,6"), I) : Assert.Equal(S("7,8"), Q)
+        ' a comment with markup characters leaves a description that any XML reader parses
+        Dim fn3 As String = P("marks.iq.tar")
+        Assert.True(cIQTAR.SaveIQData(fn3, "App", 1000.0, "I & Q <b>", S("1"), S("2")))
+        Dim R3 As New cIQTAR(fn3), X3 As New Xml.XmlDocument
+        X3.LoadXml(R3.ExtractTarContent(R3.TARElements(0)))
+        Assert.Equal("I & Q <b>", X3.SelectSingleNode(cIQTAR.IQTARConstants.XMLRootNode).SelectSingleNode("Comment").InnerText)
         Directory.CreateDirectory(P("x"))
         Tar("-xf", fn, "-C", P("x"))
         Assert.True(cIQTAR.ReTARData(P("re.iq.tar"), P("x/meas.xml"), P("x/" & cIQTAR.IQTARConstants.XSLTFileName), P("x/File.complex.1ch.float32")))

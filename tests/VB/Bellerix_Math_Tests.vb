@@ -531,6 +531,7 @@ Public Class Bellerix_Math_Tests
         Assert.Equal(0.003, StringToVal.ToDouble("3 mV", ePredefFormats.Volt), 9)
         Assert.Equal(1500, StringToVal.ToInteger("1.5k"))
         Assert.Equal(2000, StringToVal.ToInteger("2 kHz", ePredefFormats.Hz))
+        Assert.Equal(1500, StringToVal.ToInteger("1.5 kHz", ePredefFormats.Hz))
         Assert.True(Single.IsNaN(StringToVal.ToSingle("abc")))
         Assert.True(Double.IsNaN(StringToVal.ToDouble("")))
         Assert.Equal("1234.5", StringToVal.StdNumFormat("1.234,5"))

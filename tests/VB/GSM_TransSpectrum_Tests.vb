@@ -111,6 +111,9 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.TransSpectrumTests
             Xunit.Assert.Equal(567, Cut.Length)
             Xunit.Assert.Equal(229.0F, Cut(0))
             Xunit.Assert.Equal(-1796387.0, XStart, 0)
+            ' an odd length kept whole stays in place
+            Xunit.Assert.Equal(New Single() {1, 2, 3}, GSMTransSpectrumLimitGenerator.Resampler.CutSymmetric(New Single() {1, 2, 3}, 3, 3, XStart))
+            Xunit.Assert.Equal(-1.5F, XStart)
             Dim Scale As Single
             Xunit.Assert.Equal(512, GSMTransSpectrumLimitGenerator.Resampler.Resample(Cut, 512, GSMTransSpectrumLimitGenerator.Resampler.eDetector.Max, Scale).Length)
             Xunit.Assert.Equal(1.105469, Scale, 5)
