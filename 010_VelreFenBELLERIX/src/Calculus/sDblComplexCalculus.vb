@@ -7,7 +7,7 @@ Public Structure sDblComplexCalculus
     ''' <summary>
     ''' A Visual Basic structure must declare at least one instance field. This one holds no state.
     ''' </summary>
-    Private DeadBeef As Boolean
+    Private NoState As Boolean
 #Region "INumOpBasic"
     ''' <summary>
     ''' Real and imaginary parts are combined independently.

@@ -3,7 +3,7 @@ Public Structure sInt32Calculus : Implements INumOpBasic(Of Integer), INumOpFloa
     ''' <summary>
     ''' A Visual Basic structure must declare at least one instance field. This one holds no state.
     ''' </summary>
-    Private DeadBeef As Boolean
+    Private NoState As Boolean
 
 #Region "INumOpBasic"
     Public Function Add(ByRef A As Integer, ByRef B As Integer) As Integer Implements INumOpBasic(Of Integer).Add

@@ -4,7 +4,7 @@ Public Structure sSngComplexCalculus
     ''' <summary>
     ''' A Visual Basic structure must declare at least one instance field. This one holds no state.
     ''' </summary>
-    Private DeadBeef As Boolean
+    Private NoState As Boolean
 
 #Region "INumOpBasic"
     Public Function Add(ByRef A As sComplexSng, ByRef B As sComplexSng) As sComplexSng Implements INumOpBasic(Of sComplexSng).Add

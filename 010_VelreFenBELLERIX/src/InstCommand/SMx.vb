@@ -28,7 +28,7 @@ Namespace InstCommand
       Target
     End Enum
 
-    Private DeadBeef As Integer
+    Private NoState As Integer
 
     Public Shared Function Preset() As String
       Return "SYST:PRES"
