@@ -584,14 +584,14 @@ Partial Public Class cIQTAR
                                     ByVal IsPolarData As Boolean) As Boolean
     Dim bw As BinaryWriter
     Dim length_tar_element_I As Integer, single_length_bytes As Integer
-    Dim isIQ As Boolean, blobber As FileStream
+    Dim isIQ As Boolean, TarStream As FileStream
     Dim currentStateMachineBlockName As String = String.Empty
     Dim Channels As New List(Of Integer)
     Dim TimeSteps As Integer = 0
     Dim Block, XMLBlock, XSLTBlock As sTARElement
 
-    blobber = File.Open(FileName, FileMode.Create, FileAccess.Write)
-    bw = New BinaryWriter(blobber)
+    TarStream = File.Open(FileName, FileMode.Create, FileAccess.Write)
+    bw = New BinaryWriter(TarStream)
     Try
 
     ' This must run before the data block is written, because the block name, Channels, TimeSteps
@@ -684,7 +684,7 @@ Partial Public Class cIQTAR
     bw.Flush()
     Finally
     bw.Close()
-    blobber.Close()
+    TarStream.Close()
     End Try
 
     Return True
