@@ -124,7 +124,7 @@ Namespace InstControl
             ' Rounds up to whole bytes. For example, 20 bits give 20\8 = 2, and 2*8 <> 20, so
             ' ByteCount becomes 3.
             Dim ByteCount As Integer = Bits.Length \ 8
-            Dim Dummy As Integer = 0
+            Dim BitOffset As Integer = 0
             Dim BitArrayAsList As System.Collections.Generic.List(Of Boolean)
 
             If ByteCount * 8 <> Bits.Length Then
@@ -145,12 +145,12 @@ Namespace InstControl
             ' Writes every byte except the last. The last, possibly partial, byte is built below
             ' from the remaining bits followed by False padding, then reversed like the full bytes.
             For i As Integer = 0 To ByteCount - 1 - 1
-                Result.Add(Converter.BitLevelConverter.GetByte(Generics.GetArrayPart(Bits, Dummy, 8, True)))
-                Dummy += 8
+                Result.Add(Converter.BitLevelConverter.GetByte(Generics.GetArrayPart(Bits, BitOffset, 8, True)))
+                BitOffset += 8
             Next
 
             BitArrayAsList = New System.Collections.Generic.List(Of Boolean)
-            BitArrayAsList.AddRange(Generics.GetArrayPart(Bits, Dummy, Bits.Length - Dummy, False))
+            BitArrayAsList.AddRange(Generics.GetArrayPart(Bits, BitOffset, Bits.Length - BitOffset, False))
             For BitFiller As Integer = Bits.Length To ByteCount * 8 - 1
                 BitArrayAsList.Add(False)
             Next
