@@ -43,7 +43,7 @@ Class GSMConstants
         Select Case ImpedanceValue
             Case GSMEnum.EInputImpedance.k1
                 Return 1000
-            Case GSMEnum.EInputImpedance.k10
+            Case GSMEnum.EInputImpedance.M1
                 Return 1000000
             Case GSMEnum.EInputImpedance.R50
                 Return 50

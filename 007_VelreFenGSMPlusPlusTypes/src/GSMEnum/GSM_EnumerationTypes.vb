@@ -110,7 +110,7 @@ Namespace GSMEnum
         R50 = e50OHM ' 001 GSMConstants
         R75 = e75OHM ' 001 GSMConstants
         k1 = e1KOHM ' 001 GSMConstants
-        k10 = e1MOHM ' 001 GSMConstants
+        M1 = e1MOHM ' 001 GSMConstants
         I50Ohm = e50OHM ' 002 GSMConstants
         I75Ohm = e75OHM ' 002 GSMConstants
         I1kOhm = e1KOHM ' 002 GSMConstants
