@@ -328,7 +328,7 @@ Public Class cCoreInformation
     Dim Paths() As String
 
     ' Entries stay in PATH order, which decides which copy of a DLL the constructor finds first.
-    Paths = CType(Environment.GetEnvironmentVariable("PATH"), String).Split(IO.Path.PathSeparator)
+    Paths = Environment.GetEnvironmentVariable("PATH").Split(IO.Path.PathSeparator)
     For ilauf As Integer = LBound(Paths) To UBound(Paths)
       'Trim whitespace at the end and start
       Paths(ilauf) = Trim(Paths(ilauf))
