@@ -227,8 +227,8 @@ Public Class CGSMPrepareScrnModSpectrumGraph
             ScrnModSpectrumFreqDom.Grid.xGridAxis.CaptionString = "Frequency Offset"
             ' 3.6 MHz span at 0.36 MHz per division gives 10 divisions, matching the cut span of
             ' the traces.
-            ScrnModSpectrumFreqDom.Grid.xGridAxis.Minimum = -1800000.0
-            ScrnModSpectrumFreqDom.Grid.xGridAxis.Maximum = 1800000.0
+            ScrnModSpectrumFreqDom.Grid.xGridAxis.Minimum = -GSMConstants.FreqAxisOuterLimits
+            ScrnModSpectrumFreqDom.Grid.xGridAxis.Maximum = GSMConstants.FreqAxisOuterLimits
             ScrnModSpectrumFreqDom.Grid.xGridAxis.PerDivision = 360000.0
             ScrnModSpectrumFreqDom.Grid.xGridAxis.MinimumString = "- 1.8 MHz"
             ScrnModSpectrumFreqDom.Grid.xGridAxis.MaximumString = "+ 1.8 MHz"
