@@ -28,7 +28,7 @@ namespace Tests.CSharp
         }
 
         [Fact]
-        public void J5_ListScreen_MobileEGSM900()
+        public void ListScreen_MobileEGSM900()
         {
             float[] pPos = { -10f, -40f }, pNeg = { -12f, -25f };
             var r = Run(new[] { 200000f, 400000f }, new[] { -200000f, -400000f }, pPos, pNeg);

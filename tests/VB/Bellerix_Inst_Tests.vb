@@ -4,9 +4,9 @@ Imports Xunit
 Imports VelreFen.BELLERIX.InstControl
 Imports VelreFen.BELLERIX.InstCommand
 
-' Issue 10: instrument control (J1-J20 of the gap list) through cVIF and the InstControl /
-' InstCommand classes, against the VISA stand-in (stubs/visa, beside the test assemblies as
-' libVISA32.DLL.so). Each test opens its own resource name, so each gets its own simulated unit.
+' Instrument control through cVIF and the InstControl / InstCommand classes, against the VISA
+' stand-in (stubs/visa, beside the test assemblies as libVISA32.DLL.so). Each test opens its own
+' resource name, so each gets its own simulated unit.
 Public Class Bellerix_Inst_Tests
 
     Private Shared Function Open(ByVal Address As String) As cVIF
@@ -15,14 +15,14 @@ Public Class Bellerix_Inst_Tests
         Return vif
     End Function
 
-    ' ---- J1-J3: connection, probe, installation ----
+    ' ---- connection, probe, installation ----
 
-    <Fact> Public Sub J1_OpenSetUpClearClose()
+    <Fact> Public Sub OpenSetUpClearClose()
         Dim vif As New cVIF
         vif.TimeOut = 3000
-        Assert.True(vif.OpenDevice("TCPIP::analyzer.j1::INSTR", True, True))
+        Assert.True(vif.OpenDevice("TCPIP::analyzer.openclose::INSTR", True, True))
         Assert.True(vif.IsOpen)
-        Assert.Equal("TCPIP::analyzer.j1::INSTR", vif.VISAAddress)
+        Assert.Equal("TCPIP::analyzer.openclose::INSTR", vif.VISAAddress)
         Assert.True(vif.WriteString("FREQ:CENT 2GHz"))
         Assert.True(vif.Clear())
         Assert.Equal(2000000000.0, vif.ReadDouble("FREQ:CENT?"))
@@ -33,34 +33,34 @@ Public Class Bellerix_Inst_Tests
         Assert.False(vif.WriteString("*CLS"))
         Assert.Contains("CLOSED", internal)
         ' A reopen with reset restores the defaults
-        Assert.True(vif.OpenDevice("TCPIP::analyzer.j1::INSTR", True, True))
+        Assert.True(vif.OpenDevice("TCPIP::analyzer.openclose::INSTR", True, True))
         Assert.Equal(1000000000.0, vif.ReadDouble("FREQ:CENT?"))
         vif.CloseDevice()
     End Sub
 
-    <Fact> Public Sub J1_ResourceThatDoesNotOpen_LeavesTheConnectionClosed()
+    <Fact> Public Sub ResourceThatDoesNotOpen_LeavesTheConnectionClosed()
         Dim vif As New cVIF
         Assert.False(vif.OpenDevice("TCPIP::nosuch.example::INSTR"))
         Assert.False(vif.IsOpen)
         Assert.Equal("", vif.VISAAddress)
     End Sub
 
-    <Theory, InlineData("TCPIP::analyzer.j2::INSTR", True), InlineData("TCPIP::nosuch.example::INSTR", False)>
-    Public Sub J2_ProbeConnection(res As String, opens As Boolean)
+    <Theory, InlineData("TCPIP::analyzer.probe::INSTR", True), InlineData("TCPIP::nosuch.example::INSTR", False)>
+    Public Sub ProbeConnection(res As String, opens As Boolean)
         Assert.Equal(opens, cVIF.ProbeConnection(res, 1000))
     End Sub
 
-    <Fact> Public Sub J3_VISAInstalled_WhenTheLibraryLoads()
+    <Fact> Public Sub VISAInstalled_WhenTheLibraryLoads()
         Assert.True(cVIF.VISAInstalled)
     End Sub
 
-    ' ---- J4, J5, J9: writes with each synchronisation, typed queries, status registers ----
+    ' ---- writes with each synchronisation, typed queries, status registers ----
 
     <Theory, InlineData(cVIF.eVIFSyncMethod.None), InlineData(cVIF.eVIFSyncMethod.WAI),
         InlineData(cVIF.eVIFSyncMethod.QueryOPC), InlineData(cVIF.eVIFSyncMethod.STBPoll),
         InlineData(cVIF.eVIFSyncMethod.CallBack)>
-    Public Sub J4_WriteString_WithEachSyncMethod(sync As cVIF.eVIFSyncMethod)
-        Dim vif As cVIF = Open("analyzer.j4")
+    Public Sub WriteString_WithEachSyncMethod(sync As cVIF.eVIFSyncMethod)
+        Dim vif As cVIF = Open("analyzer.sync")
         vif.STBPollTimeOut = 2000
         Assert.True(vif.ESRConfig(cVIF.eESR.OperationComplete))
         Assert.True(vif.STBConfig(cVIF.eStatusRegister.ESB))
@@ -78,8 +78,8 @@ Public Class Bellerix_Inst_Tests
         vif.CloseDevice()
     End Sub
 
-    <Fact> Public Sub J5_TypedQueries()
-        Dim vif As cVIF = Open("analyzer.j5")
+    <Fact> Public Sub TypedQueries()
+        Dim vif As cVIF = Open("analyzer.queries")
         Assert.True(vif.WriteString("FREQ:CENT 1GHz;SPAN 2MHz"))
         Assert.Equal(1000000000.0, vif.ReadDouble("FREQ:CENT?"))
         Assert.Equal(2000000.0, vif.ReadDouble("SENS:FREQ:SPAN?"))
@@ -98,8 +98,8 @@ Public Class Bellerix_Inst_Tests
         vif.CloseDevice()
     End Sub
 
-    <Fact> Public Sub J9_StatusRegistersAndServiceRequest()
-        Dim vif As cVIF = Open("analyzer.j9")
+    <Fact> Public Sub StatusRegistersAndServiceRequest()
+        Dim vif As cVIF = Open("analyzer.status")
         Assert.True(vif.ESRConfig(cVIF.eESR.OperationComplete Or cVIF.eESR.CommandError))
         Assert.True(vif.STBConfig(cVIF.eStatusRegister.ESB))
         Assert.Equal(33, vif.ReadInteger("*ESE?"))
@@ -120,10 +120,10 @@ Public Class Bellerix_Inst_Tests
         vif.CloseDevice()
     End Sub
 
-    ' ---- J6, J7: binary blocks and I/Q data ----
+    ' ---- binary blocks and I/Q data ----
 
-    <Fact> Public Sub J6_BinaryBlocks_Real32AndReal64()
-        Dim vif As cVIF = Open("analyzer.j6")
+    <Fact> Public Sub BinaryBlocks_Real32AndReal64()
+        Dim vif As cVIF = Open("analyzer.blocks")
         Dim info As String = Nothing
         AddHandler vif.VIFInformation, Sub(m) info = m
         Assert.True(vif.WriteString("FORM REAL,32"))
@@ -144,8 +144,8 @@ Public Class Bellerix_Inst_Tests
 
     ' An answer that is no block, and the indefinite-length form the code rejects
     <Theory, InlineData("FREQ:CENT?", "does not start with #"), InlineData("DISP:TRAC:Y:RLEV?", "0 byte length")>
-    Public Sub J6_MalformedBlock_IsReported(query As String, message As String)
-        Dim vif As cVIF = Open("analyzer.j6b")
+    Public Sub MalformedBlock_IsReported(query As String, message As String)
+        Dim vif As cVIF = Open("analyzer.badblock")
         vif.WriteString("DISP:TRAC:Y:RLEV #0")
         Dim internal As String = Nothing
         AddHandler vif.VIFInternalError, Sub(c, e) internal = e(0)
@@ -157,11 +157,11 @@ Public Class Bellerix_Inst_Tests
         vif.CloseDevice()
     End Sub
 
-    <Fact> Public Sub J7_ReadIQ_InHalfBlocks()
+    <Fact> Public Sub ReadIQ_InHalfBlocks()
         ' generator 1 MHz above the centre: I = a cos, Q = a sin at 1/32 of the sample rate
-        Dim gen As cVIF = Open("gen.j7")
+        Dim gen As cVIF = Open("gen.iq")
         gen.WriteString("FREQ 1001MHz;POW -20dBm;:OUTP ON")
-        Dim vif As cVIF = Open("analyzer.j7")
+        Dim vif As cVIF = Open("analyzer.iq")
         Assert.True(vif.WriteString("FORM REAL,32;:TRAC:IQ:SET NORM,10MHz,32MHz,IMM,POS,0,600000", cVIF.eVIFSyncMethod.QueryOPC))
         Dim progress As New List(Of Single)
         AddHandler vif.VIFProgress, Sub(p) progress.Add(p)
@@ -184,10 +184,10 @@ Public Class Bellerix_Inst_Tests
         vif.CloseDevice()
     End Sub
 
-    ' ---- J8: files ----
+    ' ---- files ----
 
-    <Fact> Public Sub J8_FilesToAndFromTheInstrument()
-        Dim dir As String = Path.Combine(Path.GetTempPath, "inst_j8_" & Guid.NewGuid.ToString("N"))
+    <Fact> Public Sub FilesToAndFromTheInstrument()
+        Dim dir As String = Path.Combine(Path.GetTempPath, "inst_files_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(dir)
         Try
             Dim a As String = Path.Combine(dir, "a.bin"), b As String = Path.Combine(dir, "b.bin")
@@ -195,7 +195,7 @@ Public Class Bellerix_Inst_Tests
             For k As Integer = 0 To data.Length - 1 : data(k) = CByte(k Mod 256) : Next
             File.WriteAllBytes(a, data)
             For Each segmented As Boolean In {True, False}
-                Dim vif As cVIF = Open("analyzer.j8")
+                Dim vif As cVIF = Open("analyzer.files")
                 vif.SupportsSegmentedWrite = segmented
                 Assert.True(vif.WriteFromFile(a, "MMEM:DATA 'C:\a.bin',"))
                 Assert.True(vif.ReadToFile("MMEM:DATA? 'C:\a.bin'", b))
@@ -210,12 +210,12 @@ Public Class Bellerix_Inst_Tests
         End Try
     End Sub
 
-    ' ---- J10: instrument errors ----
+    ' ---- instrument errors ----
 
     <Theory, InlineData(cVIF.eErrorQueryMode.PollSystError, False), InlineData(cVIF.eErrorQueryMode.UseSTB, False),
         InlineData(cVIF.eErrorQueryMode.PollSystError, True)>
-    Public Sub J10_InstrumentErrorInTheQueue(mode As cVIF.eErrorQueryMode, invalidates As Boolean)
-        Dim vif As cVIF = Open("analyzer.j10")
+    Public Sub InstrumentErrorInTheQueue(mode As cVIF.eErrorQueryMode, invalidates As Boolean)
+        Dim vif As cVIF = Open("analyzer.errors")
         vif.ErrorQueryMode = mode
         vif.InstrumentErrorInvalidatesCommand = invalidates
         Dim cmd As String = Nothing, errs() As String = Nothing
@@ -243,7 +243,7 @@ Public Class Bellerix_Inst_Tests
         vif.CloseDevice()
     End Sub
 
-    <Fact> Public Sub J10_Timeout_ReadFailsAndTheSessionGoesOn()
+    <Fact> Public Sub Timeout_ReadFailsAndTheSessionGoesOn()
         Dim vif As New cVIF
         vif.TimeOut = 50
         Assert.True(vif.OpenDevice("TCPIP::tmo.example::INSTR", False, False))
@@ -255,10 +255,10 @@ Public Class Bellerix_Inst_Tests
         vif.CloseDevice()
     End Sub
 
-    ' ---- J11: VISA call trace ----
+    ' ---- VISA call trace ----
 
-    <Fact> Public Sub J11_VISACallTraceAndComments()
-        Dim vif As cVIF = Open("analyzer.j11")
+    <Fact> Public Sub VISACallTraceAndComments()
+        Dim vif As cVIF = Open("analyzer.trace")
         Dim calls As New List(Of sVISADebugElement), comments As New List(Of String)
         AddHandler vif.VISACall, Sub(e) calls.Add(e)
         AddHandler vif.Comment, Sub(c) comments.Add(c)
@@ -269,7 +269,7 @@ Public Class Bellerix_Inst_Tests
         Assert.Equal("-> *CLS", shorts(0))
         Assert.Equal("-> *IDN?", shorts(1))
         Assert.StartsWith("<- Rohde&Schwarz,FSQ26", shorts(2))
-        Assert.Equal("TCPIP::analyzer.j11::INSTR", calls(0).InstrumentID)
+        Assert.Equal("TCPIP::analyzer.trace::INSTR", calls(0).InstrumentID)
         Assert.Contains("Write(", calls(0).VerboseMessage)
         vif.VISADebugMode = eVI_DebugMode.Off
         calls.Clear()
@@ -280,9 +280,9 @@ Public Class Bellerix_Inst_Tests
         vif.CloseDevice()
     End Sub
 
-    ' ---- J12-J14: answers, capability tables, command strings (no I/O) ----
+    ' ---- answers, capability tables, command strings (no I/O) ----
 
-    <Fact> Public Sub J12_IdentifyFromAnswers()
+    <Fact> Public Sub IdentifyFromAnswers()
         Dim t As String = Nothing, m As String = Nothing
         Assert.Equal(eInstrument.FSU, InstrumentID.InstrumentFromIDN("Rohde&Schwarz,FSU26,123,1.0", t, m))
         Assert.Equal("FSU", t)
@@ -312,7 +312,7 @@ Public Class Bellerix_Inst_Tests
         Assert.Equal("FSV, OrderNumber 1307.9002, Serial 100, Model 1", fsv.VerboseInfo)
     End Sub
 
-    <Fact> Public Sub J13_AnalyserCapabilityTables()
+    <Fact> Public Sub AnalyserCapabilityTables()
         Dim fsv As New cAnalyzerProperties(eInstrument.FSV, "B70")
         Assert.Equal({20000000, 28000000, 40000000}, fsv.ZeroSpanBWList.Skip(29).ToArray)
         Assert.Equal(29, New cAnalyzerProperties(eInstrument.FSV, "").ZeroSpanBWList.Length)
@@ -333,7 +333,7 @@ Public Class Bellerix_Inst_Tests
         Assert.Equal(0L, FSxSpecific.GetMaxZeroSpanRbw(eInstrument.FSU))
     End Sub
 
-    <Fact> Public Sub J14_CommandBuilders()
+    <Fact> Public Sub CommandBuilders()
         Assert.Equal("TRAC:IQ:STAT ON", FSx.IQSystem(True))
         Assert.Equal("BWID? MAXimum", FSx.RBW(eSCPIKeyword.MAXimum))
         Assert.Equal("ROSC:SOUR EXT", FSx.RefFreq(True))
@@ -353,10 +353,10 @@ Public Class Bellerix_Inst_Tests
         Assert.EndsWith(",POS,0,1000", FSx.IQConfig(eInstrument.FSQ, "", cfg))
     End Sub
 
-    ' ---- J15-J20: macros and measurement classes against the simulated units ----
+    ' ---- macros and measurement classes against the simulated units ----
 
-    <Fact> Public Sub J15_BasicAnalyserSetup()
-        Dim vif As cVIF = Open("analyzer.j15")
+    <Fact> Public Sub BasicAnalyserSetup()
+        Dim vif As cVIF = Open("analyzer.setup")
         FSxMacros.BasicConfigurations(vif, True)
         Assert.Equal(61, vif.ReadInteger("*ESE?"))
         Assert.Equal("EOI", vif.ReadString("SYST:COMM:GPIB:RTER?"))
@@ -368,8 +368,8 @@ Public Class Bellerix_Inst_Tests
         vif.CloseDevice()
     End Sub
 
-    <Fact> Public Sub J16_GeneratorMacros()
-        Dim gen As cVIF = Open("smu.j16")
+    <Fact> Public Sub GeneratorMacros()
+        Dim gen As cVIF = Open("smu.macros")
         gen.STBPollTimeOut = 2000
         Dim std As New SMxMacros.sDigStandard
         Dim local As String = Path.GetTempFileName
@@ -413,7 +413,7 @@ Public Class Bellerix_Inst_Tests
         Assert.Equal({CByte(&H41), CByte(&HC0)}, dl2.Skip(dl2.Length - 3).Take(2).ToArray)
     End Sub
 
-    <Fact> Public Sub J17_FrequencyResponseSweep()
+    <Fact> Public Sub FrequencyResponseSweep()
         Dim gen As New cVIF, ana As New cVIF, ctl As New cSweepControl
         Dim fre As New cFreRes, data As New List(Of Double), messages As New List(Of String)
         AddHandler fre.NewData, Sub(f, a) data.Add(a)
@@ -448,8 +448,8 @@ Public Class Bellerix_Inst_Tests
         Assert.StartsWith("!!Could not connect to generator", messages.Last)
     End Sub
 
-    <Fact> Public Sub J18_AutoLevel()
-        Dim vif As cVIF = Open("analyzer.j18")
+    <Fact> Public Sub AutoLevel()
+        Dim vif As cVIF = Open("analyzer.autolevel")
         Dim al As New cAutoLevel
         al.SetInstrumentLink(vif)
         al.RFFreq = 1000000000.0
@@ -467,14 +467,14 @@ Public Class Bellerix_Inst_Tests
         Assert.True(al.AutoPowerTriggerLevel(level))
         Assert.InRange(level, -20.5, -19.5)
         ' no signal: the unit's input is switched to a generator whose output is off
-        Dim gen As cVIF = Open("gen.j18")
+        Dim gen As cVIF = Open("gen.autolevel")
         Assert.False(al.AutoLevel(status))
         Assert.Equal("NO SIGNAL", status)
         gen.CloseDevice()
         vif.CloseDevice()
     End Sub
 
-    <Fact> Public Sub J19_IQSampler()
+    <Fact> Public Sub IQSampler()
         Dim errors As New List(Of String)
         Dim s As New cIQSampler("Rohde&Schwarz,FSQ26,123456/026,4.75", "")
         AddHandler s.ConfigError, Sub(p, r) errors.Add(p)
@@ -487,7 +487,7 @@ Public Class Bellerix_Inst_Tests
         s.PreTriggerTime = 0
         s.RFAtt = 10
         Assert.Single(errors)
-        Dim vif As cVIF = Open("analyzer.j19")
+        Dim vif As cVIF = Open("analyzer.sampler")
         Assert.True(s.Initialize(vif))
         s.ConfRFFrontEnd(vif)
         Assert.Equal(1000000000.0, vif.ReadDouble("FREQ:CENT?"))
@@ -512,8 +512,8 @@ Public Class Bellerix_Inst_Tests
         vif.CloseDevice()
     End Sub
 
-    <Fact> Public Sub J20_SelfTestADCReadout()
-        Dim vif As cVIF = Open("analyzer.j20")
+    <Fact> Public Sub SelfTestADCReadout()
+        Dim vif As cVIF = Open("analyzer.adc")
         vif.WriteString("INP:ATT 20dB")
         Dim adc = FSx_ServiceFunctions.ReadADCValues(vif, 3)
         Assert.Equal(3L, adc.RF.ValueCount)

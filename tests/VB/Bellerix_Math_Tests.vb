@@ -1,6 +1,6 @@
 ' Tests of the 010 math and utility area: array math, unit conversion, limits, statistics,
 ' calculus, windows and FFT, signal generation, array helpers, strings, converters, patterns,
-' attributes and property converters (shared/gaps/bellerix_math.md, jobs J1-J14).
+' attributes and property converters.
 Imports Xunit
 Imports VelreFen.BELLERIX.Math
 Imports VelreFen.BELLERIX.Calculus
@@ -18,7 +18,7 @@ Imports SCM = System.ComponentModel
 Public Class Bellerix_Math_Tests
 
     Public Sub New()
-        ' ValToString and StringToVal format with the current culture (gap list §6).
+        ' ValToString and StringToVal format with the current culture.
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
     End Sub
 
@@ -37,7 +37,7 @@ Public Class Bellerix_Math_Tests
         Next
     End Sub
 
-    ' ---------- J1 reduce traces and arrays ----------
+    ' ---------- reduce traces and arrays ----------
     <Theory>
     <InlineData("1,5,2,8,3,3,9,0,4,4", eDetector.Max, 4, "8,9,4")>
     <InlineData("1,5,2,8,3,3,9,0,4,4", eDetector.Min, 4, "1,0,4")>
@@ -118,7 +118,7 @@ Public Class Bellerix_Math_Tests
         Assert.Equal(16777217.0, New sDblCalculus().ConvertFrom(16777217))
     End Sub
 
-    ' ---------- J2 transform traces and I/Q ----------
+    ' ---------- transform traces and I/Q ----------
     <Fact>
     Public Sub ArrayMath_DiffIntegrateLimit()
         Near(D("3,5"), ArrayMath.Diff(S("1,4,9")))
@@ -199,7 +199,7 @@ Public Class Bellerix_Math_Tests
         Near(D("2,4"), Avg.AVGTrace())
     End Sub
 
-    ' ---------- J3 units and formulas ----------
+    ' ---------- units and formulas ----------
     <Theory>
     <InlineData(0.0, UnitConversion.ePower.dBm, UnitConversion.ePower.Volt, 0.2236068)>
     <InlineData(0.0, UnitConversion.ePower.dBm, UnitConversion.ePower.dBuV, 106.9897)>
@@ -240,7 +240,7 @@ Public Class Bellerix_Math_Tests
         Assert.Equal(0.01, Functions.EVM(D("1"), D("1.1"), True), 9)
     End Sub
 
-    ' ---------- J4 histograms and statistics ----------
+    ' ---------- histograms and statistics ----------
     <Fact>
     Public Sub Histo_HistogramAndCCDF()
         Dim Data() As Integer = Nothing, Base() As Single = Nothing, Under, Over As Integer
@@ -320,7 +320,7 @@ Public Class Bellerix_Math_Tests
         Assert.Contains("<table", T.HTMLTableStart()) : Assert.Contains("</table>", T.HTMLTableEnd())
     End Sub
 
-    ' ---------- J5 limit margin ----------
+    ' ---------- limit margin ----------
     <Theory>
     <InlineData("1,5,2,3", 1.0F, 2.0F, 4.0F, 4.0F, True, -1.0F, 1)>
     <InlineData("1,5,2,3", 0.0F, 3.0F, 2.0F, 2.0F, False, -1.0F, 0)>
@@ -333,7 +333,7 @@ Public Class Bellerix_Math_Tests
         Assert.Equal(ExpectedIdx, Idx)
     End Sub
 
-    ' ---------- J6 complex numbers and 2-ports ----------
+    ' ---------- complex numbers and 2-ports ----------
     <Fact>
     Public Sub Complex_NetMatrixAndWave()
         Assert.Equal("1.5 + 1i * -2", New sComplexDbl(1.5, -2).MATLABString())
@@ -353,7 +353,7 @@ Public Class Bellerix_Math_Tests
         Assert.Equal("0 + 0 i|0 + 0 i", New sWave(2).ToString())
     End Sub
 
-    ' ---------- J7 windows and FFT ----------
+    ' ---------- windows and FFT ----------
     <Fact>
     Public Sub Window_ApplyAndLengthRules()
         Dim Ones() As Double = D("1,1,1,1")
@@ -410,7 +410,7 @@ Public Class Bellerix_Math_Tests
         Near(Enumerable.Repeat(2.0, N).ToArray(), SI, 0.00001)
     End Sub
 
-    ' ---------- J8 test signals ----------
+    ' ---------- test signals ----------
     <Fact>
     Public Sub MultiTone_DirectAndFFTTones()
         Dim MT As New cMultiTone(8)
@@ -461,7 +461,7 @@ Public Class Bellerix_Math_Tests
         Assert.Equal(-0.29934664737, SimpleSignal.NormalDistribution(New Random(1)), 9)
     End Sub
 
-    ' ---------- J9 array utilities ----------
+    ' ---------- array utilities ----------
     <Theory>
     <InlineData(5, Generics.eSourceVectorDCPosition.AtZero, "3,4,0,1,2")>
     <InlineData(5, Generics.eSourceVectorDCPosition.Middle, "2,3,4,0,1")>
@@ -497,7 +497,7 @@ Public Class Bellerix_Math_Tests
         Assert.Null(Generics.CreateCopy(CType(Nothing, Integer())))
     End Sub
 
-    ' ---------- J10 numbers <-> text ----------
+    ' ---------- numbers <-> text ----------
     <Theory>
     <InlineData(30000.0, ePredefFormats.Hz, "30.00 kHz")>
     <InlineData(0.0025, ePredefFormats.s, "2.50 ms")>
@@ -544,7 +544,7 @@ Public Class Bellerix_Math_Tests
         Assert.Equal("-12", Expr) : Assert.Equal(ePredefFormats.dBm, Unit) : Assert.Equal(1L, Mul) : Assert.Equal(1L, Div)
     End Sub
 
-    ' ---------- J11 text utilities ----------
+    ' ---------- text utilities ----------
     <Fact>
     Public Sub Manipulation_TextHelpers()
         Dim Buf As String = "x[ab]y"
@@ -561,7 +561,7 @@ Public Class Bellerix_Math_Tests
         Assert.Equal({"c", "|-> b", "    |-> a"}, CallStackFormating.FormatCallStack("a" & vbLf & "b" & vbLf & "c"))
     End Sub
 
-    ' ---------- J12 bits, symbols, array types ----------
+    ' ---------- bits, symbols, array types ----------
     <Theory>
     <InlineData(5S, 4, "F,T,F,T")>
     <InlineData(&H1234S, 16, "F,F,F,T,F,F,T,F,F,F,T,T,F,T,F,F")>
@@ -590,7 +590,7 @@ Public Class Bellerix_Math_Tests
         Assert.Equal(New Single() {1, 2}, DataTypeConversion.ToSingle(D("1,2")))
     End Sub
 
-    ' ---------- J13 validated values and enum metadata ----------
+    ' ---------- validated values and enum metadata ----------
     <Fact>
     Public Sub ValueEx_RangeAndDiscreteModes()
         Dim V As New cValueEx(Of Integer)(10, 0)
@@ -624,7 +624,7 @@ Public Class Bellerix_Math_Tests
         Assert.Equal("Median", DC.ConvertTo(eDetector.Median, GetType(String)))
     End Sub
 
-    ' ---------- J14 property grid support ----------
+    ' ---------- property grid support ----------
     <Theory>
     <InlineData(GetType(CM.DoublePropertyConverter_Hz), 30000.0, "30 kHz", "2 kHz", 2000.0)>
     <InlineData(GetType(CM.IntegerPropertyConverter_Samples), 1024, "1024 Samples", "2k Samples", 2000)>

@@ -1,6 +1,6 @@
-' Tests of the 010 SCPI server and debugging area (shared/gaps/bellerix_inst.md J21-J26, §6.7):
-' cSCPI over loopback, sSCPICommand parsing, SCPICommandAttribute, cRemoteLog to a TCP sink,
-' UDPDebugAdapter through its registry setting, cConsoleUtil and cLogger. 127.0.0.1 only.
+' Tests of the 010 SCPI server and debugging area: cSCPI over loopback, sSCPICommand parsing,
+' SCPICommandAttribute, cRemoteLog to a TCP sink, UDPDebugAdapter through its registry setting,
+' cConsoleUtil and cLogger. 127.0.0.1 only.
 Imports System.Net
 Imports System.Net.Sockets
 Imports Xunit
@@ -49,7 +49,7 @@ Public Class Bellerix_SCPI_Log_Tests
         Public Sub New()
             S.Port = FreePort()
             ' Started from a thread without SynchronizationContext: ReceivedCommand comes on the
-            ' thread pool, as in a console host (gap list §6.7).
+            ' thread pool, as in a console host.
             Assert.True(Task.Run(Sub() S.StartListener()).Wait(5000))
         End Sub
 
@@ -85,7 +85,7 @@ Public Class Bellerix_SCPI_Log_Tests
             Return C
         End Function
 
-        ' cSCPI has no Stop (gap list §5 (f)): its clients are closed here and the listener loop
+        ' cSCPI has no Stop: its clients are closed here and the listener loop
         ' ends on the exception it meets once RemoteClients is gone.
         Public Sub Dispose() Implements IDisposable.Dispose
             Dim Clients As List(Of cSCPI.sRemoteClients) = S.RemoteClients
@@ -118,7 +118,7 @@ Public Class Bellerix_SCPI_Log_Tests
         Return ReadLine(C)
     End Function
 
-    ' ---------- J21 SCPI server ----------
+    ' ---------- SCPI server ----------
     <Fact>
     Public Sub SCPI_Server_AnswersOverLoopback()
         Using D As New Device(), C As TcpClient = D.Connect()
@@ -228,12 +228,12 @@ Public Class Bellerix_SCPI_Log_Tests
         Assert.Equal(42, Parse("AVER:COUN 42").GetParameterInteger())
         Assert.Equal(eSrc.External, Parse("TRIG:SOUR EXT").GetParameterEnum(eSrc.Immediate))
         Assert.Equal(eSrc.Video, Parse("TRIG:SOUR Video").GetParameterEnum(eSrc.Immediate))
-        ' J22 attribute lookup
+        ' attribute lookup
         Assert.Equal("TRIG:IMM", SCPICommandAttribute.GetCommand(eSrc.Immediate))
         Assert.Equal("", SCPICommandAttribute.GetCommand(eSrc.External))
     End Sub
 
-    ' ---------- J23 remote XML log ----------
+    ' ---------- remote XML log ----------
     <Fact>
     Public Sub RemoteLog_SendsXmlAtomsToSink()
         Dim Sink As New TcpListener(IPAddress.Loopback, 0)
@@ -289,7 +289,7 @@ Public Class Bellerix_SCPI_Log_Tests
         Lonely.Message(cRemoteLog.eMsgType.Info, "nobody")
     End Sub
 
-    ' ---------- J24 UDP debug adapter, target from its registry setting ----------
+    ' ---------- UDP debug adapter, target from its registry setting ----------
     <Fact>
     Public Sub UDPDebugAdapter_SendsToRegistryTarget()
         Const Key As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Rohde&Schwarz"
@@ -330,7 +330,7 @@ Public Class Bellerix_SCPI_Log_Tests
         End Try
     End Sub
 
-    ' ---------- J25 console and file log ----------
+    ' ---------- console and file log ----------
     <Fact>
     Public Sub ConsoleUtil_WritesConsoleAndFile()
         Dim Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "scpilog_" & Guid.NewGuid().ToString("N"))
@@ -357,7 +357,7 @@ Public Class Bellerix_SCPI_Log_Tests
         End Try
     End Sub
 
-    ' ---------- J26 levelled log queue ----------
+    ' ---------- levelled log queue ----------
     <Fact>
     Public Sub Logger_KeepsLevelsFromFirstLogLevel()
         Dim L As New cLogger()

@@ -6,7 +6,7 @@ Imports Microsoft.Win32
 Imports Xunit
 Imports VelreFen.BELLERIX.Security
 
-' Issue 13: the security checks of 010 run here and stay in force. No test makes an option key,
+' The security checks of 010 run here and stay in force. No test makes an option key,
 ' a signature or an instrument answer that a check accepts.
 Public Class Bellerix_Security_Tests
 

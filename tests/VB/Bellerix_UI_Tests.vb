@@ -65,7 +65,7 @@ Namespace Global.VelreFen.BELLERIX.Tests
             Return Texts.ToString
         End Function
 
-        ' J1, J2: the About dialog writes its HTML report (built-in rows and the caller's row) to its temp
+        ' the About dialog writes its HTML report (built-in rows and the caller's row) to its temp
         ' file, deletes it on closing; a second equal item name throws; NI Spy without its registry entry says so.
         <Xunit.Fact>
         Public Sub UI_AboutDialog_ReportAndNISpy()
@@ -98,7 +98,7 @@ Namespace Global.VelreFen.BELLERIX.Tests
             Xunit.Assert.False(IO.File.Exists(TempPath))
         End Sub
 
-        ' J3, J4: pool and roles from the registry, composing, parsing, Add/Remove in the registry, and the
+        ' pool and roles from the registry, composing, parsing, Add/Remove in the registry, and the
         ' connection check (the VISA stand-in beside the tests answers at every row, and the status turns green).
         ' The user's own pool values are put back afterwards.
         <Xunit.Fact>
@@ -180,7 +180,7 @@ Namespace Global.VelreFen.BELLERIX.Tests
             End Try
         End Sub
 
-        ' J5: start/step/stop shown in the boxes, the vector read back, an edited stop, and an empty vector.
+        ' start/step/stop shown in the boxes, the vector read back, an edited stop, and an empty vector.
         <Xunit.Fact>
         Public Sub UI_FloatRangeSelector_Vector()
             Dim f As New Form
@@ -203,7 +203,7 @@ Namespace Global.VelreFen.BELLERIX.Tests
             End Try
         End Sub
 
-        ' J6, J7: the activity ring paints StartColor and StopColor dots; the rotated label's ink turns with its angle.
+        ' the activity ring paints StartColor and StopColor dots; the rotated label's ink turns with its angle.
         <Xunit.Fact>
         Public Sub UI_ActivityRingAndRotatedLabel_Paint()
             Dim ring As New ctrlShowActivity With {.Size = New Size(100, 100), .Active = False, .DrawLine = False,
@@ -233,7 +233,7 @@ Namespace Global.VelreFen.BELLERIX.Tests
             Xunit.Assert.True(InkAspect(90) < 0.5)
         End Sub
 
-        ' J8, J9: the blinker walks grey shades and restores the colours; the fader grows and shrinks a panel.
+        ' the blinker walks grey shades and restores the colours; the fader grows and shrinks a panel.
         <Xunit.Fact>
         Public Sub UI_BlinkerAndFader()
             Dim f As New Form With {.Size = New Size(300, 300)}
@@ -267,7 +267,7 @@ Namespace Global.VelreFen.BELLERIX.Tests
             End Try
         End Sub
 
-        ' J10, J11: auto-or-manual values with and without unit; the file-dialog filter.
+        ' auto-or-manual values with and without unit; the file-dialog filter.
         <Xunit.Fact>
         Public Sub UI_AutoOrManualAndDialogFilter()
             Dim v As New cAutoOrManual_dB
@@ -285,7 +285,7 @@ Namespace Global.VelreFen.BELLERIX.Tests
             Xunit.Assert.Equal("Text (*.txt)|*.txt|All|*.*", DialogService.GetDialogFilterFormated(New String() {"Text (*.txt)", "All"}))
         End Sub
 
-        ' J12, J13: colour maps, pixel matrix and bitmaps (first index = X), and an opaque bitmap from pixels.
+        ' colour maps, pixel matrix and bitmaps (first index = X), and an opaque bitmap from pixels.
         <Xunit.Fact>
         Public Sub UI_ColorSchemaAndCreateBMP()
             Dim CS = Function(C As Color) New Integer() {C.R, C.G, C.B}
@@ -309,7 +309,7 @@ Namespace Global.VelreFen.BELLERIX.Tests
             Xunit.Assert.Equal(Color.FromArgb(255, 128, 255, 128).ToArgb, Graphics.Create.CreateBMP(One).GetPixel(0, 0).ToArgb)
         End Sub
 
-        ' J14, J15, J16: aspect-ratio boxes, screen capture, colour helpers.
+        ' aspect-ratio boxes, screen capture, colour helpers.
         <Xunit.Fact>
         Public Sub UI_MetricsScreenCopyAndColourHelpers()
             Xunit.Assert.Equal(New RectangleF(100, 0, 200, 200), Graphics.MetricServices.GetBoundingBox(New RectangleF(0, 0, 400, 200), 1))
@@ -321,7 +321,7 @@ Namespace Global.VelreFen.BELLERIX.Tests
             Xunit.Assert.Equal(Color.FromArgb(255, 128, 128, 128).ToArgb, Graphics.ColorConversion.ColorFromAHSB(255, 0, 0, 0.5).ToArgb)
         End Sub
 
-        ' J21, J26: registry reads (string, DWORD, missing value) and the system/driver inventory.
+        ' registry reads (string, DWORD, missing value) and the system/driver inventory.
         <Xunit.Fact>
         Public Sub UI_RegistryAndCoreInformation()
             Const Key As String = "Software\BellerixUITest"
@@ -341,7 +341,7 @@ Namespace Global.VelreFen.BELLERIX.Tests
             Xunit.Assert.Equal(Format(0.5, "0.00") & " kB", Utility.cCoreInformation.FormatMemory(512L))
         End Sub
 
-        ' J22: axis scaling of 0..7 and of a 0.03 range; Min = Max keeps the previous scaling.
+        ' axis scaling of 0..7 and of a 0.03 range; Min = Max keeps the previous scaling.
         <Xunit.Fact>
         Public Sub UI_AutoScaler()
             Dim s As New Utility.cAutoScaler
@@ -358,7 +358,7 @@ Namespace Global.VelreFen.BELLERIX.Tests
             Xunit.Assert.Equal("0.000", s.CalculatedScaling.FormatString)
         End Sub
 
-        ' J23, J24: CPU usage of a busy process (100 per busy processor); worker status texts.
+        ' CPU usage of a busy process (100 per busy processor); worker status texts.
         <Xunit.Fact>
         Public Sub UI_ProcessInfoAndThreadInfo()
             Dim pi As New Threading.cProcessInfo(Process.GetCurrentProcess)
@@ -380,7 +380,7 @@ Namespace Global.VelreFen.BELLERIX.Tests
             Xunit.Assert.False(Threading.sThreadInfo.Succeeded("Sweep").HasErrors)
         End Sub
 
-        ' J25: the compile command and assembly info text (built only; nothing runs a compiler).
+        ' the compile command and assembly info text (built only; nothing runs a compiler).
         <Xunit.Fact>
         Public Sub UI_VBCompilerCall()
             Dim c As New Compiler.cVBCompilerCall With {.OutputPath = "out"}

@@ -41,7 +41,7 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.ModSpectrumTests
         End Function
 
         <Xunit.Fact>
-        Public Sub J8_LimitList_MobileEGSM900()
+        Public Sub LimitList_MobileEGSM900()
             Dim L = Limits(GSMEnum.EFrequencyBand.EGSM900, GSMEnum.EDeviceType.MSNORMAL, GSMEnum.EPowerClass.MS4, 33, False)
             Xunit.Assert.Equal(62, L.Length)
             Xunit.Assert.Equal(-5800000.0F, L(0).FrequencyOffset)
@@ -127,7 +127,7 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.ModSpectrumTests
         End Function
 
         <Xunit.Fact>
-        Public Sub J6_GraphScreen_FspMode()
+        Public Sub GraphScreen_FspMode()
             Dim R = Graph(GSMEnum.ECompatibleMode.FSP, Flat(-80), Flat(-80))
             Xunit.Assert.True(R.LimitCheckPassed)
             Xunit.Assert.True(R.LimitCheckedAllTraces.Current.LimitCheckPassed And R.LimitCheckedAllTraces.Average.LimitCheckPassed)

@@ -31,7 +31,7 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.TransSpectrumTests
         End Function
 
         <Xunit.Fact>
-        Public Sub J1_LimitList_MobileEGSM900()
+        Public Sub LimitList_MobileEGSM900()
             Dim L = Limits(GSMEnum.EFrequencyBand.EGSM900, GSMEnum.EDeviceType.MSNORMAL, 33)
             Xunit.Assert.Equal(New Single() {-1800000, -1200000, -600000, -400000, 400000, 600000, 1200000, 1800000}, L.Select(Function(A) A.FrequencyOffset).ToArray())
             Xunit.Assert.Equal(New Single() {-57, -54, -54, -52, -52, -54, -54, -57}, L.Select(Function(A) A.Limit).ToArray())
@@ -148,7 +148,7 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.TransSpectrumTests
         End Function
 
         <Xunit.Fact>
-        Public Sub J7_ListScreen_BaseStation()
+        Public Sub ListScreen_BaseStation()
             Dim PosPow() As Single = {-20, -30}
             Dim NegPow() As Single = {-15, -30}
             Dim R = ListScreen(PosPow, NegPow)
@@ -200,7 +200,7 @@ Namespace Global.VelreFen.GSMPlusPlusTypes.TransSpectrumTests
         End Function
 
         <Xunit.Fact>
-        Public Sub J10_GraphScreen_CurveMode()
+        Public Sub GraphScreen_CurveMode()
             Dim R = GraphScreen(GSMEnum.ECompatibleMode.Curve, Flat(0.00000001F), Flat(0.00000001F))
             Xunit.Assert.True(R.LimitCheckPassed)
             Xunit.Assert.True(R.LimitCheckedAllTraces.Current.LimitCheckPassed)
