@@ -16,14 +16,16 @@ Public Class FloatRangeSelector
     End Get
     Set(ByVal value As Double())
       GetParameters(value, ValStart, ValStep, ValStop)
-      tbStart.Text = StringOp.ValToString.Convert(ValStart, String.Empty, "", True, False, True)
-      tbStep.Text = StringOp.ValToString.Convert(ValStep, String.Empty, "", True, False, True)
-      tbStop.Text = StringOp.ValToString.Convert(ValStop, String.Empty, "", True, False, True)
+      ShowParameters()
     End Set
   End Property
 
   Private Sub FloatRangeSelector_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
     GetParameters(Vector, ValStart, ValStep, ValStop)
+    ShowParameters()
+  End Sub
+
+  Private Sub ShowParameters()
     tbStart.Text = StringOp.ValToString.Convert(ValStart, String.Empty, "", True, False, True)
     tbStep.Text = StringOp.ValToString.Convert(ValStep, String.Empty, "", True, False, True)
     tbStop.Text = StringOp.ValToString.Convert(ValStop, String.Empty, "", True, False, True)
