@@ -166,12 +166,7 @@ Public Class cXYHelper
 	End Function
 
 	Public Function PointF(ByVal X As Single, ByVal Y As Single) As Drawing.PointF
-		Dim Ratio As Double = If(Double.IsNaN(BoundingBoxRatio), 1, BoundingBoxRatio)
-		X = BBox.X + BBox.Width * X / Ratio
-		Y = BBox.Y + BBox.Height * Y
-
-		Dim Area As New Drawing.PointF(X, Y)
-		Return Area
+		Return RectangleF(X, Y, 0, 0).Location
 	End Function
 
 	Private Sub AdjustBBox()
