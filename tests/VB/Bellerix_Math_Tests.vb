@@ -106,6 +106,7 @@ Public Class Bellerix_Math_Tests
         Dim Pos As Integer
         Assert.Equal(2.0, cVector(Of Double, sDblCalculus).Sigma(D("2,4,4,4,5,5,7,9")), 9)
         Assert.Equal(5.0, cVector(Of Integer, sInt32Calculus).Mean(New Integer() {2, 4, 9}), 9)
+        Assert.Equal(0.5, cVector(Of Integer, sInt32Calculus).Sigma(New Integer() {1, 2}), 9)
         Assert.Equal(5.0F, cVector(Of Single, sSngCalculus).Max(S("1,5,5,2"), Pos)) : Assert.Equal(1, Pos)
         Assert.Equal(1.0F, cVector(Of Single, sSngCalculus).Min(S("1,5,5,2")))
         Assert.Equal(13.0, cVector(Of Double, sDblCalculus).Sum(D("1,5,5,2")))
@@ -167,10 +168,11 @@ Public Class Bellerix_Math_Tests
         Near(D("0,-2"), BI, 0.000000001) : Near(D("1,0"), BQ, 0.000000001)
         Assert.Equal(System.Math.PI / 4, ArrayMath.Phase(1.0, 1.0), 9)
         Assert.Equal(0.7168147, ArrayMath.PhaseDeRotate(7), 6)
-        ' Unwrap folds by PI and carries the shift on to the later phases, past a second fold too.
-        Dim Folded() As Double = {0, 1.2, 2.4, 3.6 - System.Math.PI, 4.8 - System.Math.PI, 6.0 - System.Math.PI, 7.2 - 2 * System.Math.PI}
-        ArrayMath.Unwrap(Folded)
-        Near(D("0,1.2,2.4,3.6,4.8,6,7.2"), Folded)
+        ' Unwrap turns phases folded into -PI..PI (Atan2) back into a steady rise, past a second fold too.
+        Dim Folded() As Double = Enumerable.Range(0, 9).Select(Function(k) System.Math.Atan2(System.Math.Sin(1.2 * k), System.Math.Cos(1.2 * k))).ToArray()
+        Dim FoldedSingle() As Single = DataTypeConversion.ToSingle(Folded)
+        ArrayMath.Unwrap(Folded) : ArrayMath.Unwrap(FoldedSingle)
+        Near(D("0,1.2,2.4,3.6,4.8,6,7.2,8.4,9.6"), Folded) : Near(D("0,1.2,2.4,3.6,4.8,6,7.2,8.4,9.6"), FoldedSingle)
     End Sub
 
     <Fact>
@@ -246,11 +248,11 @@ Public Class Bellerix_Math_Tests
         Dim Data() As Integer = Nothing, Base() As Single = Nothing, Under, Over As Integer
         Histo.Histogram(S("0,1,2.4,3.75,10,11,-2"), 0, 10, 5, Data, Base, Under, Over, False)
         Assert.Equal(New Integer() {2, 1, 1, 0, 2}, Data)
-        Near(D("-1,1,3,5,7"), Base) : Assert.Equal(1, Under) : Assert.Equal(0, Over)
+        Near(D("0,2.5,5,7.5,10"), Base) : Assert.Equal(1, Under) : Assert.Equal(0, Over)
         Dim Field() As Single = S("0,0,5,5,5,10,10,10,10,10")
         Dim C() As Single = Nothing, CB() As Single = Nothing
         Histo.CCDF(Field, 0, 10, 3, C, CB, Under, Over, False)
-        Near(D("0.8,0.5"), C) : Near(D("-1.6667,1.6667"), CB)
+        Near(D("0.8,0.5"), C) : Near(D("0,5"), CB)
         Dim CD() As Double = Nothing, CBD() As Double = Nothing
         Call New Statistics().CCDF(Field, 0, 10, 3, CD, CBD, Under, Over, False)
         Near(D("0.8,0.5"), CD)
@@ -260,7 +262,7 @@ Public Class Bellerix_Math_Tests
         ' range taken from the data, one bin per 40 values
         Dim AD() As Integer = Nothing, AB() As Double = Nothing
         Histo.Histogram(Enumerable.Range(0, 80).Select(Function(x) CDbl(x)).ToArray(), AD, AB, False)
-        Assert.Equal(New Integer() {40, 40}, AD) : Near(D("-19.75,19.75"), AB)
+        Assert.Equal(New Integer() {40, 40}, AD) : Near(D("0,79"), AB)
     End Sub
 
     <Fact>
@@ -272,6 +274,11 @@ Public Class Bellerix_Math_Tests
         Assert.Equal(New Integer() {1, 2, 1}, Data) : Assert.Equal(New Short() {-255, 0, 3}, SB)
         Histo.Histogram(New Short() {-255, 0, 0, 3}, Data, SB, True)
         Assert.Equal(New Short() {-255, 0, 3}, SB) ' slip S1
+        ' values without a bin (above 256, below -255) are left out
+        Statistics.Histogram(New Short() {-300, 0, 300}, Data, SB, True)
+        Assert.Equal(New Integer() {1}, Data) : Assert.Equal(New Short() {0}, SB)
+        Histo.Histogram(New Short() {-300, 0, 300}, Data, SB, True)
+        Assert.Equal(New Short() {0}, SB)
         ' all values equal: every value lands in bin 0 (slip S2)
         Dim HD() As Double = Nothing, HB() As Double = Nothing
         Statistics.Histogram(D("3,3,3"), Double.NaN, Double.NaN, 4, HD, HB, False, Statistics.eHistogramNormalizationMode.NormToOne)

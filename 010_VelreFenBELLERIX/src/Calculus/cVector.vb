@@ -95,15 +95,15 @@ Namespace Calculus
     ''' through the argument.
     ''' </summary>
     Public Shared Function Sigma(ByRef Vector() As T, ByRef Mean As Double) As Double
-      Dim Tmp As T = MyCalc.Zero
+      Dim Tmp As Double = 0
       Dim IsOuT As T
       Dim m As Integer
       IsOuT = MyCalc.ConvertFrom(Vector.Length)
       Mean = cVector(Of T, Calc).Mean(Vector)
       For m = 0 To Vector.GetUpperBound(0) Step 1
-        Tmp = MyCalc.Add(Tmp, MyCalc.Sqr(MyCalc.Subtract(Vector(m), MyCalc.ConvertFrom(Mean))))
+        Tmp += (MyCalc.ToDouble(Vector(m)) - Mean) ^ 2
       Next
-      Return System.Math.Sqrt(MyCalc.Divide(Tmp, IsOuT))
+      Return System.Math.Sqrt(Tmp / MyCalc.ToDouble(IsOuT))
     End Function
 
   End Class

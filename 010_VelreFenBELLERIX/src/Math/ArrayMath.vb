@@ -897,7 +897,7 @@ Public Module ArrayMath
         Dim Delta As Double
         Dim TwoPi As Single
 
-        TwoPi = System.Math.PI
+        TwoPi = 2 * System.Math.PI
         For i As Integer = 1 To Phase.GetUpperBound(0)
             Phase(i) += Offset
             Delta = Phase(i) - LastValue
@@ -924,11 +924,11 @@ Public Module ArrayMath
             Phase(i) += Offset
             Delta = Phase(i) - LastValue
             If Delta > System.Math.PI / 2 Then
-                Offset -= System.Math.PI
-                Phase(i) -= System.Math.PI
+                Offset -= 2 * System.Math.PI
+                Phase(i) -= 2 * System.Math.PI
             ElseIf Delta < -(System.Math.PI / 2) Then
-                Offset += System.Math.PI
-                Phase(i) += System.Math.PI
+                Offset += 2 * System.Math.PI
+                Phase(i) += 2 * System.Math.PI
             End If
             LastValue = Phase(i)
         Next

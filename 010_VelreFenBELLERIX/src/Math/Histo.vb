@@ -92,8 +92,8 @@ Public Module Histo
     ' count values in time buffer
     For m As Integer = 0 To Field.GetUpperBound(0)
       ' A value v is counted in bin v + 255, e.g. -3 goes to bin 252. Values outside -255 to 256
-      ' are outside the array.
-      HistoData(Field(m) + 255) += 1
+      ' have no bin and are left out.
+      If Field(m) >= -255 AndAlso Field(m) <= 256 Then HistoData(Field(m) + 255) += 1
     Next
 
     ' option by property to remove or not empty bins
@@ -169,7 +169,7 @@ Public Module Histo
  , ByRef Underload As Integer, ByRef Overload As Integer, ByRef RemoveEmptyBins As Boolean)
 
     Dim FVar As Single = FMax - FMin
-    Dim HistoStep As Double = FVar / Intervals
+    Dim HistoStep As Double = FVar / System.Math.Max(Intervals - 1, 1)
     Dim ArrayIdx, ArrayMaxIdx As Integer
     Dim TmpValue As Single
 
@@ -192,8 +192,9 @@ Public Module Histo
 
       For i As Integer = 0 To Intervals - 1
         HistoData(i) = 0
-        ' With FMin 0, FMax 10 and 5 intervals, HistoStep is 2, and the bases are -1, 1, 3, 5, 7.
-        HistoBase(i) = CSng(FMin + (i - 0.5) * HistoStep)
+        ' Each base is the value that scales to its bin. With FMin 0, FMax 10 and 5 intervals,
+        ' HistoStep is 2.5, and the bases are 0, 2.5, 5, 7.5, 10.
+        HistoBase(i) = CSng(FMin + i * HistoStep)
       Next
 
       ' run over data and count

@@ -109,7 +109,7 @@ Public Class Statistics
     '<summary>Histogram of short values, one bin per value</summary>
     Public Shared Sub Histogram(ByRef Field() As Short, ByRef HistoData() As Integer, ByRef HistoBase() As Short, ByRef RemoveEmptyBins As Boolean)
         ' 512 bins for values -255..256: value v goes to bin v + 255, and values outside that
-        ' range have no bin.
+        ' range have no bin and are left out.
         ReDim HistoData(511)
         ReDim HistoBase(511)
         Dim Increment As Byte = 1
@@ -123,7 +123,7 @@ Public Class Statistics
         Loop Until Value = 511
         Dim LastBin As Integer
         For n As Integer = 0 To Field.GetUpperBound(0)
-            HistoData(Field(n) + 255) += 1
+            If Field(n) >= -255 AndAlso Field(n) <= 256 Then HistoData(Field(n) + 255) += 1
         Next
         If RemoveEmptyBins Then
             LastBin = -1
