@@ -80,6 +80,11 @@ Public Class Bellerix_FileIO_Tests
         Assert.Equal(D("1.5,2,3"), V)
         Assert.False(ASCII_IO.LoadASCII(P("v.txt"), V, 3, -1, ";"))      ' offset past the file's values
         Assert.False(ASCII_IO.LoadASCII(P("v.txt"), V, 1, 3, ";"))       ' file too short for the length
+        File.WriteAllText(P("v.txt"), "1.5;2;3;")
+        Assert.True(ASCII_IO.LoadASCII(P("v.txt"), V, 1, -1, ";"))       ' the first value skipped
+        Assert.Equal(D("2,3"), V)
+        Assert.True(ASCII_IO.LoadASCII(P("v.txt"), V, 0, 2, ";"))        ' a set length, before the trailing separator
+        Assert.Equal(D("1.5,2"), V)
 
         Dim Col As String = Nothing, Dec As String = Nothing
         ASCII_IO.DetectColumnSeparator("1,5;2,5;3,5", Col, Dec)
@@ -299,7 +304,7 @@ Public Class Bellerix_FileIO_Tests
         Assert.Equal(D("10,5"), T.ParameterMatrix(2, 1, cTouchStone.eFormatAspect.Angle))
         Assert.Equal({cTouchStone.eFormatAspect.Magnitude, cTouchStone.eFormatAspect.Angle}, T.ParameterMatrixAspects)
 
-        File.WriteAllLines(P("t.s1p"), {"# MHZ S RI R 50", "100 0.1 0.2", "200 0.3 0.4"})
+        File.WriteAllLines(P("t.s1p"), {"# MHZ S RI R 50", "", "100 0.1 0.2", "200 0.3 0.4"})
         Assert.True(T.LoadFile(P("t.s1p")))
         Assert.Equal(D("0.1,0.3"), T.ParameterMatrix(1, 1, cTouchStone.eFormatAspect.Real))
         Assert.Equal(D("0.2,0.4"), T.ParameterMatrix(1, 1, cTouchStone.eFormatAspect.Imaginary))
@@ -536,6 +541,12 @@ Public Class Bellerix_FileIO_Tests
         Next
         Dim Cmd As String = M3.CompleteCommand()
         Assert.Contains("subplot(1,3,1);", Cmd) : Assert.Contains("subplot(1,3,3);", Cmd)
+        ' cell (0,0) without a plot, and a cell with annotations only
+        Dim M2 As New BX.Matlab.cMatlabPlotGen
+        M2.PlotX(0, 1, New Single() {1}, St)
+        M2.Annotations(1, 0, "T", "", "", "")
+        Assert.Equal("subplot(2,2,1);hold on;hold off;subplot(2,2,2);hold on;plot ([1],'Color',[ 1  0  0],'LineStyle','-','Marker','none','DisplayName','a');hold off;" &
+                     "subplot(2,2,3);hold on;hold off;title('T');", M2.CompleteCommand())
     End Sub
 
     ' ---- file helpers ----

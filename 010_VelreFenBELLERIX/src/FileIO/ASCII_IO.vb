@@ -445,25 +445,24 @@ Namespace FileIO
 			End If
 
 			If Length = -1 Then
-				Length = SV_Values.GetUpperBound(0) + 1
+				Length = SV_Values.GetUpperBound(0) + 1 - Offset
 				ArrayInitOnly = True
 			End If
 
 			' A file ending in the separator leaves an empty last token, which is not counted as a
-			' value.
-			If String.IsNullOrEmpty(SV_Values(SV_Values.GetUpperBound(0)).Trim) Then
+			' value when the load runs to the end.
+			If ArrayInitOnly AndAlso String.IsNullOrEmpty(SV_Values(SV_Values.GetUpperBound(0)).Trim) Then
 				Length -= 1
 			End If
 
 			' Vector is resized only when Length is -1. Otherwise the caller's array must already
-			' hold index Offset + Length - 1.
+			' hold index Length - 1.
 			If ArrayInitOnly Then ReDim Vector(0 To Length - 1)
 			If TypeOf Vector.GetValue(0) Is Double Then
-				' Values are always read from the first token onward. Offset only shifts where
-				' they are stored in Vector.
+				' The first Offset values are skipped, and the next one is stored in Vector(0).
 				For Idx = 0 To Length - 1 Step 1
-					Result = StringToVal.ToDouble(SV_Values(Idx))
-					Vector.SetValue(Result, Idx + Offset)
+					Result = StringToVal.ToDouble(SV_Values(Idx + Offset))
+					Vector.SetValue(Result, Idx)
 				Next
 			End If
 

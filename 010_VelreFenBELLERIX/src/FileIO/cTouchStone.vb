@@ -217,11 +217,13 @@ Public Class cTouchStone
 
         ' Additional Comment
         ParsedLines = New List(Of String)
-        ' Comment, option and keyword lines after the header run until the first line starting
-        ' with none of "!", "#" or "[". Comments found here go to AdditionalComment, not Header.
+        ' Comment, option, keyword and blank lines after the header run until the first line that
+        ' is not blank and starts with none of "!", "#" or "[". Comments found here go to
+        ' AdditionalComment, not Header.
         Do While RawFile(Position).StartsWith("!") Or
                 RawFile(Position).StartsWith("#") Or
-                RawFile(Position).StartsWith("[")
+                RawFile(Position).StartsWith("[") Or
+                RawFile(Position).Trim.Length = 0
 
             If RawFile(Position).StartsWith("!") Then
                 Dim Content As String = RawFile(Position).Substring(1).Trim

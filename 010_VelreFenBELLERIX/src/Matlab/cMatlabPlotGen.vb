@@ -155,7 +155,7 @@ Public Class cMatlabPlotGen
         Dim Index As Integer = ((Kvp.Key.Row) * Cols) + Kvp.Key.Col
         Ret.Append("subplot(" & Me.Rows.ToString.Trim & "," & Me.Cols.ToString.Trim & "," & (Index + 1).ToString.Trim & ");")
         Ret.Append("hold on;")
-        For Each PlotSpec As sPlotSpec In Plots(Kvp.Value).Plots
+        For Each PlotSpec As sPlotSpec In If(Plots(Kvp.Value).Plots, New List(Of sPlotSpec))
           Ret.Append(PlotSpec.Command)
         Next
         Ret.Append("hold off;")
@@ -171,7 +171,7 @@ Public Class cMatlabPlotGen
       ' hold on lets every plot of the cell draw into the same axes. hold off follows them.
       Ret.Append("hold on;")
       ' Cell (0,0) is always registered by the constructor, so this lookup cannot miss.
-      For Each PlotSpec As sPlotSpec In Plots(PlotsIdx(Key)).Plots
+      For Each PlotSpec As sPlotSpec In If(Plots(PlotsIdx(Key)).Plots, New List(Of sPlotSpec))
         Ret.Append(PlotSpec.Command)
       Next
       Ret.Append("hold off;")
