@@ -502,6 +502,14 @@ Public Class Bellerix_Inst_Tests
         Assert.StartsWith("NORM,10000000Hz,32MHz,", vif.ReadString("TRAC:IQ:SET?"))
         Assert.True(s.DeactivateIQ(vif))
         Assert.Empty(s.IsQuestionable(vif))
+        ' an FSV, read into arrays that are not yet made
+        Dim v As New cIQSampler("Rohde&Schwarz,FSV7,123456/007,1.0", "")
+        v.SampleClock = 32000000.0
+        v.SampleTime = 0.0001
+        v.PreTriggerTime = 0
+        Dim vi() As Single = Nothing, vq() As Single = Nothing
+        Assert.True(v.Measure(vif, vi, vq))
+        Assert.Equal(3200, vq.Length)
         ' the largest depth the unit takes
         Dim svc As New cIQSamplerServices
         svc.AttachToInstrument(vif)

@@ -777,9 +777,11 @@ Namespace InstControl
 
                 dlValList = utDigitalAttenuatorValueList
                 IntProp.RFFrontEnd.RFAtt = New cValueEx(Of Long)(dlValList)
-                ' Unlike the other branches, this one assigns no SampleClock, SampleTime,
-                ' PreTrigTime or BBLevel. Their properties and PrepareIQ rely on those objects and
-                ' cannot be used for an FSV.
+                ' The sample clock and time have no limits here. BBLevel is not assigned, so the
+                ' baseband path cannot be used for an FSV.
+                IntProp.IQSampler.SampleClock = New cValueEx(Of Double)()
+                IntProp.IQSampler.SampleTime = New cValueEx(Of Double)()
+                IntProp.IQSampler.PreTrigTime = New cValueEx(Of Double)(1.0, -1.0)
                 IntProp.RFFrontEnd.YIGState = True
             End If
         End Sub

@@ -1724,12 +1724,12 @@ Namespace InstControl
                 ' ByteCount / 8 is a floating division rounded by CInt, so the header length is
                 ' expected to be a multiple of 8.
                 PairCount = CInt(ByteCount / 8)
-                If PairCount <> I.Length Then
+                If I Is Nothing OrElse PairCount <> I.Length Then
                     ' ReDim Preserve keeps existing values; elements beyond the new size are
                     ' dropped.
                     ReDim Preserve I(PairCount - 1)
                 End If
-                If PairCount <> Q.Length Then
+                If Q Is Nothing OrElse PairCount <> Q.Length Then
                     ReDim Preserve Q(PairCount - 1)
                 End If
                 If ReadBlockSize > IQMaxBlockSize Then
