@@ -280,6 +280,22 @@ Public Class Bellerix_SCPI_Log_Tests
             Dim Errs As String = Text.Encoding.UTF8.GetString(Atoms(3).Outputs)
             Assert.Contains("Command=FOO" & vbLf, Errs)
             Assert.Contains("0=-113,""Undefined header""" & vbLf, Errs)
+            ' the sink dropped the connection: a failed send makes the log connect anew
+            Assert.True(WaitFor(Function()
+                                    Log.Message(cRemoteLog.eMsgType.Info, "lost")
+                                    Return Connects = 2
+                                End Function))
+            Log.Message(cRemoteLog.eMsgType.Info, "again")
+            Using Peer As TcpClient = Sink.AcceptTcpClient()
+                Peer.ReceiveTimeout = 5000
+                Dim Buf(65535) As Byte, Seen As String = ""
+                While Not Seen.Contains("again")
+                    Dim N As Integer = Peer.GetStream().Read(Buf, 0, Buf.Length)
+                    If N <= 0 Then Exit While
+                    Seen &= Text.Encoding.UTF8.GetString(Buf, 0, N)
+                End While
+                Assert.Contains("again", Seen)
+            End Using
         Finally
             Sink.Stop()
         End Try

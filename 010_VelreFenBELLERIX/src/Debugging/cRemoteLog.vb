@@ -161,6 +161,10 @@ Public Class cRemoteLog
                 ' Disconnected is raised even when no connection existed before, so every
                 ' Connected is preceded by a Disconnected.
                 Call StopConnection()
+                ' A client that has been connected once cannot connect again, so each attempt
+                ' takes a new one.
+                LogConnector.Close()
+                LogConnector = New System.Net.Sockets.TcpClient
                 LogConnector.Connect("localhost", Port)
                 LogStream = LogConnector.GetStream
                 RaiseEvent Connected()
