@@ -201,7 +201,9 @@ Public Class ctrlShowActivity
             If Not IsNothing(Me) Then
                 ' Draws outside the paint cycle. Any exception, for example after the handle
                 ' is gone, is swallowed.
-                UpdateActivity(CreateGraphics)
+                Using Canvas As System.Drawing.Graphics = CreateGraphics()
+                    UpdateActivity(Canvas)
+                End Using
             End If
         Catch ex As Exception
             ' Nothing

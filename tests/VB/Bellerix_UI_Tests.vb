@@ -315,6 +315,7 @@ Namespace Global.VelreFen.BELLERIX.Tests
             Xunit.Assert.Equal(New RectangleF(100, 0, 200, 200), Graphics.MetricServices.GetBoundingBox(New RectangleF(0, 0, 400, 200), 1))
             Dim xy As New Graphics.cXYHelper(0, 0, 200, 400) With {.BoundingBoxRatio = 1}
             Xunit.Assert.Equal(New Rectangle(0, 100, 200, 200), xy.BoundingBox)
+            Xunit.Assert.Equal(New Rectangle(10, 120, 200, 200), New Graphics.cXYHelper(10, 20, 200, 400) With {.BoundingBoxRatio = 1}.BoundingBox)
             Dim Shot As Bitmap = Graphics.cScreenCopy.PerformCapture()
             Xunit.Assert.Equal(Screen.PrimaryScreen.Bounds.Size, Shot.Size)
             Xunit.Assert.Equal(Color.Black.ToArgb, Graphics.ColorConversion.ColorFromAHSB(255, 400, 1, 1).ToArgb)

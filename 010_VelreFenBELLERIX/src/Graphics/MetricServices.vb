@@ -181,8 +181,8 @@ Public Class cXYHelper
 		If BBox.Width * (1 / BoundingBoxRatio) > BBox.Height Then
 			BBox.Width = BBox.Height / (1 / BoundingBoxRatio)
 		End If
-		BBox.X = (Width - BBox.Width) / 2
-		BBox.Y = (Height - BBox.Height) / 2
+		BBox.X = Left + (Width - BBox.Width) / 2
+		BBox.Y = Top + (Height - BBox.Height) / 2
 	End Sub
 
 
