@@ -256,6 +256,11 @@ Public Class Bellerix_Math_Tests
         Dim CD() As Double = Nothing, CBD() As Double = Nothing
         Call New Statistics().CCDF(Field, 0, 10, 3, CD, CBD, Under, Over, False)
         Near(D("0.8,0.5"), CD)
+        Field(0) = -5     ' under the range: above no bin
+        Histo.CCDF(Field, 0, 10, 3, C, CB, Under, Over, False)
+        Near(D("0.8,0.5"), C) : Assert.Equal(1, Under)
+        Call New Statistics().CCDF(Field, 0, 10, 3, CD, CBD, Under, Over, False)
+        Near(D("0.8,0.5"), CD)
         Dim HD() As Double = Nothing, HB() As Double = Nothing
         Statistics.Histogram(D("0,0,5,5,5,10,10,10,10,10"), 0, 10, 3, HD, HB, False, Statistics.eHistogramNormalizationMode.NormToOne)
         Near(D("0.2,0.3,0.5"), HD)

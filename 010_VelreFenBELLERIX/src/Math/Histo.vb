@@ -269,9 +269,9 @@ Public Module Histo
     ' CCDFData has one element fewer than the histogram. At least two bins are needed for the
     ' first element to exist.
     ReDim CCDFData(0 To OriginData.GetUpperBound(0) - 1)
-    ' Element i counts all values not in bins 0..i, including underload and overload. With 10
+    ' Element i counts all values above bins 0..i: overload counts, underload does not. With 10
     ' values and bins [2,3,5], the result after division is [0.8, 0.5].
-    CCDFData(0) = Field.Length - OriginData(0)
+    CCDFData(0) = Field.Length - Underload - OriginData(0)
 
     For i As Integer = 1 To OriginData.GetUpperBound(0) - 1
       CCDFData(i) = CCDFData(i - 1) - OriginData(i)

@@ -57,7 +57,7 @@ Public Class Statistics
         Dim HistoData() As Double = New Double() {}
         Histogram(Field, FMin, FMax, Intervals, HistoData, CCDFBase, Underload, Overload, RemoveEmptyBins, eHistogramNormalizationMode.None)
         ReDim CCDFData(HistoData.GetUpperBound(0) - 1)
-        CCDFData(0) = Field.Length - HistoData(0)
+        CCDFData(0) = Field.Length - Underload - HistoData(0)
         Dim FieldLength As Single
         For n As Integer = 1 To HistoData.GetUpperBound(0) - 1
             CCDFData(n) = CCDFData(n - 1) - HistoData(n)
