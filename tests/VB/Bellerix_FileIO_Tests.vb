@@ -266,6 +266,11 @@ Public Class Bellerix_FileIO_Tests
         Dim I() As Short = Nothing, Q() As Short = Nothing
         Assert.Equal(2, R.LoadWVData(I, Q))
         Assert.Equal(New Short() {16384, -16383}, I) : Assert.Equal(New Short() {0, 32767}, Q)
+        ' a comment with characters of two bytes each in the file
+        W.Comment = "Rauschen µ ä"
+        W.SaveWV(P("u.wv"), D("0.5,-0.5"), D("0,1"))
+        Assert.True(R.OpenWV(P("u.wv"))) : Assert.Equal("Rauschen µ ä", R.Comment)
+        Assert.Equal(2, R.LoadWVData(I, Q)) : Assert.Equal(New Short() {16384, -16383}, I)
 
         ' markers; the SMIQ target writes ": 0,#" and offset-binary words, no level tags or markers
         W.MarkerList = {New cWV_IO.sMarkerControl(1, 100, 200)}
@@ -318,6 +323,10 @@ Public Class Bellerix_FileIO_Tests
         File.WriteAllLines(P("one.s1p"), {"# GHZ S MA R 50", "1 0.5 10"})  ' one data line: order unknown
         Assert.False(T.LoadFile(P("one.s1p")))
         Assert.NotEmpty(T.ParsingProblems)
+        File.WriteAllLines(P("head.s1p"), {"! no data", "# GHZ S MA R 50"})  ' header only, and an empty file
+        Assert.False(T.LoadFile(P("head.s1p")))
+        File.WriteAllText(P("empty.s1p"), "")
+        Assert.False(T.LoadFile(P("empty.s1p")))
     End Sub
 
     ' ---- IBN files (plain and extended header), header-only file ----
@@ -474,11 +483,16 @@ Public Class Bellerix_FileIO_Tests
         ' a text result keeps its text through file and reader
         W = New cXMLResultWriter
         W.AddAtom("A2") : W.AddResult("Txt", "hello")
+        W.AddResult("Trace", New Single() {0.5F, 1.5F}) : W.DescribeResult("Unit", "V")
         Assert.True(W.SaveReport(Dir, "t.xml", True))
         X.Load(P("t.xml"))
         Dim DB2 As New cResultDB
         DB2.LoadFromNode(X.SelectSingleNode("/Results/A"))
         Assert.Equal("hello", DB2.Results("Txt")(0).Value)
+        ' a Single array result, and a result ID that was never stored
+        Assert.Equal(D("0.5,1.5"), DB2.FilterData("Trace", {New cResultDB.sFilterCondition("Unit", cResultDB.eFilterMode.ValueOnly, "V")}))
+        Assert.Equal("V", DB2.GetMatchingResultDetails(1).Attribute("Unit"))
+        Assert.Empty(DB2.FilterData("None", {New cResultDB.sFilterCondition("Unit", cResultDB.eFilterMode.Disabled, "")}))
     End Sub
 
     ' ---- XML settings written to a file and read back ----

@@ -410,7 +410,7 @@ Namespace FileIO
             End If
 
             Dim ElementsToRead As Integer = CInt(AvailableElementSize(MyElement) \ (ValuesPerSample * WordWidth * NumberOfChannels))
-            Dim StreamLengthToSkipBeforeReading As Integer = 0
+            Dim StreamLengthToSkipBeforeReading As Long = 0
 
             ElementsToRead -= InitialSample
             If SamplesToRead <> -1 Then ' we want to read a subset like 20 Samples. Lets set it
@@ -426,7 +426,7 @@ Namespace FileIO
             ReDim I(ElementsToRead - 1)
             ReDim Q(ElementsToRead - 1)
             StreamLengthToSkipBeforeReading += (Channel - 1) * ValuesPerSample * Me.WordWidth
-            StreamLengthToSkipBeforeReading += InitialSample * NumberOfChannels * ValuesPerSample * Me.WordWidth
+            StreamLengthToSkipBeforeReading += CLng(InitialSample) * NumberOfChannels * ValuesPerSample * Me.WordWidth
             Dim SeekForward As Integer = ValuesPerSample * Me.WordWidth * (NumberOfChannels - 1)
             Me.MyInputStream.Seek(MyElement.DataStartPos + StreamLengthToSkipBeforeReading, SeekOrigin.Begin)
             Select Case Me.DataType

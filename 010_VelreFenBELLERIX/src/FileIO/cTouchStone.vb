@@ -208,7 +208,7 @@ Public Class cTouchStone
         ParsedLines = New List(Of String)
         ' The header is the unbroken run of leading "!" lines. Lines that are blank after the "!"
         ' are dropped.
-        Do While RawFile(Position).StartsWith("!")
+        Do While Position <= RawFile.GetUpperBound(0) AndAlso RawFile(Position).StartsWith("!")
             Dim Content As String = RawFile(Position).Substring(1).Trim
             If Content.Length > 0 Then ParsedLines.Add(Content)
             Position += 1
@@ -220,10 +220,10 @@ Public Class cTouchStone
         ' Comment, option, keyword and blank lines after the header run until the first line that
         ' is not blank and starts with none of "!", "#" or "[". Comments found here go to
         ' AdditionalComment, not Header.
-        Do While RawFile(Position).StartsWith("!") Or
+        Do While Position <= RawFile.GetUpperBound(0) AndAlso (RawFile(Position).StartsWith("!") Or
                 RawFile(Position).StartsWith("#") Or
                 RawFile(Position).StartsWith("[") Or
-                RawFile(Position).Trim.Length = 0
+                RawFile(Position).Trim.Length = 0)
 
             If RawFile(Position).StartsWith("!") Then
                 Dim Content As String = RawFile(Position).Substring(1).Trim
@@ -305,7 +305,7 @@ Public Class cTouchStone
         Dim NumFirstLine As Integer
         Dim NumSecondLine As Integer
 
-        NumFirstLine = Me.GetSplitted(RawFile(Position)).Length
+        NumFirstLine = CInt(If(Position <= RawFile.GetUpperBound(0), Me.GetSplitted(RawFile(Position)).Length, 0))
         NumSecondLine = CInt(If(Position + 1 <= RawFile.GetUpperBound(0), Me.GetSplitted(RawFile(Position + 1)).Length, 0))
         If NumFirstLine = 3 And NumSecondLine = 3 Then Me.MyParameterMatrixOrder = 1
         If NumFirstLine = 9 And NumSecondLine = 9 Then Me.MyParameterMatrixOrder = 2

@@ -214,9 +214,8 @@ Namespace FileIO
                 sHeader.Append(TempStream)
             End If
 
-            ' This is a character index into text decoded by StreamReader, which uses UTF-8 by
-            ' default. It equals the byte offset used by LoadWVData only while the header holds
-            ' single-byte characters.
+            ' These are character indexes into text decoded by StreamReader, which uses UTF-8 by
+            ' default. The data start below is turned into the byte offset that LoadWVData seeks to.
             IntProps.WaveformStartPos = sHeader.ToString.IndexOf("{" & WVType & "WAVEFORM")
             If IntProps.WaveformStartPos = -1 Then Throw New Exception("The file <" & FileName & "> is not a valid WV file (WAVEFORM tag not found)")
 
@@ -236,7 +235,7 @@ Namespace FileIO
             End If
             ' The samples start after the "#" that follows the colon (": #" for SMU, ": 0,#" for
             ' the other targets).
-            IntProps.WaveformStartPos = sHeader.ToString.IndexOf("#", WaveformStartPos) + 1
+            IntProps.WaveformStartPos = WVStream.CurrentEncoding.GetByteCount(sHeader.ToString(0, sHeader.ToString.IndexOf("#", WaveformStartPos) + 1))
 
             For q As Integer = 0 To HeaderLines.GetUpperBound(0)
                 If HeaderLines(q).StartsWith("{") Then

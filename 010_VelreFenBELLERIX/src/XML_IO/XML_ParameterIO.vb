@@ -145,8 +145,8 @@ Public Class cResultDB
     ''' <summary>
     ''' Filters are combined with AND: the first narrows Results(AspectToAnalyze), each later one
     ''' narrows the previous matches. The output is flattened: a scalar gives one number and a
-    ''' Double() array gives all its elements. For example, matches holding 2.5 and {1, 2, 3} give
-    ''' {2.5, 1, 2, 3}.
+    ''' Single() or Double() array gives all its elements. For example, matches holding 2.5 and
+    ''' {1, 2, 3} give {2.5, 1, 2, 3}. An ID without results gives an empty array.
     ''' </summary>
     Public Function FilterData(ByVal AspectToAnalyze As String, ByVal Filters() As sFilterCondition) As Double()
         Dim SatisfiesFilter As Boolean
@@ -171,7 +171,7 @@ Public Class cResultDB
             Return (New Double(-1) {})
         End If
         MyFilterMode = Filters(0).FilterMode
-        For Each MyResult As cSingleResult In Results(AspectToAnalyze)
+        For Each MyResult As cSingleResult In If(Results(AspectToAnalyze), New List(Of cSingleResult))
             SatisfiesFilter = False
             Select Case MyFilterMode
                 Case eFilterMode.ValueOnly
@@ -235,7 +235,9 @@ Public Class cResultDB
                 If MyObject.GetType.IsArray = False Then
                     MySearchResult.Add(CDbl(MyObject))
                 Else
-                    MySearchResult.AddRange(CType(MyObject, Double()))
+                    For Each Element As Object In CType(MyObject, Array)
+                        MySearchResult.Add(CDbl(Element))
+                    Next
                 End If
             End If
         Next
@@ -263,7 +265,7 @@ Public Class cResultDB
                     If .Value.GetType.IsArray = False Then
                         MyIdx += 1
                     Else
-                        MyIdx += CType(.Value, Double()).Length
+                        MyIdx += CType(.Value, Array).Length
                     End If
                 End If
             End With
