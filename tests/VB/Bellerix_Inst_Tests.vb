@@ -154,6 +154,9 @@ Public Class Bellerix_Inst_Tests
         Assert.Contains(message, internal)
         Dim i() As Single = {}, q() As Single = {}
         Assert.False(vif.ReadIQ(query, i, q))
+        Dim f As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"))
+        Assert.False(vif.ReadToFile(query, f))
+        Assert.False(File.Exists(f))
         vif.CloseDevice()
     End Sub
 

@@ -1683,14 +1683,15 @@ Namespace InstControl
                 If Not ProcessVISACall(vi.Write(MyDevice.Handle, Command, CommandLength, Count)) Then Return False
             End If
             'Get the block length information from the device
-            If Me.GetBlockDataLength(TransferSize) Then
+            Dim HeaderRead As Boolean = Me.GetBlockDataLength(TransferSize)
+            If HeaderRead Then
                 'Write data to file
                 If Not ProcessVISACall(vi.ReadToFile(MyDevice.Handle, FileName, TransferSize, Count)) Then Return False
                 'read last byte of command
                 Call PollLastByte()
             End If
 
-            ' Without a readable header the result depends only on error polling.
+            ' Errors are polled also when the header could not be read, and the result is then False.
             If Me.QueryInstrumentErrors Then
                 Dim discard As String = String.Empty
                 If PollErrors(discard) And InstrumentErrorInvalidatesCommand Then
@@ -1698,7 +1699,7 @@ Namespace InstControl
                 End If
             End If
 
-            Return True
+            Return HeaderRead
         End Function
 
 #End Region 'Read Commands
@@ -2026,7 +2027,7 @@ Namespace InstControl
             Dim ByteCount As Integer
             If Not ProcessVISACall(vi.GetAttribute(MyDevice.Handle, eVI_ATTR.TMO_VALUE, TimeOutTime)) Then Return False
             If Not ProcessVISACall(vi.SetAttribute(MyDevice.Handle, eVI_ATTR.TMO_VALUE, 10)) Then Return False
-            If Not ProcessVISACall(vi.Read(MyDevice.Handle, dummy, 1, ByteCount)) Then Return False
+            Call ProcessVISACall(vi.Read(MyDevice.Handle, dummy, 1, ByteCount))
             If Not ProcessVISACall(vi.SetAttribute(MyDevice.Handle, eVI_ATTR.TMO_VALUE, TimeOutTime)) Then Return False
         End Function
         ''' <summary>

@@ -1428,7 +1428,7 @@ Friend Class cVISACaller
     ''' <code>
     ''' VI_ERROR_INV_OBJECT
     ''' </code></returns>
-    Public Function StatusDesc(ByVal instrumentHandle As Int32, ByVal status As eVI_ATTR, ByVal description As String) As eVI_ERROR
+    Public Function StatusDesc(ByVal instrumentHandle As Int32, ByVal status As eVI_ATTR, ByRef description As String) As eVI_ERROR
         ' This forwards with the current GlobalDebugMode.
         Return Me.StatusDesc(instrumentHandle, status, description, Me.GlobalDebugMode)
     End Function
@@ -1444,7 +1444,7 @@ Friend Class cVISACaller
     ''' <code>
     ''' VI_ERROR_INV_OBJECT
     ''' </code></returns>
-    Public Function StatusDesc(ByVal instrumentHandle As Int32, ByVal status As eVI_ATTR, ByVal description As String, _
+    Public Function StatusDesc(ByVal instrumentHandle As Int32, ByVal status As eVI_ATTR, ByRef description As String, _
     ByVal LocalDebugMode As eVI_DebugMode) As eVI_ERROR
         Dim DebugIn, DebugOut As Hashtable
         If LocalDebugMode <> eVI_DebugMode.Off Then
@@ -1489,7 +1489,7 @@ Friend Class cVISACaller
     ''' <returns>returns a long integer number indicating a VISA error code
     ''' <code></code></returns>
     Public Function Lock(ByVal instrumentHandle As Int32, ByVal lockType As eVI_AccessMode, ByVal timeout As Int32, _
-    ByVal requestedKey As String, ByVal accessKey As String) As eVI_ERROR
+    ByVal requestedKey As String, ByRef accessKey As String) As eVI_ERROR
         ' This forwards with the current GlobalDebugMode.
         Return Me.Lock(instrumentHandle, lockType, timeout, requestedKey, accessKey, Me.GlobalDebugMode)
     End Function
@@ -1514,7 +1514,7 @@ Friend Class cVISACaller
     ''' <returns>returns a long integer number indicating a VISA error code
     ''' <code></code></returns>
     Public Function Lock(ByVal instrumentHandle As Int32, ByVal lockType As eVI_AccessMode, ByVal TimeOut As Int32, ByVal requestedKey As String, _
-    ByVal accessKey As String, ByVal LocalDebugMode As eVI_DebugMode) As eVI_ERROR
+    ByRef accessKey As String, ByVal LocalDebugMode As eVI_DebugMode) As eVI_ERROR
         Dim DebugIn, DebugOut As Hashtable
         If LocalDebugMode <> eVI_DebugMode.Off Then
             DebugIn = New Hashtable()
