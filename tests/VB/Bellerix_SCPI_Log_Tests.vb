@@ -161,6 +161,16 @@ Public Class Bellerix_SCPI_Log_Tests
                 Assert.Equal(1000000.0, Double.Parse(Ask(C2, "MEAS:FREQ?"), Globalization.CultureInfo.InvariantCulture))
                 Assert.Equal(2, D.S.RemoteClients.Count)
             End Using
+            ' a client that drops its connection before its answer is written: the others are still served
+            D.SetDelay = 300
+            Dim C3 As TcpClient = D.Connect()
+            Send(C3, "TRIG:SOUR EXT" & vbLf & "TRIG:SOUR?" & vbLf)
+            Assert.True(WaitFor(Function() D.S.RemoteClients.Count = 3 AndAlso Not D.S.RemoteClients(2).CommandProcessed))
+            C3.LingerState = New LingerOption(True, 0)
+            C3.Close()
+            Using C4 As TcpClient = D.Connect()
+                Assert.Equal("0,""No error""", Ask(C4, "SYST:ERR?"))
+            End Using
         End Using
     End Sub
 

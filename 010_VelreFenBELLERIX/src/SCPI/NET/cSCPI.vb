@@ -217,16 +217,21 @@ Public Class cSCPI
 
                         Loop
                     End If
-                    If Me.RemoteClients.Item(RemoteClientCNT).AnswersToSend.Count > 0 Then
-                        Do
-                            Dim BytesToSend As New List(Of Byte)
-                            BytesToSend.AddRange(Me.RemoteClients(RemoteClientCNT).AnswersToSend.Dequeue)
-                            BytesToSend.Add(Me.TermChar)
-                            Me.RemoteClients(RemoteClientCNT).Client.GetStream.Write(BytesToSend.ToArray, 0, BytesToSend.Count)
-                            Me.RemoteClients(RemoteClientCNT).Client.GetStream.Flush()
-                        Loop While Me.RemoteClients(RemoteClientCNT).AnswersToSend.Count <> 0
+                    Try
+                        If Me.RemoteClients.Item(RemoteClientCNT).AnswersToSend.Count > 0 Then
+                            Do
+                                Dim BytesToSend As New List(Of Byte)
+                                BytesToSend.AddRange(Me.RemoteClients(RemoteClientCNT).AnswersToSend.Dequeue)
+                                BytesToSend.Add(Me.TermChar)
+                                Me.RemoteClients(RemoteClientCNT).Client.GetStream.Write(BytesToSend.ToArray, 0, BytesToSend.Count)
+                                Me.RemoteClients(RemoteClientCNT).Client.GetStream.Flush()
+                            Loop While Me.RemoteClients(RemoteClientCNT).AnswersToSend.Count <> 0
 
-                    End If
+                        End If
+                    Catch ex As IO.IOException
+                        ' This client has dropped its connection, and the answer is lost. The other
+                        ' clients are still served.
+                    End Try
                 Next
                 Thread.Sleep(1)
             End While
