@@ -345,11 +345,13 @@ Public Class frmInstConfig
 
     ''' <summary>
     ''' A role belongs to one row at a time, so it is first cleared from every row. The selected row
-    ''' then receives it, and the map points the role at that row's resource.
+    ''' then receives it, and the map points the role at that row's resource. Without a selected row
+    ''' (an empty pool, for example) nothing changes.
     ''' </summary>
     Private Sub cmsInstAssignment_ItemClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles cmsInstAssignment.ItemClicked
         Dim i As Integer
 
+        If dgvInstMap.SelectedCells.Count = 0 Then Exit Sub
         For i = 0 To dgvInstMap.Rows.Count - 1
             If CType(dgvInstMap.Rows(i).Cells(Col_Assign).Value, String) = e.ClickedItem.Text Then
                 dgvInstMap.Rows(i).Cells(Col_Assign).Value = String.Empty

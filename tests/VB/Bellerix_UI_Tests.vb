@@ -165,6 +165,12 @@ Namespace Global.VelreFen.BELLERIX.Tests
                 Ctl(Of TextBox)(f, "tbRSCParameter").Text = "MyAlias"
                 Xunit.Assert.Equal("MyAlias", Composed.Text)
 
+                ' a role clicked while no row is selected assigns nothing
+                Grid.ClearSelection()
+                Dim Menu As ContextMenuStrip = Grid.ContextMenuStrip      ' the click as the menu reports it
+                GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Menu, {New ToolStripItemClickedEventArgs(Menu.Items(1))})
+                Xunit.Assert.Equal("", f("SG"))
+
                 Ctl(Of Button)(f, "btnCheckAvailableInstruments").PerformClick()
                 Dim Ids As String() = {CStr(Grid.Rows(0).Cells("InstrumentID").Value), CStr(Grid.Rows(1).Cells("InstrumentID").Value)}
                 ' the VISA stand-in (stubs/visa) answers *IDN? at every address
